@@ -1,0 +1,11 @@
+namespace Cimiratkitolto.Logic.Efj
+{
+    public interface ISorszamProvider
+    {
+        /// <summary>
+        /// Returns the next serial number.
+        /// </summary>
+        int GetSorszam();
+
+    }
+}

@@ -1,0 +1,69 @@
+using Cimiratkitolto.Gui.ViewModel.Nemzetkozi;
+using System;
+using System.Globalization;
+using System.Linq;
+using System.Windows;
+using System.Windows.Data;
+using System.Windows.Markup;
+
+namespace Cimiratkitolto.Gui.Converters
+{
+    /// <summary>
+    ///  Converter from ucNemzetkoziPartnerAdatokViewModel SzallitasiMod to visibility
+    /// ezzel állítja be az elhelyezkedéshez tartozó textboxot és comboboxot, amely postahely és telvotiaok beállításához kell
+    /// The TelvotiaVisibilityConverter basically collapses the FrameWork elements
+    /// for ElhelyezkedesHint and ElhelyezkedesTextBox elements
+    /// </summary>
+    [ValueConversion(typeof(ucNemzetkoziPartnerAdatokViewModel.SzallitasiMod), typeof(Visibility))]
+    public class KivalasztottNemzetkoziSzallitasiModToTelvoTiaVisibilityConverter : MarkupExtension, IValueConverter
+    {
+
+        /// <summary>
+        /// ProvideValue always returns this one shared instance, so all XAML uses share a single
+        /// stateless converter.
+        /// </summary>
+        static readonly KivalasztottNemzetkoziSzallitasiModToTelvoTiaVisibilityConverter instance = new KivalasztottNemzetkoziSzallitasiModToTelvoTiaVisibilityConverter();
+        #region IValueConverter Members
+
+        public object Convert(object value, Type targetType, object parameter, CultureInfo culture)
+        {
+            // A null value or one that is not a SzallitasiMod gives Collapsed.
+            if (value is ucNemzetkoziPartnerAdatokViewModel.SzallitasiMod)
+                switch ((value as ucNemzetkoziPartnerAdatokViewModel.SzallitasiMod).SzallitasiModKod())
+                {
+                    // HA and RA hide the post office and post point selector, and PM, PP and CS
+                    // show it. This is the opposite of what the street-field converter does for
+                    // the same codes.
+                    case "HA":  //Hazhoz kézbesítés, itt ÖSSZESEN TILOS
+                        return Visibility.Collapsed;
+                    case "RA": //Részkézbesítés, itt ÖSSZESEN TILOS
+                        return Visibility.Collapsed;
+                    case "PM": //Postahely, ide kell megadni postahelyet
+                        return Visibility.Visible;
+
+                    case "PP": //Telvotia, ide kell megadni telvotiaot
+                        return Visibility.Visible;
+                    case "CS": //Csomagautó, ide kell megadni telvotiaot
+                        return Visibility.Visible;
+                    // Any other code, including EA, hides the selector.
+                    default:
+                        return Visibility.Collapsed;
+                }
+
+            return Visibility.Collapsed;
+        }
+        public object ConvertBack(object value, Type targetType, object parameter, CultureInfo culture)
+        {
+            return null;
+        }
+
+
+        #endregion
+
+        public override object ProvideValue(IServiceProvider serviceProvider)
+        {
+            return instance;
+        }
+
+    }
+}

@@ -1,0 +1,23 @@
+using System.Windows.Controls;
+using Cimiratkitolto.Logic.Interface.Hibakezeles;
+using Cimiratkitolto.Gui.ViewModel.Beallitasok;
+using Cimiratkitolto.Model.Controls;
+using Cimiratkitolto.Logic.DbService;
+using Cimiratkitolto.Logic.Enum;
+
+namespace Cimiratkitolto.Gui.View.Beallitasok
+{
+    /// <summary>
+    /// Interaction logic for BeallitasokMenu.xaml
+    /// </summary>
+    public partial class BeallitasokMenu : UserControl
+    {
+        /// <summary>
+        /// Only builds the settings menu from XAML, where its numbered buttons are declared.
+        /// </summary>
+        public BeallitasokMenu()
+        {
+            InitializeComponent();
+        }
+    }
+}

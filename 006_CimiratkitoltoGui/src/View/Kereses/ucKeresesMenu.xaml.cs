@@ -1,0 +1,24 @@
+using System.Windows.Controls;
+using Cimiratkitolto.Logic.Interface.Hibakezeles;
+using Cimiratkitolto.Logic.DbService;
+using Cimiratkitolto.Gui.ViewModel.PartnerAdatok;
+using System.Windows;
+using Telerik.Windows.Controls;
+using Cimiratkitolto.Gui.Windows;
+
+namespace Cimiratkitolto.Gui.View.Kereses
+{
+    /// <summary>
+    /// Interaction logic for ucKeresesMenu.xaml
+    /// </summary>
+    public partial class ucKeresesMenu : UserControl
+    {
+        /// <summary>
+        /// Only builds the search menu from XAML, where its four buttons are declared by name.
+        /// </summary>
+        public ucKeresesMenu()
+        {
+            InitializeComponent();
+        }
+    }
+}

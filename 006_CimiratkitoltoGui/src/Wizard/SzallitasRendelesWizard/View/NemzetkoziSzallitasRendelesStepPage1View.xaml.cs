@@ -1,0 +1,16 @@
+using System.Windows;
+using System.Windows.Controls;
+
+namespace Cimiratkitolto.Gui.Wizard.SzallitasRendelesWizard.View
+{
+	public partial class NemzetkoziSzallitasRendelesStepPage1View: UserControl
+	{
+		public NemzetkoziSzallitasRendelesStepPage1View()
+		{
+			// InitializeComponent creates the named controls from the XAML; keep it first.
+			InitializeComponent();
+		}
+
+		
+	}
+}

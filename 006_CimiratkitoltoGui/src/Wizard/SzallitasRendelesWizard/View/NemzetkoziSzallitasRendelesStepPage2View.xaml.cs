@@ -1,0 +1,14 @@
+using System.Windows;
+using System.Windows.Controls;
+
+namespace Cimiratkitolto.Gui.Wizard.SzallitasRendelesWizard.View
+{
+	public partial class NemzetkoziSzallitasRendelesStepPage2View : UserControl
+	{
+		public NemzetkoziSzallitasRendelesStepPage2View()
+		{
+			// InitializeComponent creates the named controls from the XAML; keep it first.
+			InitializeComponent();
+		}
+	}
+}

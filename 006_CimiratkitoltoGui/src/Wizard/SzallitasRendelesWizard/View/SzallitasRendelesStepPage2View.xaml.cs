@@ -1,0 +1,14 @@
+using System.Windows;
+using System.Windows.Controls;
+
+namespace Cimiratkitolto.Gui.Wizard.SzallitasRendelesWizard.View
+{
+	public partial class SzallitasRendelesStepPage2View: UserControl
+	{
+		public SzallitasRendelesStepPage2View()
+		{
+			// InitializeComponent creates the named controls from the XAML; keep it first.
+			InitializeComponent();
+		}
+	}
+}
