@@ -22,7 +22,9 @@ namespace SetupHelper
             Visszaallitas = 2,
             SzoftverFrissites = 3,
             AdatbazisTorles = 4,
-            NyitottJegyzekEllenorzes = 5
+            NyitottJegyzekEllenorzes = 5,
+            // The install-time backup and migration (MainWindow) run in the mode set for installing.
+            Biztositas = Telepites
         }
 
         private ApplicationMode _ApplicationMode;

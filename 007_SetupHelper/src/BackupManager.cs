@@ -101,13 +101,13 @@ namespace SetupHelper
 
 
             var di = new DirectoryInfo(_tempPath);
-            DirectorySecurity security = new DirectoryInfo(_inputPath).GetAccessControl();
+            DirectorySecurity security = GetAccessControl(_inputPath);
             // Turns inheritance back on for the copied rules. The second argument has no effect
             // when protection is off.
-            security.SetAccessRuleProtection(false, true);
+            security?.SetAccessRuleProtection(false, true);
 
 
-            di.SetAccessControl(security);
+            SetAccessControl(di, security);
 
 
             // If the zip is missing, nothing is extracted and the temp directory stays empty.
@@ -134,7 +134,7 @@ namespace SetupHelper
                                 Directory.Delete(this._inputPath + "_RESTORE", true);
                             Directory.Move(_inputPath, _inputPath + "_RESTORE");
                             var di2 = new DirectoryInfo(this._inputPath + "_RESTORE");
-                            di2.SetAccessControl(security);
+                            SetAccessControl(di2, security);
                             isMoveFailed = false;
 
                         }
@@ -162,10 +162,10 @@ namespace SetupHelper
             var di1 = new DirectoryInfo(_inputPath);
 
             // The input directory takes the temp directory's access rules, with inheritance on.
-            security = new DirectoryInfo(_tempPath).GetAccessControl();
-            security.SetAccessRuleProtection(false, true);
+            security = GetAccessControl(_tempPath);
+            security?.SetAccessRuleProtection(false, true);
 
-            di1.SetAccessControl(security);
+            SetAccessControl(di1, security);
 
             // Mirrors the temp directory into input with no exclusions, after emptying input.
             CopyDirectory(this._tempPath, _inputPath);
@@ -533,10 +533,32 @@ namespace SetupHelper
             }
         }
 
+        /// <summary>
+        /// Folder access rules exist only on Windows. Where the platform has none (Mono), null is
+        /// returned and the folders keep the rights they are made with.
+        /// </summary>
+        private static DirectorySecurity GetAccessControl(String pPath)
+        {
+            try
+            {
+                return new DirectoryInfo(pPath).GetAccessControl();
+            }
+            catch (PlatformNotSupportedException)
+            {
+                return null;
+            }
+        }
+
+        private static void SetAccessControl(DirectoryInfo pDirectory, DirectorySecurity pSecurity)
+        {
+            if (pSecurity != null)
+                pDirectory.SetAccessControl(pSecurity);
+        }
+
         private static string GetExtractPath(String pBasePath, String pRelativePath)
         {
             // The trailing separator keeps "C:\tmpX\f" from counting as inside "C:\tmp".
-            string baseFull = Path.GetFullPath(pBasePath).TrimEnd('\\', '/') + "\\";
+            string baseFull = Path.GetFullPath(pBasePath).TrimEnd('\\', '/') + Path.DirectorySeparatorChar;
             string full = Path.GetFullPath(String.Format(@"{0}\{1}", pBasePath, pRelativePath));
             if (!full.StartsWith(baseFull, StringComparison.OrdinalIgnoreCase))
                 throw new ApplicationException(pRelativePath);

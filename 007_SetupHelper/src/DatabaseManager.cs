@@ -7,7 +7,6 @@ using System.IO;
 using System.Linq;
 using System.Reflection;
 using System.Text;
-using velratra;
 using Telerik.Windows.Zip;
 
 namespace SetupHelper

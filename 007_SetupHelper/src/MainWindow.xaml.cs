@@ -10,12 +10,13 @@ using Telerik.Windows.Zip;
 using System.Threading.Tasks;
 using System.Security.AccessControl;
 using System.Collections.Generic;
-using App;
 using System.Linq;
-using Application = App.Application;
 
 namespace SetupHelper
 {
+    // Inside the namespace, so that Application means App.Application rather than System.Windows.Application.
+    using static App;
+
     /// <summary>
     /// Interaction logic for MainWindow.xaml
     /// </summary>
