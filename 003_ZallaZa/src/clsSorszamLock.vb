@@ -5,7 +5,7 @@ Public Class clsSorszamLock
     Implements ISorszamLock
 
     Private mbLocked As Boolean = False
-    Private oUW As UnitOfWorkLocalDb = New UnitOfWorkLocalDb(Nothing)
+    Private oUW As UnitOfWorkLocalDb = New UnitOfWorkLocalDb()
     Private oLockEntinty As ILock
 
     Private oRagszam As RagszamEntity = Nothing

@@ -26,5 +26,6 @@ Public Interface IMPLSzallitmany
     ''' </summary>
     ReadOnly Property dSzallitasiDij(ByVal xoBase As clsDALVORIXBase, ByVal xoNewBase As ZallaZa.DralaTo.clsDALVORIXBase) As Decimal
     ReadOnly Property dSzallitmanyOsszEUtDij(ByVal xoBase As clsDALVORIXBase, ByVal xoNewBase As ZallaZa.DralaTo.clsDALVORIXBase) As Decimal
+    ReadOnly Property iOsszesitettRaklapDarabszam(ByVal xoBase As clsDALVORIXBase, ByVal xoNewBase As clsDALVORIXBase) As Long
 End Interface
 End Namespace

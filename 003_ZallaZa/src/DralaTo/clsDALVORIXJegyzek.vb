@@ -233,7 +233,7 @@ Namespace DralaTo
             If CsakTeszt = True Then
                 sHibaUzenet = sNetto
                 Return IIf(String.IsNullOrEmpty(sHibaUzenet), 0, 1)
-            ElseIf oVK.eState = clsDALVORIXVarazsoltKuldemeny.eErrorState.Ok Then
+            ElseIf oVK.eState = clsDALVORIXVarazsoltKuldemeny.meDALVORIXVarazsoltKuldemenyStatusz.eHelyes Then
                 ' The parcel joins its shipment before saving. If Save fails, the parcel stays
                 ' there in memory and 1 is returned.
                 xoSzall.AddKuldemeny(oVK.oKuldemeny, True)
@@ -800,7 +800,7 @@ Namespace DralaTo
                             If xoKuldToDelete.oInverzKapcsolodoKuldemenye IsNot Nothing Then
                                 ClearKapcsolodoInverz(xoKuldToDelete.oInverzKapcsolodoKuldemenye)
                             Else
-                                If xoKuldToDelete.bInverzApa AndAlso xoKuldToDelete.Kulonszolg("K_CSE") IsNot Nothing Then
+                                If xoKuldToDelete.bInverzApa AndAlso xoKuldToDelete.Item("K_CSE") IsNot Nothing Then
                                     'apa nem létezik ez kell keresnünk
                                     For Each xoOtherSzall As clsDALVORIXSzallitmany In mcolSzallitmanyok
                                         For Each oKuldOtherSzall As clsDALVORIXBase In xoOtherSzall.oKuldemenyek

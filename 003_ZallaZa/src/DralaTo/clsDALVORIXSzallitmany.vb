@@ -369,7 +369,7 @@ Public Class clsDALVORIXSzallitmany
     ''' <summary>
     ''' az összes valódi raklap darabszámát adja... - az xoBase-nek jelen allapot szerint KELL, hogy RA legyen!
     ''' </summary>
-    Public ReadOnly Property iOsszesitettRaklapDarabszam(ByVal xoBase As clsDALVORIXBase, ByVal xoNewBase As clsDALVORIXBase) As Int64
+    Public ReadOnly Property iOsszesitettRaklapDarabszam(ByVal xoBase As clsDALVORIXBase, ByVal xoNewBase As clsDALVORIXBase) As Int64 Implements DralaTo.IMPLSzallitmany.iOsszesitettRaklapDarabszam
         Get
             Dim iReturn As Int64 = 0
 

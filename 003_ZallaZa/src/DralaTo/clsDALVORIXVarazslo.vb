@@ -119,7 +119,7 @@ Namespace DralaTo
             End If
             ' The referenced consignment gets K_CSE if it lacks it. If the service cannot be
             ' obtained for its base service, message 117 is thrown.
-            If oMelyikInverz.ListOfKulonSzolgok("K_CSE") Is Nothing Then
+            If oMelyikInverz.Item("K_CSE") Is Nothing Then
                 Dim sHiba As String = ""
                 Dim oKSzolg As clsKulonszolg = clsPBFGlobal.GetKulonSzolg(oMelyikInverz.AlapSzolg.sSzolgId, "K_CSE", sHiba)
                 If Not String.IsNullOrEmpty(sHiba) OrElse oKSzolg Is Nothing Then
@@ -891,7 +891,7 @@ Namespace DralaTo
             End If
         End Function
 
-        ReadOnly Property iOsszesitettRaklapDarabszam(ByVal xoBase As clsDALVORIXBase, ByVal xoNewBase As clsDALVORIXBase) As Long
+        ReadOnly Property iOsszesitettRaklapDarabszam(ByVal xoBase As clsDALVORIXBase, ByVal xoNewBase As clsDALVORIXBase) As Long Implements IMPLSzallitmany.iOsszesitettRaklapDarabszam
             Get
                 If moSzallitmany Is Nothing Then
                     Return 0

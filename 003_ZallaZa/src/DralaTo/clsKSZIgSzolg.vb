@@ -146,12 +146,12 @@ hiba:
     ''' <summary>
     ''' Returns Nothing when the service is not taken.
     ''' </summary>
-    Default ReadOnly Property IgKulonszolg(ByVal sKSzolgId As String) As clsIgKulonSzolg
+    Default ReadOnly Property Item(ByVal sKSzolgId As String) As clsIgKulonSzolg
         Get
             If mcolIgenybevettKSz.Eleme(sKSzolgId) Then   '   Eleme
-                IgKulonszolg = mcolIgenybevettKSz.Item(sKSzolgId)
+                Item = mcolIgenybevettKSz.Item(sKSzolgId)
             Else
-                IgKulonszolg = Nothing
+                Item = Nothing
             End If
         End Get
     End Property
@@ -165,6 +165,15 @@ hiba:
 
         EltavolitKSzolgot = ""
     End Function
+
+    ''' <summary>
+    ''' Removes every taken service, the default ones too, as EltavolitKSzolgot does one by one.
+    ''' </summary>
+    Sub RemoveValasztottKSzolgok()
+        For Each oIgKSzolg As clsIgKulonSzolg In New List(Of clsIgKulonSzolg)(mcolIgenybevettKSz.Values)
+            EltavolitKSzolgot(oIgKSzolg.KulonSzolg)
+        Next
+    End Sub
 
     Public ReadOnly Property AlapertKSzolgok() As colboIgKulonszolg
         Get
@@ -492,7 +501,7 @@ hiba:
         If sHiba = "" Then
             sHiba = Me.UjKSzolg(oKulonszolg, Me, clsIgKulonSzolg.EKSzIgTipus.itValasztott)
             If sHiba = "" Then
-                sHiba = IgKulonszolg(oKulonszolg.sKSzolgId).Igenybevesz
+                sHiba = Item(oKulonszolg.sKSzolgId).Igenybevesz
             End If
             If sHiba = "" Then      ' sikeres volt a különszolgáltatás hozzáadása
                 mbRollBack = True

@@ -66,7 +66,7 @@ Namespace DralaTo
                     Dim lKSZLEZ As clsIgKulonSzolg
                     Dim lCsomSzolgKerlezar As Long
 
-                    lKSZLEZ = IgSzolg.KulonSzolg("K_LEZ")
+                    lKSZLEZ = IgSzolg.Item("K_LEZ")
                     If Not lKSZLEZ Is Nothing Then
                         lCsomSzolgKerlezar = lKSZLEZ.KulonSzolg.GetParam("plezaras_erthatar")
                         If lOsszeg <= lCsomSzolgKerlezar Then
@@ -93,7 +93,7 @@ Namespace DralaTo
                             ldArfoly = 0
                         End If
 
-                        lKSZUVT = IgSzolg.KulonSzolg("K_UVT")
+                        lKSZUVT = IgSzolg.Item("K_UVT")
                         If Not lKSZUVT Is Nothing AndAlso ldArfoly < CType(lKSZUVT, clsKSzUVT).Osszeg Then
                             ' The minimum itself is not accepted. For example, min_ertek 5000
                             ' makes 5001 the lowest accepted amount.

@@ -269,7 +269,7 @@ CheckKezbPh_error:
 		End Get
     End Property
 
-    Default Public ReadOnly Property KszDijKod(ByVal sEFFCim As String) As String
+    Public ReadOnly Property KszDijKod(ByVal sEFFCim As String) As String
 
         Get
 

@@ -1,5 +1,4 @@
 Imports Cimiratkitolto.Model
-Imports ZallaZa.Enums
 Imports ClsStr1
 Imports ZallaZa.CommonLib
 

@@ -44,7 +44,7 @@ Namespace DralaTo
                 oVarazslo.oKuldemeny.SetMegallapodasFuggoAdatok(moMegallapodas)
                 Dim oCimadat As New clsNemzetkoziSzallitmanyCimadat(oKuldemenyEntity)
                 oVarazslo.oKuldemeny.SetCimadat(oCimadat)
-                oVarazslo.SetKuldemenyAdatok(oKuldemenyEntity, oFeladoJegyzekEntity)
+                oVarazslo.SetKuldemenyAdatok(oKuldemenyEntity, oFeladoJegyzekEntity, Nothing, 0, False)
                 ' The wrapper is bound to the stored entity only after its data has been filled
                 ' from that entity.
                 oVarazslo.oKuldemeny.Entity = oKuldemenyEntity

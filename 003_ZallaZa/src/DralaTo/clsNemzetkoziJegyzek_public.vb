@@ -159,7 +159,7 @@ Partial Public Class clsNemzetkoziJegyzek
 
         ' Only a fully assembled shipment is saved. Otherwise the wizard's message is returned
         ' with code 1.
-        If oVarazslo.eState = clsNemzetkoziVarazsoltKuldemeny.VarazslasiFazis.Osszeallitva Then
+        If oVarazslo.eState = clsNemzetkoziVarazsoltKuldemeny.meNemzetkoziVarazsoltKuldemenyStatusz.eHelyes Then
             If Not Me.moKuldemenyek.Contains(oVarazslo.oKuldemeny) Then
                 Dim oSorszamLockDummy = New clsSorszamLockDummy()
                 ' The shipment is added before UpdateEntity and stays in the list even when
@@ -209,7 +209,7 @@ Partial Public Class clsNemzetkoziJegyzek
         Try
             ' A count of 0 or less adds no copies, but a save still happens when bSave is set.
             For iDb As Integer = 1 To xiDarab
-                Dim oVarazslo As New clsNemzetkoziVarazsoltKuldemeny(xSourceEntity.SzolgValtozat)
+                Dim oVarazslo As New clsNemzetkoziVarazsoltKuldemeny(xSourceEntity.SzolgValtozat, "PUT")
 
                 oVarazslo.oKuldemeny.SetMegallapodasFuggoAdatok(Me.moMegallapodas)
 

@@ -1,6 +1,3 @@
-Imports ClsStr1.PBF.dalvorix
-Imports ZallaZa.basic
-Imports ZallaZa.header
 Imports ClsStr1.POB
 
 Namespace DralaTo

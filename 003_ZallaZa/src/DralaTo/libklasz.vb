@@ -1,7 +1,5 @@
 Imports ClsStr1
-Imports ClsStr1.PlingboltIktat
 Imports ClsStr1.POB
-Imports Ipari.ErkeztetesFeladas
 
 Namespace DralaTo
 
@@ -31,7 +29,7 @@ Public Class clsKSzHUL
             msEWCKod = sEWCKod
             Return ""
         End If
-        Return String.Format(ClsStr1.clsResManager.GetString(131), sEWCKod)
+        Return String.Format(clsResManager.GetString(131), sEWCKod)
     End Function
 
     '20181011
@@ -131,7 +129,7 @@ ErrorHandler:
         ' uses the hours of an earlier window.
         msIdoAblak = ""
         msOraszam = ""
-        Return ClsStr1.clsResManager.GetString(26)
+        Return clsResManager.GetString(26)
     End Function
     ''' <summary>
     ''' '20181220-as összevonás tetelesidoablak

@@ -40,6 +40,13 @@ Namespace ImpErt
             ImpErtGen = 1001
         End Enum
 
+        ''' <summary>
+        ''' Error code of a clsLeolvasottHiba; 0 means no code was set.
+        ''' </summary>
+        Public Enum E_Hibakod As Integer
+            Hiba = 1
+        End Enum
+
     End Class
 
 End Namespace
