@@ -155,6 +155,49 @@ internal unsafe class NativePrinter : IDisposable
         return this._jobTracker;
       }
     }
+    /// <summary>
+    /// Reads the printer's capabilities and lists from the spooler; a name the spooler does not
+    /// know is refused.
+    /// </summary>
+    internal NativePrinter(string name)
+    {
+      this._name = name;
+      this._namePointer = (char*)Marshal.StringToHGlobalUni(name);
+      PrinterCapabilities caps = NativeMethods.GetPrinterCapabilities(this._namePointer);
+      if (caps == null)
+      {
+        FreeNamePointer();
+        throw new PrintingException(string.Concat("The printer, ", name, ", could not be found."));
+      }
+      this._supportsColor = caps.Color;
+      this._supportsCollate = caps.Collate;
+      this._supportsDuplex = caps.Duplex;
+      this._supportsFax = caps.Fax;
+      this._maxCopies = caps.MaxCopies;
+      this._minPaperWidth = caps.MinPaperWidth;
+      this._minPaperHeight = caps.MinPaperHeight;
+      this._maxPaperWidth = caps.MaxPaperWidth;
+      this._maxPaperHeight = caps.MaxPaperHeight;
+      this._driverName = caps.DriverName;
+      this._driverVersion = caps.DriverVersion;
+      PaperSize[] paperSizes = new PaperSize[caps.PaperNames.Length];
+      for (int i = 0; i < paperSizes.Length; i++)
+        paperSizes[i] = new PaperSize(this, caps.PaperNames[i], caps.PaperKinds[i], caps.PaperWidths[i], caps.PaperLengths[i]);
+      this._paperSizes = new PaperSizeList(paperSizes);
+      PaperSource[] paperSources = new PaperSource[caps.BinNames.Length];
+      for (int i = 0; i < paperSources.Length; i++)
+        paperSources[i] = new PaperSource(this, caps.BinNames[i], caps.Bins[i]);
+      this._paperSources = new PaperSourceList(paperSources);
+      MediaType[] mediaTypes = new MediaType[caps.MediaTypeNames.Length];
+      for (int i = 0; i < mediaTypes.Length; i++)
+        mediaTypes[i] = new MediaType(this, caps.MediaTypeNames[i], caps.MediaTypes[i]);
+      this._mediaTypes = new MediaTypeList(mediaTypes);
+      Resolution[] resolutions = new Resolution[caps.Resolutions.Length / 2];
+      for (int i = 0; i < resolutions.Length; i++)
+        resolutions[i] = new Resolution(this, caps.Resolutions[2 * i], caps.Resolutions[2 * i + 1]);
+      this._resolutions = new ResolutionList(resolutions);
+      this._jobTracker = new PrintJobTracker(this);
+    }
     #region Methods
     private void ReleaseAll()
     {
@@ -191,7 +234,7 @@ internal unsafe class NativePrinter : IDisposable
     /// The worker is created lazily, at most once, and started with the native name pointer, so the
     /// pointer must stay allocated while the worker lives.
     /// </summary>
-    private void EnsureWorker()
+    internal void EnsureWorker()
     {
       if (this._printWorker == null)
       {

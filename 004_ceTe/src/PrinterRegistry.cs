@@ -14,4 +14,29 @@ internal class PrinterRegistry
     internal PrinterRegistry()
     {
     }
+
+    /// <summary>
+    /// Opens each printer once; later requests for the same name, in any case, share it.
+    /// </summary>
+    internal static NativePrinter GetPrinter(string printerName)
+    {
+        lock (printers)
+        {
+            NativePrinter printer;
+            if (!printers.TryGetValue(printerName, out printer))
+            {
+                printer = new NativePrinter(printerName);
+                printers.Add(printerName, printer);
+            }
+            return printer;
+        }
+    }
+
+    internal static NativePrinter DefaultPrinter
+    {
+        get
+        {
+            return GetPrinter(NativeMethods.GetDefaultPrinterName());
+        }
+    }
 }

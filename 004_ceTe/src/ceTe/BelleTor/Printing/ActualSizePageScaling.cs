@@ -24,12 +24,12 @@ namespace ceTe.BelleTor.Printing
 			int x;
 			// Both offsets are subtracted from every position below, so alignment is measured
 			// against the paper edge rather than the printable area.
-			int offsetX = Module1.a(printJobPage.Hdc, 112);
-			int offsetY = Module1.a(printJobPage.Hdc, 113);
+			int offsetX = msvcrt.GetDeviceCaps(printJobPage.Hdc, 112);
+			int offsetY = msvcrt.GetDeviceCaps(printJobPage.Hdc, 113);
 			// PDF sizes are in points, 72 per inch. For example, a 612-point-wide page at 600
 			// pixels per inch gives 612 * 600 / 72 = 5100 pixels. The cast truncates any fraction.
-			int width = (int)(printJobPage.InputPdfPage.Width * (double)Module1.a(printJobPage.Hdc, 88) / (double)72);
-			int height = (int)(printJobPage.InputPdfPage.Height * (double)Module1.a(printJobPage.Hdc, 90) / (double)72);
+			int width = (int)(printJobPage.InputPdfPage.Width * (double)msvcrt.GetDeviceCaps(printJobPage.Hdc, 88) / (double)72);
+			int height = (int)(printJobPage.InputPdfPage.Height * (double)msvcrt.GetDeviceCaps(printJobPage.Hdc, 90) / (double)72);
 			switch (printJobPage.InheritedHorizontalAlign)
 			{
 				case HorizontalAlign.Left:
@@ -79,10 +79,10 @@ namespace ceTe.BelleTor.Printing
 			// 0, the same half-turn that PrintRotated adds.
 			if (printJobPage.InheritedOrientation.Rotated)
 			{
-				InputPdf.a(printJobPage.Hdc, printJobPage.InputPdfPage.FpdfPage, x, y, width, height, 2, annotations, printJobPage.PrintJob.PrintOptions.Color);
+				InputPdf.PrintPage(printJobPage.Hdc, printJobPage.InputPdfPage.FpdfPage, x, y, width, height, 2, annotations, printJobPage.PrintJob.PrintOptions.Color);
 				return;
 			}
-			InputPdf.a(printJobPage.Hdc, printJobPage.InputPdfPage.FpdfPage, x, y, width, height, 0, annotations, printJobPage.PrintJob.PrintOptions.Color);
+			InputPdf.PrintPage(printJobPage.Hdc, printJobPage.InputPdfPage.FpdfPage, x, y, width, height, 0, annotations, printJobPage.PrintJob.PrintOptions.Color);
 		}
 
 		/// <summary>
@@ -96,10 +96,10 @@ namespace ceTe.BelleTor.Printing
 			int x;
 			int height;
 			int width;
-			int offsetX = Module1.a(printJobPage.Hdc, 112);
-			int offsetY = Module1.a(printJobPage.Hdc, 113);
-			width = (int)(printJobPage.InputPdfPage.Height * (double)Module1.a(printJobPage.Hdc, 88) / (double)72);
-			height = (int)(printJobPage.InputPdfPage.Width * (double)Module1.a(printJobPage.Hdc, 90) / (double)72);
+			int offsetX = msvcrt.GetDeviceCaps(printJobPage.Hdc, 112);
+			int offsetY = msvcrt.GetDeviceCaps(printJobPage.Hdc, 113);
+			width = (int)(printJobPage.InputPdfPage.Height * (double)msvcrt.GetDeviceCaps(printJobPage.Hdc, 88) / (double)72);
+			height = (int)(printJobPage.InputPdfPage.Width * (double)msvcrt.GetDeviceCaps(printJobPage.Hdc, 90) / (double)72);
 			switch (printJobPage.InheritedHorizontalAlign)
 			{
 				case HorizontalAlign.Left:
@@ -147,7 +147,7 @@ namespace ceTe.BelleTor.Printing
 			{
 				rotation = (rotation + 2) % 4;
 			}
-			InputPdf.a(printJobPage.Hdc, printJobPage.InputPdfPage.FpdfPage, x, y, width, height, rotation, annotations, printJobPage.PrintJob.PrintOptions.Color);
+			InputPdf.PrintPage(printJobPage.Hdc, printJobPage.InputPdfPage.FpdfPage, x, y, width, height, rotation, annotations, printJobPage.PrintJob.PrintOptions.Color);
 		}
 
 		/// <summary>
@@ -157,8 +157,8 @@ namespace ceTe.BelleTor.Printing
 		internal override unsafe void Print(PrintJobPage printJobPage)
 		{
 			int paperHeight;
-			int paperWidth = Module1.a(printJobPage.Hdc, 110);
-			paperHeight = Module1.a(printJobPage.Hdc, 111);
+			int paperWidth = msvcrt.GetDeviceCaps(printJobPage.Hdc, 110);
+			paperHeight = msvcrt.GetDeviceCaps(printJobPage.Hdc, 111);
 			switch (printJobPage.InheritedOrientation.Type)
 			{
 				// Any orientation type not listed is handled as Portrait.

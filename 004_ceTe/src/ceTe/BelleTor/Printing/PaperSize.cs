@@ -17,6 +17,18 @@ namespace ceTe.BelleTor.Printing
 
 		private int width;
 
+		/// <summary>
+		/// Width and height are in the device-mode units, tenths of a millimetre.
+		/// </summary>
+		internal PaperSize(NativePrinter printer, string name, int paperKind, int width, int height)
+		{
+			this.printer = printer;
+			this.name = name;
+			this.paperKind = paperKind;
+			this.width = width;
+			this.height = height;
+		}
+
 		public int DeviceContextPaper
 		{
 			get

@@ -70,8 +70,8 @@ namespace ceTe.BelleTor.Printing
             // GetDeviceCaps is called with raw index values; both results are device units, and
             // only their relative size is used below to tell whether the printable area is taller
             // or wider.
-            Int32 printableHeight = PlatformSpecific.GetDeviceCaps(printJobPage.Hdc, 110);
-            Int32 printableWidth = PlatformSpecific.GetDeviceCaps(printJobPage.Hdc, 111);
+            Int32 printableHeight = msvcrt.GetDeviceCaps(printJobPage.Hdc, 110);
+            Int32 printableWidth = msvcrt.GetDeviceCaps(printJobPage.Hdc, 111);
 
             OrientationType o = printJobPage.InheritedOrientation.Type;
 

@@ -248,7 +248,7 @@ namespace ceTe.BelleTor.Printing
 			this.pagesPrinted = 0;
 			this.printing = false;
 			this.status = PrintJobStatus.NotStarted;
-			this.printer = new Printer(PrinterRegistry.a(printerName));
+			this.printer = new Printer(PrinterRegistry.GetPrinter(printerName));
 			// If opening throws, the constructor fails before the document is registered, and
 			// nothing is left to dispose.
 			InputPdf inputPdf = new InputPdf(pdfFileName);
@@ -281,7 +281,7 @@ namespace ceTe.BelleTor.Printing
 			this.pagesPrinted = 0;
 			this.printing = false;
 			this.status = PrintJobStatus.NotStarted;
-			this.printer = new Printer(PrinterRegistry.a(printerName));
+			this.printer = new Printer(PrinterRegistry.GetPrinter(printerName));
 			InputPdf inputPdf = new InputPdf(pdfFileName);
 			if (this.inputPdfsToDispose == null)
 			{
@@ -308,7 +308,7 @@ namespace ceTe.BelleTor.Printing
 			this.pagesPrinted = 0;
 			this.printing = false;
 			this.status = PrintJobStatus.NotStarted;
-			this.printer = new Printer(PrinterRegistry.a(printerName));
+			this.printer = new Printer(PrinterRegistry.GetPrinter(printerName));
 			this.pages = new PrintJobPageList(this, pageCount);
 			if (inputPdf.Title.Length >= 1)
 			{
@@ -329,7 +329,7 @@ namespace ceTe.BelleTor.Printing
 			this.pagesPrinted = 0;
 			this.printing = false;
 			this.status = PrintJobStatus.NotStarted;
-			this.printer = new Printer(PrinterRegistry.a(printerName));
+			this.printer = new Printer(PrinterRegistry.GetPrinter(printerName));
 			this.pages = new PrintJobPageList(this, inputPdf.Pages.Count);
 			if (inputPdf.Title.Length >= 1)
 			{
@@ -353,7 +353,7 @@ namespace ceTe.BelleTor.Printing
 			this.pagesPrinted = 0;
 			this.printing = false;
 			this.status = PrintJobStatus.NotStarted;
-			this.printer = new Printer(PrinterRegistry.a(printerName));
+			this.printer = new Printer(PrinterRegistry.GetPrinter(printerName));
 			this.pages = new PrintJobPageList(this, 8);
 			this.documentName = "Untitled";
 			this.printOptions = new PrintJobPrintOptions(this);

@@ -166,11 +166,11 @@ namespace ceTe.BelleTor.Printing
 			}
 			// The conditions short-circuit, but once any of them reports a change, all three
 			// settings are written before the DC is reset.
-			if (paperSize.MatchesDeviceMode((DevMode*)this.printJob.PrintOptions.DevMode) || paperSource.b((DevMode*)this.printJob.PrintOptions.DevMode) || mediaType.b((DevMode*)this.printJob.PrintOptions.DevMode))
+			if (paperSize.MatchesDeviceMode((DevMode*)this.printJob.PrintOptions.DevMode) || paperSource.MatchesDeviceMode((DevMode*)this.printJob.PrintOptions.DevMode) || mediaType.MatchesDeviceMode((DevMode*)this.printJob.PrintOptions.DevMode))
 			{
 				paperSize.ApplyToDeviceMode((DevMode*)this.printJob.PrintOptions.DevMode);
-				paperSource.a((DevMode*)this.printJob.PrintOptions.DevMode);
-				mediaType.a((DevMode*)this.printJob.PrintOptions.DevMode);
+				paperSource.AddToDevMode((DevMode*)this.printJob.PrintOptions.DevMode);
+				mediaType.AddToDevMode((DevMode*)this.printJob.PrintOptions.DevMode);
 				Module1.a(this.printJob.PrinterHdc, (DevMode*)this.printJob.PrintOptions.DevMode);
 			}
 			// Starts the page, draws it, and ends the page. The scaling must draw between these

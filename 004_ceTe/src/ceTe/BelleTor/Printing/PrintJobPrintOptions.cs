@@ -37,6 +37,25 @@ namespace ceTe.BelleTor.Printing
 		#region Methods
 
 		/// <summary>
+		/// Starts from the printer's default device mode; the paper size, source, media type and
+		/// resolution are the printer's items that the device mode holds.
+		/// </summary>
+		unsafe internal PrintJobPrintOptions(PrintJob printJob)
+		{
+			this.printJob = printJob;
+			NativePrinter printer = printJob.Printer.SharedPrinter;
+			SetDevMode(NativeMethods.GetDefaultDevMode(printer.NamePointer));
+			paperSize = printer.PaperSizes.FindByDevMode(devMode);
+			paperSource = printer.PaperSources.FindByDevMode(devMode);
+			mediaType = printer.MediaTypes.FindByDevMode(devMode);
+			resolution = printer.Resolutions.FindByDevMode(devMode);
+			pageOrientation = new PageOrientation();
+			pageScaling = new AutoPageScaling();
+			horizontalAlign = HorizontalAlign.Center;
+			verticalAlign = VerticalAlign.Middle;
+		}
+
+		/// <summary>
 		/// Frees the device mode and clears the field, so a second call finds null and does
 		/// nothing.
 		/// </summary>

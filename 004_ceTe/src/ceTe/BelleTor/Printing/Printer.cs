@@ -43,5 +43,75 @@ namespace ceTe.BelleTor.Printing
 				return this._sharedPrinter;
 			}
 		}
+		public string Name
+		{
+			get
+			{
+				return this._sharedPrinter.Name;
+			}
+		}
+		public int MaxCopies
+		{
+			get
+			{
+				return this._sharedPrinter.MaxCopies;
+			}
+		}
+		public bool Collate
+		{
+			get
+			{
+				return this._sharedPrinter.SupportsCollate;
+			}
+		}
+		public bool Color
+		{
+			get
+			{
+				return this._sharedPrinter.SupportsColor;
+			}
+		}
+		public bool Duplex
+		{
+			get
+			{
+				return this._sharedPrinter.SupportsDuplex;
+			}
+		}
+		public bool Fax
+		{
+			get
+			{
+				return this._sharedPrinter.SupportsFax;
+			}
+		}
+		public PaperSizeList PaperSizes
+		{
+			get
+			{
+				return this._sharedPrinter.PaperSizes;
+			}
+		}
+		public PaperSourceList PaperSources
+		{
+			get
+			{
+				return this._sharedPrinter.PaperSources;
+			}
+		}
+		public MediaTypeList MediaTypes
+		{
+			get
+			{
+				return this._sharedPrinter.MediaTypes;
+			}
+		}
+		public ResolutionList Resolutions
+		{
+			get
+			{
+				return this._sharedPrinter.Resolutions;
+			}
+		}
 	}
 }

@@ -11,6 +11,16 @@ namespace ceTe.BelleTor.Printing
         private Resolution[] resolutions;
         private Dictionary<Int32, Resolution> resolutionsById;
         
+        internal ResolutionList(Resolution[] resolutions)
+        {
+            this.resolutions = resolutions;
+            resolutionsById = new Dictionary<Int32, Resolution>();
+            foreach (Resolution resolution in resolutions)
+            {
+                resolutionsById[(Int32)resolution.Key] = resolution;
+            }
+        }
+
         ///<summary>
         /// Gets a Resolution based on the horizontal and vertical dpi.
         ///</summary>
