@@ -52,10 +52,10 @@ namespace Cimiratkitolto.Logic
             // try block.
             switch (updateResponseResponse.ResponseType)
             {
-                // NoThanks and WaitPlease both mean try again later, so the caller receives null
+                // DoNothing and TryLater both mean try again later, so the caller receives null
                 // just as for a failure.
-                case ResponseTypeEnum.NoThanks:
-                case ResponseTypeEnum.WaitPlease:
+                case ResponseTypeEnum.DoNothing:
+                case ResponseTypeEnum.TryLater:
                     Logolas.Instance.Info("A törzsadat letöltését a szerver kérésére későbbi időpontban próbáljuk.");
                     return null;
                 case ResponseTypeEnum.YesPlease:
@@ -84,7 +84,7 @@ namespace Cimiratkitolto.Logic
             var importResult = manager.UgyfelFajlBetoltes(path, titkositoKulcs, onlineMode, ragszamBetoltMaxElteresNap, ragszamBetoltOfflineMaxElteresNap);
             // The downloaded file is deleted only after a successful import, and a failed delete
             // is ignored, so the file may remain.
-            if (importResult == ActionStatus.Success)
+            if (importResult == UgyfelFajlManager.Teendo.TOROLHETO)
             {
                 try
                 {

@@ -7,8 +7,6 @@ using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Text;
-using Cimiratkitolto.Logic.Managers;
-using Cimiratkitolto.Model.ProgramStates;
 
 namespace Cimiratkitolto.Logic
 {

@@ -1,4 +1,4 @@
-using Cimiratkitolto.DataRepository.Config;
+using static Cimiratkitolto.DataRepository.Config;
 using Cimiratkitolto.Model;
 using System;
 using System.Collections.Generic;

@@ -874,9 +874,9 @@ namespace Cimiratkitolto.Logic
 
                 if( Kuldemenyek != null && Kuldemenyek.Count > 0 )
                 {
-                    if( !Kuldemenyek.Any( k => (k.CimiratStatusz == Kuldemeny.CimiratNyomtatasiStatus.Nincs || k.CimiratStatusz == Kuldemeny.CimiratNyomtatasiStatus.UjraNyomtatando) && k.EmailStatusz == Kuldemeny.CimiratEmailStatus.Nincs ))
+                    if( !Kuldemenyek.Any( k => (k.CimiratStatusz == Kuldemeny.CimiratNyomtatasiStatus.NincsNyomtatva || k.CimiratStatusz == Kuldemeny.CimiratNyomtatasiStatus.UjraNyomtatando) && k.EmailStatusz == Kuldemeny.CimiratEmailStatus.Nincs ))
                     {
-                        if( !Kuldemenyek.Any( k => k.Kulonszolgaltatasok.Contains( "K_TEV" ) && (k.TertivevenyStatusz == Kuldemeny.TertivevenyNyomtatasiStatus.Nincs || k.TertivevenyStatusz == Kuldemeny.TertivevenyNyomtatasiStatus.UjraNyomtatando )) || !isTertivevenyNyomtatasa )
+                        if( !Kuldemenyek.Any( k => k.Kulonszolgaltatasok.Contains( "K_TEV" ) && (k.TertivevenyStatusz == Kuldemeny.TertivevenyNyomtatasiStatus.NincsNyomtatva || k.TertivevenyStatusz == Kuldemeny.TertivevenyNyomtatasiStatus.UjraNyomtatando )) || !isTertivevenyNyomtatasa )
                         {
                             return true;
                         }

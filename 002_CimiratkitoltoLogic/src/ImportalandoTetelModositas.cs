@@ -1,4 +1,3 @@
-using Dap = Cimiratkitolto.DataRepository.PartnerDataAdapter;
 using Cimiratkitolto.Model;
 
 namespace Cimiratkitolto.Logic

@@ -1198,6 +1198,31 @@ namespace Cimiratkitolto.Logic
 
 
 		/// <summary>
+		/// Opens the list's fee wizard for this item, as NemzetkoziKuldemeny.LoadDijszamitas does: a
+		/// new item, a new inverse item tied to the parent's tracking number, a further exchange
+		/// parcel, or the modification of an existing item. Dijszamitas does nothing until this has run.
+		/// </summary>
+		public void LoadDijszamitas(bool isModositas, KuldemenyEntity kuldemenyEntity = null, bool plusInverz = false, bool tovabbiCsereCsomag = false)
+		{
+			if (kuldemenyEntity == null)
+				kuldemenyEntity = _kuldemenyEntity;
+
+			var alapBeallitasok = new BeallitasokManager().GetAlapbeallitasok();
+			bool netcsomagdijazas = alapBeallitasok.NetCsomagDijazas == "1";
+
+			if (isModositas)
+				_briteviaVarazslo = _feladojegyzek.DalvorixJegyzek.KuldemenyModositas(kuldemenyEntity, netcsomagdijazas);
+			else if (tovabbiCsereCsomag)
+				_briteviaVarazslo = _feladojegyzek.DalvorixJegyzek.UjCsereInverzKuldemeny(kuldemenyEntity.Ragszam);
+			else if (plusInverz)
+				_briteviaVarazslo = _feladojegyzek.DalvorixJegyzek.UjInverzKuldemeny(kuldemenyEntity.Ragszam, netcsomagdijazas);
+			else
+				_briteviaVarazslo = _feladojegyzek.DalvorixJegyzek.UjKuldemeny(netcsomagdijazas);
+
+			_isBriteviaLoaded = true;
+		}
+
+		/// <summary>
 		/// Runs the fee calculation through the wizard. A non-inverse item is sent first with
 		/// weight 1 and with the declared value and cash-on-delivery amounts capped at 1, and the
 		/// real amounts are restored afterwards. An inverse item always has its weight forced to 0.

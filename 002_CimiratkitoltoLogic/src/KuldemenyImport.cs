@@ -5,13 +5,9 @@ using System.Data;
 using System.Linq;
 using System.Text;
 using System.Windows.Threading;
-using Cimiratkitolto.Logic.ABroker;
-using Cimiratkitolto.Logic.Alaprendszer;
 using Cimiratkitolto.Logic.Common;
-using Cimiratkitolto.Logic.PeldanyParserHelper;
 using Cimiratkitolto.Model;
 using ZallaZa.DralaTo;
-using WPFLocalizeExtension.Engine;
 
 namespace Cimiratkitolto.Logic
 {

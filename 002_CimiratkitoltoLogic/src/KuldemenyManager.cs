@@ -27,7 +27,7 @@ namespace Cimiratkitolto.Logic
             // The archive file is named per user, e.g. folder "C:\\Arch" and user "U1" give
             // "C:\\Arch\\arch_U1.dat"; it needs a current user set before construction.
             _archivePath = String.Format("{0}\\arch_{1}.dat", beallitasok.ArchivMappa, FelhasznaloEntity.AktualisFelhasznalo.Azonosito);
-            _uow = new UnitOfWorkLocalDb(null);
+            _uow = new UnitOfWorkLocalDb((string)null);
             _uowArch = new UnitOfWorkLocalDb(_archivePath);
             _repo = _uow.KuldemenyRepo;
             _repoArch = _uowArch.KuldemenyRepo;

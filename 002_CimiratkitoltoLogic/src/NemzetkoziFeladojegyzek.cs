@@ -789,7 +789,7 @@ namespace Cimiratkitolto.Logic
                 var tertivevenyNyomtatasa = bm.GetAlapbeallitasok().TertivevenyNyomtatasa;
                 if (Kuldemenyek != null && Kuldemenyek.Count > 0)
                 {
-                    if (!Kuldemenyek.Any(k => (k.CimiratStatusz == NemzetkoziKuldemeny.CimiratNyomtatasiStatus.Nincs || k.CimiratStatusz == NemzetkoziKuldemeny.CimiratNyomtatasiStatus.UjraNyomtatando) &&
+                    if (!Kuldemenyek.Any(k => (k.CimiratStatusz == NemzetkoziKuldemeny.CimiratNyomtatasiStatus.NincsNyomtatva || k.CimiratStatusz == NemzetkoziKuldemeny.CimiratNyomtatasiStatus.UjraNyomtatando) &&
                                               k.EmailStatusz == NemzetkoziKuldemeny.CimiratEmailStatus.Nincs))
                     {
                         return true;

@@ -2526,7 +2526,7 @@ namespace Cimiratkitolto.Logic
 
             // The declared value is divided by the rate parameter for K_ENY; with no parameter the
             // result is 0 instead of a division error.
-            return Ertek / szolgParam.decodeDecimal(ref iE);
+            return Ertek / clsPOBCoder.decodeDecimal(szolgParam, ref iE);
         }
 
         #endregion

@@ -1,4 +1,5 @@
 using Cimiratkitolto.Logic.Common;
+using Cimiratkitolto.Model;
 using MvvmValidation;
 using System;
 using System.Collections.Generic;

@@ -1,4 +1,3 @@
-using Cimiratkitolto.DataRepositories;
 using Cimiratkitolto.Logic.Common;
 using Cimiratkitolto.Logic.HelperObjects;
 using Cimiratkitolto.Logic.Nemzetkozi;

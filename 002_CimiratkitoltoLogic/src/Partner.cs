@@ -1,5 +1,4 @@
 using Cimiratkitolto.Model;
-using Cimiratkitolto.Model.Lists;
 using System.Collections.Generic;
 
 namespace Cimiratkitolto.Logic

@@ -3,7 +3,6 @@ using Cimiratkitolto.Model;
 using Cimiratkitolto.DataRepository;
 using System;
 using Telerik.Windows.Data;
-using MvvmValidation;
 using ClsStr1;
 
 namespace Cimiratkitolto.Logic
@@ -263,7 +262,7 @@ namespace Cimiratkitolto.Logic
         {
             if (PersistentContext == null)
             {
-                _uow = new UnitOfWorkLocalDb(null);
+                _uow = new UnitOfWorkLocalDb((string)null);
                 var rep = _uow.PartnerRepo;
                 return rep;
             }

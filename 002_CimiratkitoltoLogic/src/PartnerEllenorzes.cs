@@ -252,8 +252,8 @@ namespace Cimiratkitolto.Logic
                 for (int i = _importalandoPartnerek.Count - 1; i >= 0; i--)
                 {
                     PartnerEntity partner = _importalandoPartnerek[i];
-                    ImportalandoTetelModositas.EredmenyStatusz status = atvezeto.ValtozasokAtvezetese(partner);
-                    if (status == ImportalandoTetelModositas.EredmenyStatusz.AtvezetesMindenMasolon)
+                    ImportalandoTetelModositasValtozas status = atvezeto.ValtozasokAtvezetese(partner);
+                    if (status == ImportalandoTetelModositasValtozas.TOROLVE)
                     {
                         _importalandoPartnerek.RemoveAt(i);
                     }

@@ -1140,3 +1140,822 @@ public class UpdateGlobalResponse
         }
     }
 }
+
+// The body wrappers and message contracts below complete the svcutil output above for the
+// operations of CIKOnlineUpdaterService (CIKOnlineUpdater0.cs) that had none.
+
+[System.CodeDom.Compiler.GeneratedCodeAttribute("svcutil", "4.8.3928.0")]
+[System.SerializableAttribute()]
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.ComponentModel.DesignerCategoryAttribute("code")]
+[System.Xml.Serialization.XmlTypeAttribute(AnonymousType=true, Namespace="http://posta.hu/BRITEVIACikOnlineUpdater")]
+public class shallUpdateTorzs
+{
+
+    private UpdateRequestTorzs xoRequestField;
+
+    [System.Xml.Serialization.XmlElementAttribute(IsNullable=true, Order=0)]
+    public UpdateRequestTorzs xoRequest
+    {
+        get
+        {
+            return this.xoRequestField;
+        }
+        set
+        {
+            this.xoRequestField = value;
+        }
+    }
+}
+
+[System.CodeDom.Compiler.GeneratedCodeAttribute("svcutil", "4.8.3928.0")]
+[System.SerializableAttribute()]
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.ComponentModel.DesignerCategoryAttribute("code")]
+[System.Xml.Serialization.XmlTypeAttribute(AnonymousType=true, Namespace="http://posta.hu/BRITEVIACikOnlineUpdater")]
+public class shallUpdateTorzsResponse
+{
+
+    private UpdateRequestResponse shallUpdateTorzsResultField;
+
+    [System.Xml.Serialization.XmlElementAttribute(IsNullable=true, Order=0)]
+    public UpdateRequestResponse shallUpdateTorzsResult
+    {
+        get
+        {
+            return this.shallUpdateTorzsResultField;
+        }
+        set
+        {
+            this.shallUpdateTorzsResultField = value;
+        }
+    }
+}
+
+[System.CodeDom.Compiler.GeneratedCodeAttribute("svcutil", "4.8.3928.0")]
+[System.SerializableAttribute()]
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.ComponentModel.DesignerCategoryAttribute("code")]
+[System.Xml.Serialization.XmlTypeAttribute(AnonymousType=true, Namespace="http://posta.hu/BRITEVIACikOnlineUpdater")]
+public class UpdateTorzs
+{
+
+    private UpdateRequestTorzs xoRequestField;
+
+    [System.Xml.Serialization.XmlElementAttribute(IsNullable=true, Order=0)]
+    public UpdateRequestTorzs xoRequest
+    {
+        get
+        {
+            return this.xoRequestField;
+        }
+        set
+        {
+            this.xoRequestField = value;
+        }
+    }
+}
+
+[System.CodeDom.Compiler.GeneratedCodeAttribute("svcutil", "4.8.3928.0")]
+[System.SerializableAttribute()]
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.ComponentModel.DesignerCategoryAttribute("code")]
+[System.Xml.Serialization.XmlTypeAttribute(AnonymousType=true, Namespace="http://posta.hu/BRITEVIACikOnlineUpdater")]
+public class UpdateTorzsResponse
+{
+
+    private UpdateRequestResponse updateTorzsResultField;
+
+    [System.Xml.Serialization.XmlElementAttribute(IsNullable=true, Order=0)]
+    public UpdateRequestResponse UpdateTorzsResult
+    {
+        get
+        {
+            return this.updateTorzsResultField;
+        }
+        set
+        {
+            this.updateTorzsResultField = value;
+        }
+    }
+}
+
+[System.CodeDom.Compiler.GeneratedCodeAttribute("svcutil", "4.8.3928.0")]
+[System.SerializableAttribute()]
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.ComponentModel.DesignerCategoryAttribute("code")]
+[System.Xml.Serialization.XmlTypeAttribute(AnonymousType=true, Namespace="http://posta.hu/BRITEVIACikOnlineUpdater")]
+public class shallUpdateSoftware
+{
+
+    private UpdateRequestBase xoRequestField;
+
+    [System.Xml.Serialization.XmlElementAttribute(IsNullable=true, Order=0)]
+    public UpdateRequestBase xoRequest
+    {
+        get
+        {
+            return this.xoRequestField;
+        }
+        set
+        {
+            this.xoRequestField = value;
+        }
+    }
+}
+
+[System.CodeDom.Compiler.GeneratedCodeAttribute("svcutil", "4.8.3928.0")]
+[System.SerializableAttribute()]
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.ComponentModel.DesignerCategoryAttribute("code")]
+[System.Xml.Serialization.XmlTypeAttribute(AnonymousType=true, Namespace="http://posta.hu/BRITEVIACikOnlineUpdater")]
+public class shallUpdateSoftwareResponse
+{
+
+    private UpdateRequestResponse shallUpdateSoftwareResultField;
+
+    [System.Xml.Serialization.XmlElementAttribute(IsNullable=true, Order=0)]
+    public UpdateRequestResponse shallUpdateSoftwareResult
+    {
+        get
+        {
+            return this.shallUpdateSoftwareResultField;
+        }
+        set
+        {
+            this.shallUpdateSoftwareResultField = value;
+        }
+    }
+}
+
+[System.CodeDom.Compiler.GeneratedCodeAttribute("svcutil", "4.8.3928.0")]
+[System.SerializableAttribute()]
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.ComponentModel.DesignerCategoryAttribute("code")]
+[System.Xml.Serialization.XmlTypeAttribute(AnonymousType=true, Namespace="http://posta.hu/BRITEVIACikOnlineUpdater")]
+public class UpdateSoftware
+{
+
+    private UpdateRequestBase xoRequestField;
+
+    [System.Xml.Serialization.XmlElementAttribute(IsNullable=true, Order=0)]
+    public UpdateRequestBase xoRequest
+    {
+        get
+        {
+            return this.xoRequestField;
+        }
+        set
+        {
+            this.xoRequestField = value;
+        }
+    }
+}
+
+[System.CodeDom.Compiler.GeneratedCodeAttribute("svcutil", "4.8.3928.0")]
+[System.SerializableAttribute()]
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.ComponentModel.DesignerCategoryAttribute("code")]
+[System.Xml.Serialization.XmlTypeAttribute(AnonymousType=true, Namespace="http://posta.hu/BRITEVIACikOnlineUpdater")]
+public class UpdateSoftwareResponse
+{
+
+    private UpdateRequestResponse updateSoftwareResultField;
+
+    [System.Xml.Serialization.XmlElementAttribute(IsNullable=true, Order=0)]
+    public UpdateRequestResponse UpdateSoftwareResult
+    {
+        get
+        {
+            return this.updateSoftwareResultField;
+        }
+        set
+        {
+            this.updateSoftwareResultField = value;
+        }
+    }
+}
+
+[System.CodeDom.Compiler.GeneratedCodeAttribute("svcutil", "4.8.3928.0")]
+[System.SerializableAttribute()]
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.ComponentModel.DesignerCategoryAttribute("code")]
+[System.Xml.Serialization.XmlTypeAttribute(AnonymousType=true, Namespace="http://posta.hu/BRITEVIACikOnlineUpdater")]
+public class shallUpdateTorzsNoWait
+{
+
+    private UpdateRequestTorzs xoRequestField;
+
+    [System.Xml.Serialization.XmlElementAttribute(IsNullable=true, Order=0)]
+    public UpdateRequestTorzs xoRequest
+    {
+        get
+        {
+            return this.xoRequestField;
+        }
+        set
+        {
+            this.xoRequestField = value;
+        }
+    }
+}
+
+[System.CodeDom.Compiler.GeneratedCodeAttribute("svcutil", "4.8.3928.0")]
+[System.SerializableAttribute()]
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.ComponentModel.DesignerCategoryAttribute("code")]
+[System.Xml.Serialization.XmlTypeAttribute(AnonymousType=true, Namespace="http://posta.hu/BRITEVIACikOnlineUpdater")]
+public class shallUpdateTorzsNoWaitResponse
+{
+
+    private UpdateRequestResponse shallUpdateTorzsNoWaitResultField;
+
+    [System.Xml.Serialization.XmlElementAttribute(IsNullable=true, Order=0)]
+    public UpdateRequestResponse shallUpdateTorzsNoWaitResult
+    {
+        get
+        {
+            return this.shallUpdateTorzsNoWaitResultField;
+        }
+        set
+        {
+            this.shallUpdateTorzsNoWaitResultField = value;
+        }
+    }
+}
+
+[System.CodeDom.Compiler.GeneratedCodeAttribute("svcutil", "4.8.3928.0")]
+[System.SerializableAttribute()]
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.ComponentModel.DesignerCategoryAttribute("code")]
+[System.Xml.Serialization.XmlTypeAttribute(AnonymousType=true, Namespace="http://posta.hu/BRITEVIACikOnlineUpdater")]
+public class getTaskState
+{
+
+    private UpdateRequestTorzs xoRequestField;
+
+    [System.Xml.Serialization.XmlElementAttribute(IsNullable=true, Order=0)]
+    public UpdateRequestTorzs xoRequest
+    {
+        get
+        {
+            return this.xoRequestField;
+        }
+        set
+        {
+            this.xoRequestField = value;
+        }
+    }
+}
+
+[System.CodeDom.Compiler.GeneratedCodeAttribute("svcutil", "4.8.3928.0")]
+[System.SerializableAttribute()]
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.ComponentModel.DesignerCategoryAttribute("code")]
+[System.Xml.Serialization.XmlTypeAttribute(AnonymousType=true, Namespace="http://posta.hu/BRITEVIACikOnlineUpdater")]
+public class getTaskStateResponse
+{
+
+    private UpdateRequestResponse getTaskStateResultField;
+
+    [System.Xml.Serialization.XmlElementAttribute(IsNullable=true, Order=0)]
+    public UpdateRequestResponse getTaskStateResult
+    {
+        get
+        {
+            return this.getTaskStateResultField;
+        }
+        set
+        {
+            this.getTaskStateResultField = value;
+        }
+    }
+}
+
+[System.CodeDom.Compiler.GeneratedCodeAttribute("svcutil", "4.8.3928.0")]
+[System.SerializableAttribute()]
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.ComponentModel.DesignerCategoryAttribute("code")]
+[System.Xml.Serialization.XmlTypeAttribute(AnonymousType=true, Namespace="http://posta.hu/BRITEVIACikOnlineUpdater")]
+public class genericUpdaterFunction
+{
+
+    private UpdaterGenericRequest xoRequestField;
+
+    [System.Xml.Serialization.XmlElementAttribute(IsNullable=true, Order=0)]
+    public UpdaterGenericRequest xoRequest
+    {
+        get
+        {
+            return this.xoRequestField;
+        }
+        set
+        {
+            this.xoRequestField = value;
+        }
+    }
+}
+
+[System.CodeDom.Compiler.GeneratedCodeAttribute("svcutil", "4.8.3928.0")]
+[System.SerializableAttribute()]
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.ComponentModel.DesignerCategoryAttribute("code")]
+[System.Xml.Serialization.XmlTypeAttribute(AnonymousType=true, Namespace="http://posta.hu/BRITEVIACikOnlineUpdater")]
+public class genericUpdaterFunctionResponse
+{
+
+    private UpdaterGenericResponse genericUpdaterFunctionResultField;
+
+    [System.Xml.Serialization.XmlElementAttribute(IsNullable=true, Order=0)]
+    public UpdaterGenericResponse genericUpdaterFunctionResult
+    {
+        get
+        {
+            return this.genericUpdaterFunctionResultField;
+        }
+        set
+        {
+            this.genericUpdaterFunctionResultField = value;
+        }
+    }
+}
+
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")]
+[System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
+[System.ServiceModel.MessageContractAttribute(IsWrapped=false)]
+public partial class getTeljesTorzsRequest
+{
+
+    [System.ServiceModel.MessageHeaderAttribute(Namespace="http://xmlns.posta.hu/Common")]
+    public RequestHeaderType RequestHeader;
+
+    [System.ServiceModel.MessageBodyMemberAttribute(Namespace="http://posta.hu/BRITEVIACikOnlineUpdater", Order=0)]
+    public getTeljesTorzs getTeljesTorzs;
+
+    public getTeljesTorzsRequest()
+    {
+    }
+
+    public getTeljesTorzsRequest(RequestHeaderType RequestHeader, getTeljesTorzs getTeljesTorzs)
+    {
+        this.RequestHeader = RequestHeader;
+        this.getTeljesTorzs = getTeljesTorzs;
+    }
+}
+
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")]
+[System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
+[System.ServiceModel.MessageContractAttribute(IsWrapped=false)]
+public partial class getTeljesTorzsResponse1
+{
+
+    [System.ServiceModel.MessageHeaderAttribute(Namespace="http://xmlns.posta.hu/Common")]
+    public ResponseHeaderType ResponseHeader;
+
+    [System.ServiceModel.MessageBodyMemberAttribute(Namespace="http://posta.hu/BRITEVIACikOnlineUpdater", Order=0)]
+    public getTeljesTorzsResponse getTeljesTorzsResponse;
+
+    public getTeljesTorzsResponse1()
+    {
+    }
+
+    public getTeljesTorzsResponse1(ResponseHeaderType ResponseHeader, getTeljesTorzsResponse getTeljesTorzsResponse)
+    {
+        this.ResponseHeader = ResponseHeader;
+        this.getTeljesTorzsResponse = getTeljesTorzsResponse;
+    }
+}
+
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")]
+[System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
+[System.ServiceModel.MessageContractAttribute(IsWrapped=false)]
+public partial class shallUpdateGlobalRequest
+{
+
+    [System.ServiceModel.MessageHeaderAttribute(Namespace="http://xmlns.posta.hu/Common")]
+    public RequestHeaderType RequestHeader;
+
+    [System.ServiceModel.MessageBodyMemberAttribute(Namespace="http://posta.hu/BRITEVIACikOnlineUpdater", Order=0)]
+    public shallUpdateGlobal shallUpdateGlobal;
+
+    public shallUpdateGlobalRequest()
+    {
+    }
+
+    public shallUpdateGlobalRequest(RequestHeaderType RequestHeader, shallUpdateGlobal shallUpdateGlobal)
+    {
+        this.RequestHeader = RequestHeader;
+        this.shallUpdateGlobal = shallUpdateGlobal;
+    }
+}
+
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")]
+[System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
+[System.ServiceModel.MessageContractAttribute(IsWrapped=false)]
+public partial class shallUpdateGlobalResponse1
+{
+
+    [System.ServiceModel.MessageHeaderAttribute(Namespace="http://xmlns.posta.hu/Common")]
+    public ResponseHeaderType ResponseHeader;
+
+    [System.ServiceModel.MessageBodyMemberAttribute(Namespace="http://posta.hu/BRITEVIACikOnlineUpdater", Order=0)]
+    public shallUpdateGlobalResponse shallUpdateGlobalResponse;
+
+    public shallUpdateGlobalResponse1()
+    {
+    }
+
+    public shallUpdateGlobalResponse1(ResponseHeaderType ResponseHeader, shallUpdateGlobalResponse shallUpdateGlobalResponse)
+    {
+        this.ResponseHeader = ResponseHeader;
+        this.shallUpdateGlobalResponse = shallUpdateGlobalResponse;
+    }
+}
+
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")]
+[System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
+[System.ServiceModel.MessageContractAttribute(IsWrapped=false)]
+public partial class UpdateGlobalRequest
+{
+
+    [System.ServiceModel.MessageHeaderAttribute(Namespace="http://xmlns.posta.hu/Common")]
+    public RequestHeaderType RequestHeader;
+
+    [System.ServiceModel.MessageBodyMemberAttribute(Namespace="http://posta.hu/BRITEVIACikOnlineUpdater", Order=0)]
+    public UpdateGlobal UpdateGlobal;
+
+    public UpdateGlobalRequest()
+    {
+    }
+
+    public UpdateGlobalRequest(RequestHeaderType RequestHeader, UpdateGlobal UpdateGlobal)
+    {
+        this.RequestHeader = RequestHeader;
+        this.UpdateGlobal = UpdateGlobal;
+    }
+}
+
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")]
+[System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
+[System.ServiceModel.MessageContractAttribute(IsWrapped=false)]
+public partial class UpdateGlobalResponse1
+{
+
+    [System.ServiceModel.MessageHeaderAttribute(Namespace="http://xmlns.posta.hu/Common")]
+    public ResponseHeaderType ResponseHeader;
+
+    [System.ServiceModel.MessageBodyMemberAttribute(Namespace="http://posta.hu/BRITEVIACikOnlineUpdater", Order=0)]
+    public UpdateGlobalResponse UpdateGlobalResponse;
+
+    public UpdateGlobalResponse1()
+    {
+    }
+
+    public UpdateGlobalResponse1(ResponseHeaderType ResponseHeader, UpdateGlobalResponse UpdateGlobalResponse)
+    {
+        this.ResponseHeader = ResponseHeader;
+        this.UpdateGlobalResponse = UpdateGlobalResponse;
+    }
+}
+
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")]
+[System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
+[System.ServiceModel.MessageContractAttribute(IsWrapped=false)]
+public partial class shallUpdateTorzsRequest
+{
+
+    [System.ServiceModel.MessageHeaderAttribute(Namespace="http://xmlns.posta.hu/Common")]
+    public RequestHeaderType RequestHeader;
+
+    [System.ServiceModel.MessageBodyMemberAttribute(Namespace="http://posta.hu/BRITEVIACikOnlineUpdater", Order=0)]
+    public shallUpdateTorzs shallUpdateTorzs;
+
+    public shallUpdateTorzsRequest()
+    {
+    }
+
+    public shallUpdateTorzsRequest(RequestHeaderType RequestHeader, shallUpdateTorzs shallUpdateTorzs)
+    {
+        this.RequestHeader = RequestHeader;
+        this.shallUpdateTorzs = shallUpdateTorzs;
+    }
+}
+
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")]
+[System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
+[System.ServiceModel.MessageContractAttribute(IsWrapped=false)]
+public partial class shallUpdateTorzsResponse1
+{
+
+    [System.ServiceModel.MessageHeaderAttribute(Namespace="http://xmlns.posta.hu/Common")]
+    public ResponseHeaderType ResponseHeader;
+
+    [System.ServiceModel.MessageBodyMemberAttribute(Namespace="http://posta.hu/BRITEVIACikOnlineUpdater", Order=0)]
+    public shallUpdateTorzsResponse shallUpdateTorzsResponse;
+
+    public shallUpdateTorzsResponse1()
+    {
+    }
+
+    public shallUpdateTorzsResponse1(ResponseHeaderType ResponseHeader, shallUpdateTorzsResponse shallUpdateTorzsResponse)
+    {
+        this.ResponseHeader = ResponseHeader;
+        this.shallUpdateTorzsResponse = shallUpdateTorzsResponse;
+    }
+}
+
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")]
+[System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
+[System.ServiceModel.MessageContractAttribute(IsWrapped=false)]
+public partial class UpdateTorzsRequest
+{
+
+    [System.ServiceModel.MessageHeaderAttribute(Namespace="http://xmlns.posta.hu/Common")]
+    public RequestHeaderType RequestHeader;
+
+    [System.ServiceModel.MessageBodyMemberAttribute(Namespace="http://posta.hu/BRITEVIACikOnlineUpdater", Order=0)]
+    public UpdateTorzs UpdateTorzs;
+
+    public UpdateTorzsRequest()
+    {
+    }
+
+    public UpdateTorzsRequest(RequestHeaderType RequestHeader, UpdateTorzs UpdateTorzs)
+    {
+        this.RequestHeader = RequestHeader;
+        this.UpdateTorzs = UpdateTorzs;
+    }
+}
+
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")]
+[System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
+[System.ServiceModel.MessageContractAttribute(IsWrapped=false)]
+public partial class UpdateTorzsResponse1
+{
+
+    [System.ServiceModel.MessageHeaderAttribute(Namespace="http://xmlns.posta.hu/Common")]
+    public ResponseHeaderType ResponseHeader;
+
+    [System.ServiceModel.MessageBodyMemberAttribute(Namespace="http://posta.hu/BRITEVIACikOnlineUpdater", Order=0)]
+    public UpdateTorzsResponse UpdateTorzsResponse;
+
+    public UpdateTorzsResponse1()
+    {
+    }
+
+    public UpdateTorzsResponse1(ResponseHeaderType ResponseHeader, UpdateTorzsResponse UpdateTorzsResponse)
+    {
+        this.ResponseHeader = ResponseHeader;
+        this.UpdateTorzsResponse = UpdateTorzsResponse;
+    }
+}
+
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")]
+[System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
+[System.ServiceModel.MessageContractAttribute(IsWrapped=false)]
+public partial class shallUpdateSoftwareRequest
+{
+
+    [System.ServiceModel.MessageHeaderAttribute(Namespace="http://xmlns.posta.hu/Common")]
+    public RequestHeaderType RequestHeader;
+
+    [System.ServiceModel.MessageBodyMemberAttribute(Namespace="http://posta.hu/BRITEVIACikOnlineUpdater", Order=0)]
+    public shallUpdateSoftware shallUpdateSoftware;
+
+    public shallUpdateSoftwareRequest()
+    {
+    }
+
+    public shallUpdateSoftwareRequest(RequestHeaderType RequestHeader, shallUpdateSoftware shallUpdateSoftware)
+    {
+        this.RequestHeader = RequestHeader;
+        this.shallUpdateSoftware = shallUpdateSoftware;
+    }
+}
+
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")]
+[System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
+[System.ServiceModel.MessageContractAttribute(IsWrapped=false)]
+public partial class shallUpdateSoftwareResponse1
+{
+
+    [System.ServiceModel.MessageHeaderAttribute(Namespace="http://xmlns.posta.hu/Common")]
+    public ResponseHeaderType ResponseHeader;
+
+    [System.ServiceModel.MessageBodyMemberAttribute(Namespace="http://posta.hu/BRITEVIACikOnlineUpdater", Order=0)]
+    public shallUpdateSoftwareResponse shallUpdateSoftwareResponse;
+
+    public shallUpdateSoftwareResponse1()
+    {
+    }
+
+    public shallUpdateSoftwareResponse1(ResponseHeaderType ResponseHeader, shallUpdateSoftwareResponse shallUpdateSoftwareResponse)
+    {
+        this.ResponseHeader = ResponseHeader;
+        this.shallUpdateSoftwareResponse = shallUpdateSoftwareResponse;
+    }
+}
+
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")]
+[System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
+[System.ServiceModel.MessageContractAttribute(IsWrapped=false)]
+public partial class UpdateSoftwareRequest
+{
+
+    [System.ServiceModel.MessageHeaderAttribute(Namespace="http://xmlns.posta.hu/Common")]
+    public RequestHeaderType RequestHeader;
+
+    [System.ServiceModel.MessageBodyMemberAttribute(Namespace="http://posta.hu/BRITEVIACikOnlineUpdater", Order=0)]
+    public UpdateSoftware UpdateSoftware;
+
+    public UpdateSoftwareRequest()
+    {
+    }
+
+    public UpdateSoftwareRequest(RequestHeaderType RequestHeader, UpdateSoftware UpdateSoftware)
+    {
+        this.RequestHeader = RequestHeader;
+        this.UpdateSoftware = UpdateSoftware;
+    }
+}
+
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")]
+[System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
+[System.ServiceModel.MessageContractAttribute(IsWrapped=false)]
+public partial class UpdateSoftwareResponse1
+{
+
+    [System.ServiceModel.MessageHeaderAttribute(Namespace="http://xmlns.posta.hu/Common")]
+    public ResponseHeaderType ResponseHeader;
+
+    [System.ServiceModel.MessageBodyMemberAttribute(Namespace="http://posta.hu/BRITEVIACikOnlineUpdater", Order=0)]
+    public UpdateSoftwareResponse UpdateSoftwareResponse;
+
+    public UpdateSoftwareResponse1()
+    {
+    }
+
+    public UpdateSoftwareResponse1(ResponseHeaderType ResponseHeader, UpdateSoftwareResponse UpdateSoftwareResponse)
+    {
+        this.ResponseHeader = ResponseHeader;
+        this.UpdateSoftwareResponse = UpdateSoftwareResponse;
+    }
+}
+
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")]
+[System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
+[System.ServiceModel.MessageContractAttribute(IsWrapped=false)]
+public partial class shallUpdateTorzsNoWaitRequest
+{
+
+    [System.ServiceModel.MessageHeaderAttribute(Namespace="http://xmlns.posta.hu/Common")]
+    public RequestHeaderType RequestHeader;
+
+    [System.ServiceModel.MessageBodyMemberAttribute(Namespace="http://posta.hu/BRITEVIACikOnlineUpdater", Order=0)]
+    public shallUpdateTorzsNoWait shallUpdateTorzsNoWait;
+
+    public shallUpdateTorzsNoWaitRequest()
+    {
+    }
+
+    public shallUpdateTorzsNoWaitRequest(RequestHeaderType RequestHeader, shallUpdateTorzsNoWait shallUpdateTorzsNoWait)
+    {
+        this.RequestHeader = RequestHeader;
+        this.shallUpdateTorzsNoWait = shallUpdateTorzsNoWait;
+    }
+}
+
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")]
+[System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
+[System.ServiceModel.MessageContractAttribute(IsWrapped=false)]
+public partial class shallUpdateTorzsNoWaitResponse1
+{
+
+    [System.ServiceModel.MessageHeaderAttribute(Namespace="http://xmlns.posta.hu/Common")]
+    public ResponseHeaderType ResponseHeader;
+
+    [System.ServiceModel.MessageBodyMemberAttribute(Namespace="http://posta.hu/BRITEVIACikOnlineUpdater", Order=0)]
+    public shallUpdateTorzsNoWaitResponse shallUpdateTorzsNoWaitResponse;
+
+    public shallUpdateTorzsNoWaitResponse1()
+    {
+    }
+
+    public shallUpdateTorzsNoWaitResponse1(ResponseHeaderType ResponseHeader, shallUpdateTorzsNoWaitResponse shallUpdateTorzsNoWaitResponse)
+    {
+        this.ResponseHeader = ResponseHeader;
+        this.shallUpdateTorzsNoWaitResponse = shallUpdateTorzsNoWaitResponse;
+    }
+}
+
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")]
+[System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
+[System.ServiceModel.MessageContractAttribute(IsWrapped=false)]
+public partial class getTaskStateRequest
+{
+
+    [System.ServiceModel.MessageHeaderAttribute(Namespace="http://xmlns.posta.hu/Common")]
+    public RequestHeaderType RequestHeader;
+
+    [System.ServiceModel.MessageBodyMemberAttribute(Namespace="http://posta.hu/BRITEVIACikOnlineUpdater", Order=0)]
+    public getTaskState getTaskState;
+
+    public getTaskStateRequest()
+    {
+    }
+
+    public getTaskStateRequest(RequestHeaderType RequestHeader, getTaskState getTaskState)
+    {
+        this.RequestHeader = RequestHeader;
+        this.getTaskState = getTaskState;
+    }
+}
+
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")]
+[System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
+[System.ServiceModel.MessageContractAttribute(IsWrapped=false)]
+public partial class getTaskStateResponse1
+{
+
+    [System.ServiceModel.MessageHeaderAttribute(Namespace="http://xmlns.posta.hu/Common")]
+    public ResponseHeaderType ResponseHeader;
+
+    [System.ServiceModel.MessageBodyMemberAttribute(Namespace="http://posta.hu/BRITEVIACikOnlineUpdater", Order=0)]
+    public getTaskStateResponse getTaskStateResponse;
+
+    public getTaskStateResponse1()
+    {
+    }
+
+    public getTaskStateResponse1(ResponseHeaderType ResponseHeader, getTaskStateResponse getTaskStateResponse)
+    {
+        this.ResponseHeader = ResponseHeader;
+        this.getTaskStateResponse = getTaskStateResponse;
+    }
+}
+
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")]
+[System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
+[System.ServiceModel.MessageContractAttribute(IsWrapped=false)]
+public partial class genericUpdaterFunctionRequest
+{
+
+    [System.ServiceModel.MessageHeaderAttribute(Namespace="http://xmlns.posta.hu/Common")]
+    public RequestHeaderType RequestHeader;
+
+    [System.ServiceModel.MessageBodyMemberAttribute(Namespace="http://posta.hu/BRITEVIACikOnlineUpdater", Order=0)]
+    public genericUpdaterFunction genericUpdaterFunction;
+
+    public genericUpdaterFunctionRequest()
+    {
+    }
+
+    public genericUpdaterFunctionRequest(RequestHeaderType RequestHeader, genericUpdaterFunction genericUpdaterFunction)
+    {
+        this.RequestHeader = RequestHeader;
+        this.genericUpdaterFunction = genericUpdaterFunction;
+    }
+}
+
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")]
+[System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
+[System.ServiceModel.MessageContractAttribute(IsWrapped=false)]
+public partial class genericUpdaterFunctionResponse1
+{
+
+    [System.ServiceModel.MessageHeaderAttribute(Namespace="http://xmlns.posta.hu/Common")]
+    public ResponseHeaderType ResponseHeader;
+
+    [System.ServiceModel.MessageBodyMemberAttribute(Namespace="http://posta.hu/BRITEVIACikOnlineUpdater", Order=0)]
+    public genericUpdaterFunctionResponse genericUpdaterFunctionResponse;
+
+    public genericUpdaterFunctionResponse1()
+    {
+    }
+
+    public genericUpdaterFunctionResponse1(ResponseHeaderType ResponseHeader, genericUpdaterFunctionResponse genericUpdaterFunctionResponse)
+    {
+        this.ResponseHeader = ResponseHeader;
+        this.genericUpdaterFunctionResponse = genericUpdaterFunctionResponse;
+    }
+}

@@ -479,7 +479,7 @@ namespace Cimiratkitolto.Logic
 
                         var ufm = new UgyfelFajlManager();
                         var res = ufm.UgyfelFajlBetoltes(f.FullName, null, onLine, elteresNapokonBelul, offlinejat);
-                        if (res == BetoltesEredmeny.Sikeres)
+                        if (res == UgyfelFajlManager.Teendo.TOROLHETO)
                         {
                             this.VoltAdatBetoltes = true;
                             f.Delete();
@@ -571,7 +571,7 @@ namespace Cimiratkitolto.Logic
                             int offlinejat = Convert.ToInt32(ConfigurationManager.AppSettings["RagszamBetoltOfflineMaxElteresNap"]);
 
                             var eredm = ufm.UgyfelFajlBetoltes(f.FullName, kulcstartalom, onLine, elteresNapokonBelul, offlinejat);
-                            if (BetoltesEredmeny.Sikeres == eredm)
+                            if (UgyfelFajlManager.Teendo.TOROLHETO == eredm)
                             {
                                 this.VoltAdatBetoltes = true;
 
@@ -1362,7 +1362,7 @@ namespace Cimiratkitolto.Logic
                 if (task.State == DownloadState.Completed)
                 {
                     LekerdezesIdopontRogzites(task.Type);
-                    if (task.Type != DownloadType.Local)
+                    if (task.Type != DownloadType.LocalTorzs)
                     {
                         OnNeedTorzsUpdate();
                     }

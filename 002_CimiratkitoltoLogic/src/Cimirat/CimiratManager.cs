@@ -486,7 +486,7 @@ namespace Cimiratkitolto.Logic.Cimirat
                             // Only the stored row is committed.
                             item.CimiratEmailStatusz = bSikeres
                                 ? (int)Kuldemeny.CimiratEmailStatus.Elkuldve
-                                : (int)Kuldemeny.CimiratEmailStatus.HibasanKikuldve;
+                                : (int)Kuldemeny.CimiratEmailStatus.Sikertelen;
                             var k = ctx.KuldemenyRepo.GetKuldemenyById(item.Id);
                             k.CimiratEmailStatusz = item.CimiratEmailStatusz;
                             return current;

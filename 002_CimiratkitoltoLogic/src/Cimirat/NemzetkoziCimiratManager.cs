@@ -7,7 +7,6 @@ using ceTe.BelleTor;
 using ClsStr1;
 using Cimiratkitolto.DataRepository;
 using Cimiratkitolto.Logic.Cimirat.Nemzetkozi;
-using Cimiratkitolto.Logic.Helpers;
 using Cimiratkitolto.Logic.PdfTools;
 using Cimiratkitolto.Model;
 using PageElements = ceTe.BelleTor.PageElements;
@@ -290,7 +289,7 @@ namespace Cimiratkitolto.Logic.Cimirat
 
             /// <summary>
             /// Completion callback for an international label e-mail. Once the send finishes, it
-            /// writes Elkuldve or HibasanKikuldve to every collected shipment's stored row.
+            /// writes Elkuldve or Sikertelen to every collected shipment's stored row.
             /// </summary>
             private class NemzetkoziCimiratKuldes : IKuldesBefejezve
             {
@@ -312,7 +311,7 @@ namespace Cimiratkitolto.Logic.Cimirat
                             {
                                 item.CimiratEmailStatusz = bSikeres
                                     ? (int)NemzetkoziKuldemeny.CimiratEmailStatus.Elkuldve
-                                    : (int)NemzetkoziKuldemeny.CimiratEmailStatus.HibasanKikuldve;
+                                    : (int)NemzetkoziKuldemeny.CimiratEmailStatus.Sikertelen;
                                 var k = ctx.NemzetkoziKuldemenyRepo.GetKuldemenyById(item.Id);
                                 k.CimiratEmailStatusz = item.CimiratEmailStatusz;
                                 return current;

@@ -8,7 +8,6 @@ using System;
 using System.Collections.Generic;
 using System.Globalization;
 using System.Linq;
-using Cimiratkitolto.Logic.Messages;
 
 
 namespace Cimiratkitolto.Logic.Cimirat

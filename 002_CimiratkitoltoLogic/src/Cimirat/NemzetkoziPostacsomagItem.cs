@@ -1,5 +1,4 @@
 using Cimiratkitolto.Logic.PdfTools;
-using Cimiratkitolto.Logic.SAP.BusinessPartners;
 using Cimiratkitolto.Model;
 
 namespace Cimiratkitolto.Logic.Cimirat

@@ -2,7 +2,6 @@ using ceTe.BelleTor;
 using Cimiratkitolto.DataRepository;
 using Cimiratkitolto.Logic.Common;
 using Cimiratkitolto.Logic.PdfTools;
-using Cimiratkitolto.Logic.SAP.BusinessPartners;
 using Cimiratkitolto.Model;
 using System;
 

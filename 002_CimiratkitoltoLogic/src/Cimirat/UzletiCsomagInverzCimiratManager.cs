@@ -1,4 +1,3 @@
-using Cimiratkitolto.Logic.Extensions;
 using Cimiratkitolto.Logic.PdfTools;
 using Cimiratkitolto.Model;
 using ceTe.BelleTor;

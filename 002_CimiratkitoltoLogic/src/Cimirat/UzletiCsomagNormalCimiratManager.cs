@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.Drawing.Printing;
 using System.Linq;
 using Cimiratkitolto.Logic.PdfTools;
-using Cimiratkitolto.Logic.PdfTools.XmlTemplates;
+using static Cimiratkitolto.Logic.PdfTools.XmlTemplates;
 using Cimiratkitolto.Model;
 using ceTe.BelleTor;
 using Cimiratkitolto.Logic;

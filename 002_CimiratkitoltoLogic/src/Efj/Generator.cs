@@ -14,7 +14,7 @@ namespace Cimiratkitolto.Logic.Efj
   /// Builds e-FJ dispatch list XML files for one Feladojegyzek, saves them, then sends them by
   /// e-mail or web service depending on the configured channel, and reports back through events.
   /// </summary>
-  public class Generator : ISorszamProvider, IGenerator
+  public class Generator : ISorszamProvider, EfjGenerator
   {
     public event EventHandler<WizardRequestedEventArgs> WizardRequested;
     public event EventHandler Completed;

@@ -1,15 +1,7 @@
-using Cimiratkitolto.CimiratKitoltoDataset2;
-using Cimiratkitolto.CimiratKitoltoDataset2TableAdapters;
-using Cimiratkitolto.CommonDesktop.Exceptions;
-using Cimiratkitolto.DataRepository.Settings;
-using Cimiratkitolto.Logic.Services.PrintManager;
 using Cimiratkitolto.Model;
-using Cimiratkitolto.Resources.Languages;
-using Dap = Cimiratkitolto.DataRepository.PartnerDataAdapter;
 using log4net;
 using System;
 using System.Windows;
-using DownloaderService = Cimiratkitolto.Logic.Services.Downloader;
 
 
 namespace Cimiratkitolto.Logic.Efj

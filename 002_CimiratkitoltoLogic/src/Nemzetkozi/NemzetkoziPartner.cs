@@ -1,5 +1,4 @@
 using Cimiratkitolto.Model.Nemzetkozi;
-using MvvmValidation;
 using System.Collections.Generic;
 
 namespace Cimiratkitolto.Logic.Nemzetkozi

@@ -249,7 +249,7 @@ namespace Cimiratkitolto.Logic.Nemzetkozi
                 {
                     var nemzetkoziPartnerEntity = _importalandoPartnerek[i];
                     var atvezetesEredmenye = atvezeto.ValtozasokAtvezetese(nemzetkoziPartnerEntity);
-                    if (atvezetesEredmenye == ImportalandoTetelModositas.AtvezetesEredmenye.TetelEltavolitando)
+                    if (atvezetesEredmenye == ImportalandoTetelModositasValtozas.TOROLVE)
                     {
                         _importalandoPartnerek.RemoveAt(i);
                     }

@@ -1,10 +1,8 @@
 namespace Cimiratkitolto.Logic.Nyomtatvanyok
 {
     using ceTe.BelleTor;
-    using Cimiratkitolto.Logic.InfoModel;
     using Cimiratkitolto.Logic.PdfTools;
     using Cimiratkitolto.Model;
-    using renvetix.common.utility;
     using System.Collections.Generic;
     using System.Data;
     using System.Linq;

@@ -3,7 +3,6 @@ namespace Cimiratkitolto.Logic.Nyomtatvanyok
     using ceTe.BelleTor;
     using Cimiratkitolto.Logic.PdfTools;
     using Cimiratkitolto.Model;
-    using renvetix.common.utility;
     using System.Collections.Generic;
     using System.Linq;
 

@@ -2,7 +2,6 @@ namespace Cimiratkitolto.Logic.PdfTools
 {
     using ceTe.BelleTor.Printing;
     using Cimiratkitolto.Logic.Common;
-    using renvetix.common.utility;
     using System;
     using System.IO;
     using System.Threading.Tasks;

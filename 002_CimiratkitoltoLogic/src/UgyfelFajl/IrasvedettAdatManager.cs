@@ -7,7 +7,6 @@ using Cimiratkitolto.DataRepository;
 using Cimiratkitolto.Model;
 using Cimiratkitolto.Logic.Download;
 using Cimiratkitolto.Logic.Common;
-using Cimiratkitolto.Logic.Helpers;
 using ClsStr1;
 
 using System.Globalization;

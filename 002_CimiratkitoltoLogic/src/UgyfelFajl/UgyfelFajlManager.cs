@@ -132,7 +132,7 @@ namespace Cimiratkitolto.Logic.UgyfelFajl
                     {
                         _adatbazisAllomanyEleresiUtvonala = string.Format("{0}\\{1}", AdatbazisManager.AdatbazisKonyvtarPath, felhasznalo.AdatFajl);
                         // The local database must exist before the unit of work below opens it.
-                        _adatbazisManager.CreateNewLocalDatabse(_adatbazisAllomanyEleresiUtvonala, saveDefaultsToGolbalDb: true);
+                        _adatbazisManager.CreateNewLocalDatabse(_adatbazisAllomanyEleresiUtvonala, true);
 
                         using (UnitOfWorkLocalDb unitLocal = new UnitOfWorkLocalDb(_adatbazisAllomanyEleresiUtvonala))
                         {

@@ -35,7 +35,7 @@ namespace Cimiratkitolto.Logic.Utils
             }
         }
 
-        public static string XmlSerializeToString(object source, Encoding encoding = null)
+        public static string XmlSerializeToString(this object source, Encoding encoding = null)
         {
             if (encoding == null)
             {

@@ -1,4 +1,5 @@
 using System.ComponentModel;
+using Cimiratkitolto.Logic;
 
 namespace Cimiratkitolto.Model
 {

@@ -1,4 +1,5 @@
 using System;
+using Cimiratkitolto.Logic;
 
 namespace Cimiratkitolto.Model
 {

@@ -1,4 +1,3 @@
-using ActiveUp.Net.Common.Extensions.Parameters;
 using ActiveUp.Net.Mail;
 using ActiveUp.Net.Security;
 using Cimiratkitolto.Logic.Services.EmailSenderService.Definition;
