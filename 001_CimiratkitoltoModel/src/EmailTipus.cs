@@ -7,6 +7,7 @@ namespace Cimiratkitolto.Model {
         Szallitas_megrendeles = 1,
         Cimirat = 2,
         EFJ = 3,
-        Tajekoztato = 4
+        Tajekoztato = 4,
+        HibajelzesAFeladonak = 5
     }
 }

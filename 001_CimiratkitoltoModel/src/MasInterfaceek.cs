@@ -1,6 +1,5 @@
 using System;
 using System.Net.Mail;
-using Cimiratkitolto.Model.MarsService.RequestStructures;
 using System.IO;
 using System.Security.Cryptography;
 
