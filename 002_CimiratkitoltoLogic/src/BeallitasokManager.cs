@@ -1612,7 +1612,7 @@ namespace Cimiratkitolto.Logic
                 var repo = ctx.Beallitasok;
                 var efjKuldesBeallitas = new EfjKuldesBeallitas()
                 {
-                    Csatorna = (EfjCsatorna)repo.GetErtek("EFJKULD_TIPUS", (int)EfjCsatorna.SMTP),
+                    Csatorna = (EfjCsatorna)repo.GetErtek("EFJKULD_TIPUS", (int)EfjCsatorna.Email),
                     CelMappa = repo.GetErtek("EFJKULD_CELMAPPA", $@"{Model.Infrastructure.ApplicationInstallPath}\USER\EFJ"),
                     BizonylatNyomtatas = repo.GetErtek("EFJKULD_BIZONYLATNYOMTATAS", false),
                     EFJAutoKuldes = repo.GetErtek("EFJKULD_EFJAUTOKULDES", true)

@@ -285,7 +285,7 @@ namespace Cimiratkitolto.Logic
 
                 // Dispatch-list e-mails go to the front of the queue so they are sent before any
                 // other type.
-                if (level.Tipus == EmailTipus.efj)
+                if (level.Tipus == EmailTipus.EFJ)
                 {
                     // List changes are marshalled to the UI thread because WPF bindings observe
                     // these BindingLists.
@@ -483,16 +483,16 @@ namespace Cimiratkitolto.Logic
                     this.Dispatcher.Invoke(new Action<Email>(feldolgozottLista.Add), level);
                     this.Dispatcher.Invoke(new Func<Email, bool>(feldolgozandoLista.Remove), level);
 
-                    //Ha nincs több EFJ email ugyanehhez a feladó jegyzékhez, akkor a szerepük lesz a feltöltési folyamatban, ValamintEFJ allapota Uploaded
-                    if (level.Feladojegyzek != null && !feldolgozandoLista.Any<Email>(e => e.Tipus == EmailTipus.efj && e.Feladojegyzek != null && e.Feladojegyzek.Id == level.Feladojegyzek.Id)
-                        && !hibaLista.Any<Email>(e => e.Tipus == EmailTipus.efj && e.Feladojegyzek != null && e.Feladojegyzek.Id == level.Feladojegyzek.Id))
+                    //Ha nincs több EFJ email ugyanehhez a feladó jegyzékhez, akkor a szerepük lesz a feltöltési folyamatban, ValamintEFJ allapota EmailSikeres
+                    if (level.Feladojegyzek != null && !feldolgozandoLista.Any<Email>(e => e.Tipus == EmailTipus.EFJ && e.Feladojegyzek != null && e.Feladojegyzek.Id == level.Feladojegyzek.Id)
+                        && !hibaLista.Any<Email>(e => e.Tipus == EmailTipus.EFJ && e.Feladojegyzek != null && e.Feladojegyzek.Id == level.Feladojegyzek.Id))
                     {
-                        level.Feladojegyzek.EfjStatus = EfjAllapot.Uploaded;
+                        level.Feladojegyzek.EfjStatus = EfjAllapot.EmailSikeres;
                         level.Feladojegyzek.Save();
-                        // Entries still in the Uploading state are kept. ToList takes a copy
+                        // Entries still in the KozvetlenSikertelen state are kept. ToList takes a copy
                         // first, because removing items from efjUploadList while enumerating it
                         // would throw.
-                        foreach (IFeladojegyzek f in efjUploadList.Where(e => e.Id == level.Feladojegyzek.Id && e.EfjStatus != EfjAllapot.Uploading).ToList())
+                        foreach (IFeladojegyzek f in efjUploadList.Where(e => e.Id == level.Feladojegyzek.Id && e.EfjStatus != EfjAllapot.KozvetlenSikertelen).ToList())
                         {
                             this.Dispatcher.Invoke(new Func<IFeladojegyzek, bool>(efjUploadList.Remove), f);
                         }
@@ -538,7 +538,7 @@ namespace Cimiratkitolto.Logic
 
             szamlalo.Osszes = lista.Count;
             //UploadEFJ szamláló
-            szamlalo.UploadEFJ = efjUploadList.Count(e => e.EfjStatus == EfjAllapot.ActuallyUploaded);
+            szamlalo.UploadEFJ = efjUploadList.Count(e => e.EfjStatus == EfjAllapot.KozvetlenSikeres);
 
             foreach (Email e in lista)
             {
@@ -546,11 +546,11 @@ namespace Cimiratkitolto.Logic
                 {
                     // Types not listed here add to Osszes only, so Osszes can exceed the sum of
                     // the per-type counts.
-                    case EmailTipus.elorejelzes: szamlalo.Szallitas_elorejelzes++; break;
-                    case EmailTipus.megrendeles: szamlalo.Szallitas_megrendeles++; break;
-                    case EmailTipus.cimirat: szamlalo.Cimirat++; break;
-                    case EmailTipus.efj: szamlalo.EFJ++; break;
-                    case EmailTipus.tajekoztato: szamlalo.Tajekoztato++; break;
+                    case EmailTipus.Szallitas_elorejelzes: szamlalo.Szallitas_elorejelzes++; break;
+                    case EmailTipus.Szallitas_megrendeles: szamlalo.Szallitas_megrendeles++; break;
+                    case EmailTipus.Cimirat: szamlalo.Cimirat++; break;
+                    case EmailTipus.EFJ: szamlalo.EFJ++; break;
+                    case EmailTipus.Tajekoztato: szamlalo.Tajekoztato++; break;
                 }
             }
         }

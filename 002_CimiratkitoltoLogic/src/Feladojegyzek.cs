@@ -653,7 +653,7 @@ namespace Cimiratkitolto.Logic
         {
             get
             {
-                return this.Allapot == FeladojegyzekAllapot.Zart;
+                return this.Allapot == FeladojegyzekAllapot.Lezart;
             }
         }
 
@@ -663,7 +663,7 @@ namespace Cimiratkitolto.Logic
         {
             get
             {
-                if( this.Kuldemenyek.Count( k => k.Kulonszolgaltatasok.Contains( "K_FNK" ) ) > 0 || this.Allapot == FeladojegyzekAllapot.Zart )
+                if( this.Kuldemenyek.Count( k => k.Kulonszolgaltatasok.Contains( "K_FNK" ) ) > 0 || this.Allapot == FeladojegyzekAllapot.Lezart )
                 {
                     return true;
                 }
@@ -903,7 +903,7 @@ namespace Cimiratkitolto.Logic
         /// </summary>
         public void Lezar()
         {
-            this.Allapot = FeladojegyzekAllapot.Zart;
+            this.Allapot = FeladojegyzekAllapot.Lezart;
             this.Zaras   = System.DateTime.Now;
             _repo.DeleteSzallitmanyokFromJegyzek( _entity, _entity.Szallitmanyok );
             Save();

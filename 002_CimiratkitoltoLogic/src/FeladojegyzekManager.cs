@@ -56,7 +56,7 @@ namespace Cimiratkitolto.Logic
 
         public IList<Feladojegyzek> GetLezartJegyzekek()
         {
-            return _jegyzekRepo.GetJegyzekek(FeladojegyzekAllapot.Ki).Select(f => new Feladojegyzek(f, _uow)).ToList();
+            return _jegyzekRepo.GetJegyzekek(FeladojegyzekAllapot.Lezart).Select(f => new Feladojegyzek(f, _uow)).ToList();
         }
 
         public void Eldob(Feladojegyzek feladojegyzek)

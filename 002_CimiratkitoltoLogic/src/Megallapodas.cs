@@ -190,7 +190,7 @@ namespace Cimiratkitolto.Logic
                     using (var unitOfWork = new UnitOfWorkLocalDb())
                     {
                         IFeladojegyzekRepository repo = unitOfWork.JegyzekRepo;
-                        _sclsSzorzosDijs = repo.GetErvenyesDijTorzs<sclsSzorzosDij>(TorzsadatVerzioTipus.FuggoSzolgDij, VizsgaltDatum, Azonosito);
+                        _sclsSzorzosDijs = repo.GetErvenyesDijTorzs<sclsSzorzosDij>(TorzsadatVerzioTipus.SzorzosDij, VizsgaltDatum, Azonosito);
                     }
                 }
 
@@ -207,7 +207,7 @@ namespace Cimiratkitolto.Logic
                     using (var unitOfWork = new UnitOfWorkLocalDb())
                     {
                         IFeladojegyzekRepository repo = unitOfWork.JegyzekRepo;
-                        _sclsLepcsosDijs = repo.GetErvenyesDijTorzs<sclsLepcsosDij>(TorzsadatVerzioTipus.TajekoztatoLepcsosDij, VizsgaltDatum, Azonosito);
+                        _sclsLepcsosDijs = repo.GetErvenyesDijTorzs<sclsLepcsosDij>(TorzsadatVerzioTipus.LepcsosDij, VizsgaltDatum, Azonosito);
                     }
                 }
 
@@ -224,7 +224,7 @@ namespace Cimiratkitolto.Logic
                     using (var unitOfWork = new UnitOfWorkLocalDb())
                     {
                         IFeladojegyzekRepository repo = unitOfWork.JegyzekRepo;
-                        _sclsSzolgFelts = repo.GetErvenyesDijTorzs<sclsSzolgFelt>(TorzsadatVerzioTipus.SzolgFeltetel, VizsgaltDatum);
+                        _sclsSzolgFelts = repo.GetErvenyesDijTorzs<sclsSzolgFelt>(TorzsadatVerzioTipus.SzolgFelt, VizsgaltDatum);
                     }
                 }
 
@@ -241,7 +241,7 @@ namespace Cimiratkitolto.Logic
                     using (UnitOfWorkLocalDb unitOfWork = new UnitOfWorkLocalDb())
                     {
                         IFeladojegyzekRepository repo = unitOfWork.JegyzekRepo;
-                        _sclsSzolgParams = repo.GetErvenyesDijTorzs<sclsSzolgParam>(TorzsadatVerzioTipus.SzolgParameter, VizsgaltDatum);
+                        _sclsSzolgParams = repo.GetErvenyesDijTorzs<sclsSzolgParam>(TorzsadatVerzioTipus.SzolgParam, VizsgaltDatum);
                     }
                 }
 
@@ -258,7 +258,7 @@ namespace Cimiratkitolto.Logic
                     using (UnitOfWorkLocalDb unitOfWork = new UnitOfWorkLocalDb())
                     {
                         IFeladojegyzekRepository repo = unitOfWork.JegyzekRepo;
-                        _sclsAfaKulcss = repo.GetErvenyesDijTorzs<sclsAFAKulcs>(TorzsadatVerzioTipus.AFAKulcs, VizsgaltDatum);
+                        _sclsAfaKulcss = repo.GetErvenyesDijTorzs<sclsAFAKulcs>(TorzsadatVerzioTipus.AfaKulcs, VizsgaltDatum);
                     }
                 }
 

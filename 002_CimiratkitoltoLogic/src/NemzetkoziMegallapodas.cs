@@ -164,7 +164,7 @@ namespace Cimiratkitolto.Logic
                     using (var uow = new UnitOfWorkLocalDb())
                     {
                         var repo = uow.NemzetkoziJegyzekRepo;
-                        _sclsKulonszolgDijs = repo.GetErvenyesDijTorzs<sclsKulonszolgDij>(TorzsadatVerzioTipus.KulszolgDij, VizsgaltDatum, this.Azonosito);
+                        _sclsKulonszolgDijs = repo.GetErvenyesDijTorzs<sclsKulonszolgDij>(TorzsadatVerzioTipus.KulonszolgDij, VizsgaltDatum, this.Azonosito);
                     }
                 }
                 return _sclsKulonszolgDijs;
@@ -214,7 +214,7 @@ namespace Cimiratkitolto.Logic
                     using (var uow = new UnitOfWorkLocalDb())
                     {
                         var repo = uow.NemzetkoziJegyzekRepo;
-                        _sclsLepcsosDijs = repo.GetErvenyesDijTorzs<sclsLepcsosDij>(TorzsadatVerzioTipus.LepcsOsDij, VizsgaltDatum, this.Azonosito);
+                        _sclsLepcsosDijs = repo.GetErvenyesDijTorzs<sclsLepcsosDij>(TorzsadatVerzioTipus.LepcsosDij, VizsgaltDatum, this.Azonosito);
                     }
                 }
                 return _sclsLepcsosDijs;
@@ -235,7 +235,7 @@ namespace Cimiratkitolto.Logic
                     using (var uow = new UnitOfWorkLocalDb())
                     {
                         var repo = uow.NemzetkoziJegyzekRepo;
-                        _sclsSzolgFelts = repo.GetErvenyesDijTorzs<sclsSzolgFelt>(TorzsadatVerzioTipus.SzFeltetel, VizsgaltDatum, null);
+                        _sclsSzolgFelts = repo.GetErvenyesDijTorzs<sclsSzolgFelt>(TorzsadatVerzioTipus.SzolgFelt, VizsgaltDatum, null);
                     }
                 }
                 return _sclsSzolgFelts;
@@ -252,7 +252,7 @@ namespace Cimiratkitolto.Logic
                     using (var uow = new UnitOfWorkLocalDb())
                     {
                         var repo = uow.NemzetkoziJegyzekRepo;
-                        _sclsSzolgParams = repo.GetErvenyesDijTorzs<sclsSzolgParam>(TorzsadatVerzioTipus.SzParam, VizsgaltDatum, null);
+                        _sclsSzolgParams = repo.GetErvenyesDijTorzs<sclsSzolgParam>(TorzsadatVerzioTipus.SzolgParam, VizsgaltDatum, null);
                     }
                 }
                 return _sclsSzolgParams;
@@ -269,7 +269,7 @@ namespace Cimiratkitolto.Logic
                     using (var uow = new UnitOfWorkLocalDb())
                     {
                         var repo = uow.NemzetkoziJegyzekRepo;
-                        _sclsAfaKulcss = repo.GetErvenyesDijTorzs<sclsAFAKulcs>(TorzsadatVerzioTipus.AFA, VizsgaltDatum, null);
+                        _sclsAfaKulcss = repo.GetErvenyesDijTorzs<sclsAFAKulcs>(TorzsadatVerzioTipus.AfaKulcs, VizsgaltDatum, null);
                     }
                 }
                 return _sclsAfaKulcss;

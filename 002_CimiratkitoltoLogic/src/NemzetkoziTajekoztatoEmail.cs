@@ -102,7 +102,7 @@ namespace Cimiratkitolto.Logic
                             message.Subject = _emailcimAdat.Targy;
                             message.Body = uzenet;
                             message.IsBodyHtml = true;
-                            emailMessage.Tipus = EmailTipus.NemzetkoziTajekoztato;
+                            emailMessage.Tipus = EmailTipus.Tajekoztato;
                             emailMessage.Message = message;
                             emailMessage.Uzenet = "";
                             // Only queues the message; it is sent by the EmailManager.

@@ -41,16 +41,16 @@ namespace Cimiratkitolto.Logic
                 {
                     switch (elem.Tipus)
                     {
-                        case QrKodTartalomTipus.Azonosito:
+                        case QrKodTartalomTipus.Csomagazonosito:
                             elem_tartalom = kuldemeny.Azonosito;
                             break;
-                        case QrKodTartalomTipus.UgyfAdat1:
+                        case QrKodTartalomTipus.Ugyfeladat1:
                             elem_tartalom = kuldemeny.UgyfelAdat1;
                             break;
-                        case QrKodTartalomTipus.UgyfAdat2:
+                        case QrKodTartalomTipus.Ugyfeladat2:
                             elem_tartalom = kuldemeny.UgyfelAdat2;
                             break;
-                        case QrKodTartalomTipus.Szoveg:
+                        case QrKodTartalomTipus.SzabadSzoveg:
                             elem_tartalom = _beallitasok.SzabadSzoveg;
                             break;
                     }

@@ -100,7 +100,7 @@ namespace Cimiratkitolto.Logic
                             emailmsg.Body = body;
                             emailmsg.IsBodyHtml = true;
 
-                            ujEmail.Tipus = EmailTipus.TajekoztatoEmail;
+                            ujEmail.Tipus = EmailTipus.Tajekoztato;
                             ujEmail.Message = emailmsg;
                             ujEmail.Uzenet = "";
 

@@ -54,8 +54,8 @@ namespace Cimiratkitolto.Logic.Cimirat
             var currentDoc = new PdfDocument { FileName = _fileName };
             PdfPage page;
 
-            if (_beallitasok.sEtikettElhelyezkedese == NyomtatvanyFormatuma.FekvoNegyzetes
-                || _beallitasok.sEtikettElhelyezkedese == NyomtatvanyFormatuma.AllonegyzetesArcimke)
+            if (_beallitasok.sEtikettElhelyezkedese == NyomtatvanyFormatuma.Normal
+                || _beallitasok.sEtikettElhelyezkedese == NyomtatvanyFormatuma.TekercsEgymasAlatt)
             {
                 page = new PdfPage(PageOrientation.Portrait);
             }
@@ -71,12 +71,12 @@ namespace Cimiratkitolto.Logic.Cimirat
             {
                 page.Elemek.Add(item);
                 ++i;
-                if (_beallitasok.sEtikettElhelyezkedese == NyomtatvanyFormatuma.FekvoNegyzetes)
+                if (_beallitasok.sEtikettElhelyezkedese == NyomtatvanyFormatuma.Normal)
                 {
                     item.X = _beallitasok.iNormalUzletiX;
                     item.Y = _beallitasok.iNormalUzletiY;
                 }
-                else if (_beallitasok.sEtikettElhelyezkedese == NyomtatvanyFormatuma.AllonegyzetesArcimke)
+                else if (_beallitasok.sEtikettElhelyezkedese == NyomtatvanyFormatuma.TekercsEgymasAlatt)
                 {
                     // Fixed offsets for the single-label layouts. Only FekvoNegyzetes takes its
                     // position from the user's settings.
@@ -92,7 +92,7 @@ namespace Cimiratkitolto.Logic.Cimirat
                 // Fekvo and AllonegyzetesArcimke put one label on each page, so the page is closed
                 // right after each item. FekvoNegyzetes is the only two-per-page layout, handled
                 // in the i == 2 branch.
-                if (_beallitasok.sEtikettElhelyezkedese == NyomtatvanyFormatuma.Fekvo)
+                if (_beallitasok.sEtikettElhelyezkedese == NyomtatvanyFormatuma.TekercsEgymasMellett)
                 {
                     item.Eltolas = 0;
                     currentDoc.Pages.Add(page);
@@ -100,7 +100,7 @@ namespace Cimiratkitolto.Logic.Cimirat
                     page = new PdfPage(PageOrientation.Landscape);
                     page.Dimensions = GetDefaultDimension();
                 }
-                else if (_beallitasok.sEtikettElhelyezkedese == NyomtatvanyFormatuma.AllonegyzetesArcimke)
+                else if (_beallitasok.sEtikettElhelyezkedese == NyomtatvanyFormatuma.TekercsEgymasAlatt)
                 {
                     item.Eltolas = 0;
                     currentDoc.Pages.Add(page);
@@ -128,7 +128,7 @@ namespace Cimiratkitolto.Logic.Cimirat
             // A half-filled FekvoNegyzetes page, holding one label, is kept here. The single-label
             // layouts never leave i above zero, so for them the trailing empty page is dropped.
             // With no items at all, the document gets no pages.
-            if ((i != 0) && (_beallitasok.sEtikettElhelyezkedese == NyomtatvanyFormatuma.FekvoNegyzetes))
+            if ((i != 0) && (_beallitasok.sEtikettElhelyezkedese == NyomtatvanyFormatuma.Normal))
             {
                 currentDoc.Pages.Add(page);
             }
@@ -154,7 +154,7 @@ namespace Cimiratkitolto.Logic.Cimirat
             UzletiCsomagNormalCimiratItem result;
             // Both branches fill the same fields and differ only in the template. Any change to
             // one field must be made in both initialisers.
-            if (_beallitasok.sEtikettElhelyezkedese == NyomtatvanyFormatuma.AllonegyzetesArcimke)
+            if (_beallitasok.sEtikettElhelyezkedese == NyomtatvanyFormatuma.TekercsEgymasAlatt)
             {
                 result = new UzletiCsomagNormalCimiratItem(CimiratUzletiCsomagEtikettEgymasAlatt)
                 {
@@ -353,7 +353,7 @@ namespace Cimiratkitolto.Logic.Cimirat
         protected override PageDimensions GetDefaultDimension()
         {
             PageDimensions result;
-            if (this._beallitasok.sEtikettElhelyezkedese == NyomtatvanyFormatuma.FekvoNegyzetes)
+            if (this._beallitasok.sEtikettElhelyezkedese == NyomtatvanyFormatuma.Normal)
             {
                 result = new PageDimensions(PageSize.ISO_A4, PageOrientation.Portrait)
                 {
@@ -363,7 +363,7 @@ namespace Cimiratkitolto.Logic.Cimirat
                     RightMargin = 0f
                 };
             }
-            else if (this._beallitasok.sEtikettElhelyezkedese == NyomtatvanyFormatuma.Fekvo)
+            else if (this._beallitasok.sEtikettElhelyezkedese == NyomtatvanyFormatuma.TekercsEgymasMellett)
             {
                 result = new PageDimensions(593.024f, 297.931f, 0f);
             }

@@ -75,11 +75,11 @@ namespace Cimiratkitolto.Logic.Efj
       {
         // The in-progress status is saved before any send, so the stored state shows that a send
         // has started.
-        _jegyzek.EfjStatus = EfjAllapot.EmailKuldesFolyamatban;
+        _jegyzek.EfjStatus = EfjAllapot.EmailSikertelen;
         _jegyzek.Save(); // csak mentünk, hogy futtatni lehessen...
 
         //EFJ-hez tartozó loggokat töröljük
-        foreach (var log in EmailManager.Instance.hibaLista.Where(e => e.Tipus == EmailTipus.Efj && e.Feladojegyzek != null && e.Feladojegyzek.Id == _jegyzek.Id).ToList())
+        foreach (var log in EmailManager.Instance.hibaLista.Where(e => e.Tipus == EmailTipus.EFJ && e.Feladojegyzek != null && e.Feladojegyzek.Id == _jegyzek.Id).ToList())
         {
           EmailManager.Instance.hibaLista.Remove(log);
         }
@@ -87,9 +87,9 @@ namespace Cimiratkitolto.Logic.Efj
         //4. Küldünk összesítő e-mailt
         SendEmail(efjk);
       }
-      else if (_beallitas.Csatorna == EfjCsatorna.WebService)
+      else if (_beallitas.Csatorna == EfjCsatorna.Kozvetlen)
       {
-        _jegyzek.EfjStatus = EfjAllapot.WebKuldesFolyamatban;
+        _jegyzek.EfjStatus = EfjAllapot.KozvetlenSikertelen;
         _jegyzek.Save(); // csak mentünk, hogy futtatni lehessen...
         // Removing and re-adding keeps the jegyzek in the upload list exactly once, whether or not
         // the upload succeeds.
@@ -100,11 +100,11 @@ namespace Cimiratkitolto.Logic.Efj
         if (string.IsNullOrWhiteSpace(SendWS(efjk)))
         {//sikeres
           // An empty or whitespace result from SendWS counts as success; any error text leaves the
-          // status at WebKuldesFolyamatban.
-          _jegyzek.EfjStatus = EfjAllapot.WebKuldesSikeres;
+          // status at KozvetlenSikertelen.
+          _jegyzek.EfjStatus = EfjAllapot.KozvetlenSikeres;
           _jegyzek.Save();
           //EFJ-hez tartozó loggokat töröljük
-          foreach (var log in EmailManager.Instance.hibaLista.Where(e => e.Tipus == EmailTipus.Efj && e.Feladojegyzek != null && e.Feladojegyzek.Id == _jegyzek.Id).ToList())
+          foreach (var log in EmailManager.Instance.hibaLista.Where(e => e.Tipus == EmailTipus.EFJ && e.Feladojegyzek != null && e.Feladojegyzek.Id == _jegyzek.Id).ToList())
           {
             EmailManager.Instance.hibaLista.Remove(log);
           }
@@ -116,7 +116,7 @@ namespace Cimiratkitolto.Logic.Efj
       {
         // With any channel other than e-mail or web service, the list is only closed and nothing
         // is sent.
-        _jegyzek.EfjStatus = EfjAllapot.Lezart;
+        _jegyzek.EfjStatus = EfjAllapot.Adathordozo;
         _jegyzek.Save();
       }
 
@@ -229,7 +229,7 @@ namespace Cimiratkitolto.Logic.Efj
             }
           }
 
-          log.Tipus = EmailTipus.Efj;
+          log.Tipus = EmailTipus.EFJ;
           email.Subject = _cimzesiAdatok.Targy;
           var attachement = Path.Combine(_jegyzek.GetEfjFolder(), efj.FajlNev);
           email.Attachments.Add(new EmailAttachment(attachement));

@@ -143,22 +143,22 @@ namespace Cimiratkitolto.Logic.Efj
             // output.
             switch ((Cimiratkitolto.Model.NemzetkoziKuldemenyEntity.KuldemenyKategoriak)kuld.KuldemenyKategoria)
             {
-                case Cimiratkitolto.Model.NemzetkoziKuldemenyEntity.KuldemenyKategoriak.Level:
+                case Cimiratkitolto.Model.NemzetkoziKuldemenyEntity.KuldemenyKategoriak.Ajandek:
                     Arutartalom = "31";
                     break;
-                case Cimiratkitolto.Model.NemzetkoziKuldemenyEntity.KuldemenyKategoriak.LevelVisszaru:
+                case Cimiratkitolto.Model.NemzetkoziKuldemenyEntity.KuldemenyKategoriak.Dokumentum:
                     Arutartalom = "91";
                     break;
-                case Cimiratkitolto.Model.NemzetkoziKuldemenyEntity.KuldemenyKategoriak.LevelTermekCsomag:
+                case Cimiratkitolto.Model.NemzetkoziKuldemenyEntity.KuldemenyKategoriak.KereskedelmiMinta:
                     Arutartalom = "32";
                     break;
-                case Cimiratkitolto.Model.NemzetkoziKuldemenyEntity.KuldemenyKategoriak.TermekMintaCsomag:
+                case Cimiratkitolto.Model.NemzetkoziKuldemenyEntity.KuldemenyKategoriak.Visszaru:
                     Arutartalom = "21";
                     break;
-                case Cimiratkitolto.Model.NemzetkoziKuldemenyEntity.KuldemenyKategoriak.Ajanlemeny:
+                case Cimiratkitolto.Model.NemzetkoziKuldemenyEntity.KuldemenyKategoriak.EladottAru:
                     Arutartalom = "11";
                     break;
-                case Cimiratkitolto.Model.NemzetkoziKuldemenyEntity.KuldemenyKategoriak.EgyebSzabalysertoGlobal:
+                case Cimiratkitolto.Model.NemzetkoziKuldemenyEntity.KuldemenyKategoriak.Egyeb:
                     // The free-text explanation follows the code after a single space.
                     Arutartalom = "999 " + kuld.KuldemenyKategoriaMagyarazat;
                     break;

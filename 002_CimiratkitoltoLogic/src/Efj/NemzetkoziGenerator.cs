@@ -66,21 +66,21 @@ namespace Cimiratkitolto.Logic.Efj
 
       if (_beallitas.Csatorna == EfjCsatorna.Email)
       {
-        _jegyzek.EfjStatus = EfjAllapot.EmailKuldesFolyamatban;
+        _jegyzek.EfjStatus = EfjAllapot.EmailSikertelen;
         _jegyzek.Save();
 
         RemoveEfjLogs();
         SendEmail(efjk);
       }
-      else if (_beallitas.Csatorna == EfjCsatorna.WebService)
+      else if (_beallitas.Csatorna == EfjCsatorna.Kozvetlen)
       {
-        _jegyzek.EfjStatus = EfjAllapot.WebKuldesFolyamatban;
+        _jegyzek.EfjStatus = EfjAllapot.KozvetlenSikertelen;
         _jegyzek.Save();
         EmailManager.Instance.efjUploadList.Remove(_jegyzek);
 
         if (string.IsNullOrWhiteSpace(SendWS(efjk)))
         {
-          _jegyzek.EfjStatus = EfjAllapot.WebKuldesSikeres;
+          _jegyzek.EfjStatus = EfjAllapot.KozvetlenSikeres;
           _jegyzek.Save();
           RemoveEfjLogs();
         }
@@ -89,7 +89,7 @@ namespace Cimiratkitolto.Logic.Efj
       }
       else
       {
-        _jegyzek.EfjStatus = EfjAllapot.Lezart;
+        _jegyzek.EfjStatus = EfjAllapot.Adathordozo;
         _jegyzek.Save();
       }
 
@@ -103,7 +103,7 @@ namespace Cimiratkitolto.Logic.Efj
 
     private void RemoveEfjLogs()
     {
-      foreach (var log in EmailManager.Instance.hibaLista.Where(e => e.Tipus == EmailTipus.Efj && e.Feladojegyzek != null && e.Feladojegyzek.Id == _jegyzek.Id).ToList())
+      foreach (var log in EmailManager.Instance.hibaLista.Where(e => e.Tipus == EmailTipus.EFJ && e.Feladojegyzek != null && e.Feladojegyzek.Id == _jegyzek.Id).ToList())
       {
         EmailManager.Instance.hibaLista.Remove(log);
       }
@@ -172,7 +172,7 @@ namespace Cimiratkitolto.Logic.Efj
             }
           }
 
-          log.Tipus = EmailTipus.Efj;
+          log.Tipus = EmailTipus.EFJ;
           email.Subject = _cimzesiAdatok.Targy;
           email.Attachments.Add(new EmailAttachment(Path.Combine(_jegyzek.GetEfjFolder(), efj.FajlNev)));
           email.Body = "Az e-feladójegyzékek csatolásra kerültek.";

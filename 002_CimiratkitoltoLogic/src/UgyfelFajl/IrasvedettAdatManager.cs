@@ -560,10 +560,10 @@ namespace Cimiratkitolto.Logic.UgyfelFajl
                     // The four tariff types are skipped here. Only the other version types get
                     // their validity periods adjusted against earlier versions with the same type
                     // and agreement id.
-                    if (ujVerzio.Tipus != (int)TorzsadatVerzioTipus.ALAPSZOLG &&
-                        ujVerzio.Tipus != (int)TorzsadatVerzioTipus.KULSZOLG &&
-                        ujVerzio.Tipus != (int)TorzsadatVerzioTipus.SZOROZOTT &&
-                        ujVerzio.Tipus != (int)TorzsadatVerzioTipus.LEPCSOS)
+                    if (ujVerzio.Tipus != (int)TorzsadatVerzioTipus.AlapszolgDij &&
+                        ujVerzio.Tipus != (int)TorzsadatVerzioTipus.KulonszolgDij &&
+                        ujVerzio.Tipus != (int)TorzsadatVerzioTipus.SzorzosDij &&
+                        ujVerzio.Tipus != (int)TorzsadatVerzioTipus.LepcsosDij)
                     {
                         try
                         {
@@ -610,7 +610,7 @@ namespace Cimiratkitolto.Logic.UgyfelFajl
                 // megallapodasok torlese esetere vonatkozo intezkedes
                 {
                     string[] ujMegallapodasok = (from megallapodasok in pUjIrasvedettAllomany.TorzsadatVerziok
-                                                 where megallapodasok.Tipus == (int)TorzsadatVerzioTipus.MEGALLAPODAS
+                                                 where megallapodasok.Tipus == (int)TorzsadatVerzioTipus.Megallapodas
                                                  select megallapodasok.MegallAzon).ToArray();
 
                     if (ujMegallapodasok.Length > 0)
@@ -618,7 +618,7 @@ namespace Cimiratkitolto.Logic.UgyfelFajl
                         // Agreements stored locally but absent from this file are closed as of
                         // yesterday. This runs only when the file lists at least one agreement, so
                         // a file with no agreements never ends any of them.
-                        var torlendoMegallapodasok = (from torzsadatVerziok in localCtx.TorzsadatRepo.ListTorzsadatVerziok(TorzsadatVerzioTipus.MEGALLAPODAS, null)
+                        var torlendoMegallapodasok = (from torzsadatVerziok in localCtx.TorzsadatRepo.ListTorzsadatVerziok(TorzsadatVerzioTipus.Megallapodas, null)
                                                       where (!ujMegallapodasok.Contains(torzsadatVerziok.MegallAzon))
                                                       select torzsadatVerziok);
 
@@ -688,7 +688,7 @@ namespace Cimiratkitolto.Logic.UgyfelFajl
                                     ErvIg = ParseDateTime(megallapodasNode.SelectSingleNode("ervig")),
                                     Megallapodasok = new List<MegallapodasEntity> { GetMegallapodas(megallapodasNode) },
                                     NemzetkoziMegallapodasok = new List<NemzetkoziMegallapodasEntity> { GetNemzetkoziMegallapodas(megallapodasNode) },
-                                    Tipus = (int)TorzsadatVerzioTipus.MEGALLAPODAS,
+                                    Tipus = (int)TorzsadatVerzioTipus.Megallapodas,
                                     Torzs = "TA_DIJADATOK"
                                 };
                                 torzsadatVerziok.Add(torzsadatVerzio);
@@ -720,7 +720,7 @@ namespace Cimiratkitolto.Logic.UgyfelFajl
                             }
                             if (!bIsFalseReplacingRagszamok)
                             {
-                                TorzsadatVerziokEntity ragszamokVerzio = new TorzsadatVerziokEntity { Ragszamok = new List<RagszamEntity>(), Tipus = (int)TorzsadatVerzioTipus.RAGSZAMOK, Torzs = "TA_RAGSZAM_TARTOMANY" };
+                                TorzsadatVerziokEntity ragszamokVerzio = new TorzsadatVerziokEntity { Ragszamok = new List<RagszamEntity>(), Tipus = (int)TorzsadatVerzioTipus.Ragszam, Torzs = "TA_RAGSZAM_TARTOMANY" };
 
                                 bool isFirstElement = true;
                                 foreach (XmlNode ragszamNode in node.ChildNodes)
@@ -812,23 +812,23 @@ namespace Cimiratkitolto.Logic.UgyfelFajl
                             {
                                 case "alapszolgdijak":
                                     torzsAdatVerzio.AlapszolgDijak = GetTorzsadatFromXml<sclsAlapszolgDij>(node);
-                                    torzsAdatVerzio.Tipus = (int)TorzsadatVerzioTipus.ALAPSZOLG;
+                                    torzsAdatVerzio.Tipus = (int)TorzsadatVerzioTipus.AlapszolgDij;
                                     break;
                                 case "kulonszolgdijak":
                                     torzsAdatVerzio.KulonszolgDijak = GetTorzsadatFromXml<sclsKulonszolgDij>(node);
-                                    torzsAdatVerzio.Tipus = (int)TorzsadatVerzioTipus.KULSZOLG;
+                                    torzsAdatVerzio.Tipus = (int)TorzsadatVerzioTipus.KulonszolgDij;
                                     break;
                                 case "szorzosdijak":
                                     torzsAdatVerzio.SzorzosDijak = GetTorzsadatFromXml<sclsSzorzosDij>(node);
-                                    torzsAdatVerzio.Tipus = (int)TorzsadatVerzioTipus.SZOROZOTT;
+                                    torzsAdatVerzio.Tipus = (int)TorzsadatVerzioTipus.SzorzosDij;
                                     break;
                                 case "lepcsosdijak":
                                     torzsAdatVerzio.LepcsosDijak = GetTorzsadatFromXml<sclsLepcsosDij>(node);
-                                    torzsAdatVerzio.Tipus = (int)TorzsadatVerzioTipus.LEPCSOS;
+                                    torzsAdatVerzio.Tipus = (int)TorzsadatVerzioTipus.LepcsosDij;
                                     break;
                                 case "szolgfeltek":
                                     torzsAdatVerzio.SzolgFelt = GetTorzsadatFromXml<sclsSzolgFelt>(node);
-                                    torzsAdatVerzio.Tipus = (int)TorzsadatVerzioTipus.SZOLGFELT;
+                                    torzsAdatVerzio.Tipus = (int)TorzsadatVerzioTipus.SzolgFelt;
                                     if (torzsAdatVerzio.SzolgFelt != null && torzsAdatVerzio.SzolgFelt.Count > 0)
                                     {
                                         foreach (var sft in torzsAdatVerzio.SzolgFelt)
@@ -845,11 +845,11 @@ namespace Cimiratkitolto.Logic.UgyfelFajl
                                     break;
                                 case "afakulcsok":
                                     torzsAdatVerzio.AfaKulcsok = GetTorzsadatFromXml<sclsAFAKulcs>(node);
-                                    torzsAdatVerzio.Tipus = (int)TorzsadatVerzioTipus.AFAKULCS;
+                                    torzsAdatVerzio.Tipus = (int)TorzsadatVerzioTipus.AfaKulcs;
                                     break;
                                 case "szolgparamok":
                                     torzsAdatVerzio.SzolgParams = GetTorzsadatFromXml<sclsSzolgParam>(node);
-                                    torzsAdatVerzio.Tipus = (int)TorzsadatVerzioTipus.SZOLGPARAMOK;
+                                    torzsAdatVerzio.Tipus = (int)TorzsadatVerzioTipus.SzolgParam;
                                     break;
                             }
                             torzsadatVerziok.Add(torzsAdatVerzio);
