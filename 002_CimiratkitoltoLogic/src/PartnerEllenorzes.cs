@@ -38,7 +38,7 @@ namespace Cimiratkitolto.Logic
             {
                 _korzetSzamok = new Hashtable();
                 UnitOfWorkGlobalDb vRepository = new UnitOfWorkGlobalDb();
-                List<sclsKorzetSzam> adatok = vRepository.Alapadatok.ListKorzetSzam();
+                IList<sclsKorzetSzam> adatok = vRepository.Alapadatok.ListKorzetSzam();
                 foreach (sclsKorzetSzam korzet in adatok)
                 {
                     // A duplicate area code would make Hashtable.Add throw.

@@ -134,7 +134,7 @@ namespace Cimiratkitolto.DataRepository
         /// <param name="Query">sql query</param>
         /// <param name="pParams">sql parameters</param>
         /// <returns>DataTable</returns>
-        internal DataTable ExecuteStringQuery(string Query, SQLiteConnection conn = null, SQLiteTransaction tran = null, SQLiteParameter[] pParams = null)
+        internal DataTable ExecuteStringQuery(string Query, SQLiteConnection conn = null, SQLiteTransaction tran = null, params SQLiteParameter[] pParams)
         {
             // A caller-supplied connection takes priority over the last one created by
             // GetConnection or GetArchiveConnection.

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Data;
 using System.Data.Entity;
 using System.Data.Entity.Infrastructure;
+using System.Data.Entity.Core;
 using System.Data.SQLite;
 using System.Linq;
 using System.Linq.Expressions;

@@ -202,40 +202,40 @@ namespace Cimiratkitolto.DataRepository
             TorzsadatVerziokEntity reentity = null;
             switch (dijTipus)
             {
-                case TorzsadatVerzioTipus.AlapDijak:
-                    reentity = _TorzsadatRepo.Find(s => s.Tipus == (int)TorzsadatVerzioTipus.AlapDijak && pDate >= s.ErvTol && pDate <= s.ErvIg && s.MegallAzon==pMegallAzon, x=>x.AlapszolgDijak).OrderByDescending(y => y.Id).FirstOrDefault();
+                case TorzsadatVerzioTipus.AlapszolgDij:
+                    reentity = _TorzsadatRepo.Find(s => s.Tipus == (int)TorzsadatVerzioTipus.AlapszolgDij && pDate >= s.ErvTol && pDate <= s.ErvIg && s.MegallAzon==pMegallAzon, x=>x.AlapszolgDijak).OrderByDescending(y => y.Id).FirstOrDefault();
                     if (reentity == null)
                     {
                         return null;
                     }
                     reval = reentity.AlapszolgDijak.Cast<T>().ToList();
                     break;
-                case TorzsadatVerzioTipus.KulonDijak:
-                    reentity = _TorzsadatRepo.Find(s => s.Tipus == (int)TorzsadatVerzioTipus.KulonDijak && pDate >= s.ErvTol && pDate <= s.ErvIg && s.MegallAzon == pMegallAzon, x => x.KulonszolgDijak).OrderByDescending(y => y.Id).FirstOrDefault();
+                case TorzsadatVerzioTipus.KulonszolgDij:
+                    reentity = _TorzsadatRepo.Find(s => s.Tipus == (int)TorzsadatVerzioTipus.KulonszolgDij && pDate >= s.ErvTol && pDate <= s.ErvIg && s.MegallAzon == pMegallAzon, x => x.KulonszolgDijak).OrderByDescending(y => y.Id).FirstOrDefault();
                     if (reentity == null)
                     {
                         return null;
                     }                    
                     reval = reentity.KulonszolgDijak.Cast<T>().ToList();
                     break;
-                case TorzsadatVerzioTipus.LepcsosDijak:
-                    reentity = _TorzsadatRepo.Find(s => s.Tipus == (int)TorzsadatVerzioTipus.LepcsosDijak && pDate >= s.ErvTol && pDate <= s.ErvIg && s.MegallAzon == pMegallAzon, x => x.LepcsosDijak).OrderByDescending(y => y.Id).FirstOrDefault();
+                case TorzsadatVerzioTipus.LepcsosDij:
+                    reentity = _TorzsadatRepo.Find(s => s.Tipus == (int)TorzsadatVerzioTipus.LepcsosDij && pDate >= s.ErvTol && pDate <= s.ErvIg && s.MegallAzon == pMegallAzon, x => x.LepcsosDijak).OrderByDescending(y => y.Id).FirstOrDefault();
                     if (reentity == null)
                     {
                         return null;
                     }
                     reval = reentity.LepcsosDijak.Cast<T>().ToList();
                     break;
-                case TorzsadatVerzioTipus.SzorzosDijak:
-                    reentity = _TorzsadatRepo.Find(s => s.Tipus == (int)TorzsadatVerzioTipus.SzorzosDijak && pDate >= s.ErvTol && pDate <= s.ErvIg && s.MegallAzon == pMegallAzon, x => x.SzorzosDijak).OrderByDescending(y=>y.Id).FirstOrDefault();
+                case TorzsadatVerzioTipus.SzorzosDij:
+                    reentity = _TorzsadatRepo.Find(s => s.Tipus == (int)TorzsadatVerzioTipus.SzorzosDij && pDate >= s.ErvTol && pDate <= s.ErvIg && s.MegallAzon == pMegallAzon, x => x.SzorzosDijak).OrderByDescending(y=>y.Id).FirstOrDefault();
                     if (reentity == null)
                     {
                         return null;
                     }
                     reval = reentity.SzorzosDijak.Cast<T>().ToList();
                     break;
-                case TorzsadatVerzioTipus.Szolgparamok:         
-                    reentity = _TorzsadatRepo.FirstOrDefault(s => s.Tipus == (int)TorzsadatVerzioTipus.Szolgparamok&& pDate >= s.ErvTol && pDate <= s.ErvIg, x => x.SzolgParams);         
+                case TorzsadatVerzioTipus.SzolgParam:         
+                    reentity = _TorzsadatRepo.FirstOrDefault(s => s.Tipus == (int)TorzsadatVerzioTipus.SzolgParam&& pDate >= s.ErvTol && pDate <= s.ErvIg, x => x.SzolgParams);         
                     if (reentity == null)
                     {
                         return null;

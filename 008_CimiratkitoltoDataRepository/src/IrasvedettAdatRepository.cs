@@ -12,6 +12,15 @@ namespace Cimiratkitolto.DataRepository
     /// </summary>
     public class RagszamTartomany
     {
+        /// <summary>
+        /// Ragszamok.Kategoria: 1 for domestic consignments, 2 for international ones.
+        /// </summary>
+        public enum TipusaEnum
+        {
+            Kuldemeny = 1,
+            NemzetkoziKuldemeny = 2
+        }
+
         public RagszamTartomany(DateTime betoltesDatum, DateTime ervtol, DateTime ervig, long kezdo, long zaro,
             long kategoria)
         {

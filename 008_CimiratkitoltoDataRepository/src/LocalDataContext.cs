@@ -66,9 +66,9 @@ namespace Cimiratkitolto.DataRepository
             modelBuilder.Entity<NemzetkoziMegallapodasEntity>().ToTable("NemzetkoziMegallapodasok");
             modelBuilder.Entity<FelvevohelyEntity>().ToTable("Felvevohelyek");
             modelBuilder.Entity<NemzetkoziFelvevohelyEntity>().ToTable("NemzetkoziFelvevohelyek");
-            // FeladokEnity and RagszamEntity are mapped to tables but have no DbSet here; they are
+            // FeladokEntity and RagszamEntity are mapped to tables but have no DbSet here; they are
             // reached through Set<T>() or navigation properties.
-            modelBuilder.Entity<FeladokEnity>().ToTable("Feladok");
+            modelBuilder.Entity<FeladokEntity>().ToTable("Feladok");
             modelBuilder.Entity<SzamlaszamEntity>().ToTable("Szamlaszamok");
             modelBuilder.Entity<PartnerEntity>().ToTable("Partnerek");
             modelBuilder.Entity<NemzetkoziPartnerEntity>().ToTable("NemzetkoziPartnerek");

@@ -180,7 +180,7 @@ namespace Cimiratkitolto.DataRepository
         public IList<NemzetkoziMegallapodasEntity> ListAktivMegallapodasok(DateTime pDate)
         {
             return _megallRepo.Find(s => s.TorzsadatVerzio != null &&
-                s.TorzsadatVerzio.Tipus == (int)TorzsadatVerzioTipus.NemzetkoziMegallapodas &&
+                s.TorzsadatVerzio.Tipus == (int)TorzsadatVerzioTipus.Megallapodas &&
                 pDate >= s.TorzsadatVerzio.ErvTol && pDate <= s.TorzsadatVerzio.ErvIg, m => m.Felvevohelyek).ToList();
         }
 
@@ -213,10 +213,10 @@ namespace Cimiratkitolto.DataRepository
             TorzsadatVerziokEntity verzio = null;
             switch (dijTipus)
             {
-                case TorzsadatVerzioTipus.Alapszolgaltatasi:
+                case TorzsadatVerzioTipus.AlapszolgDij:
                     // Fee versions are also matched on agreement id, where null selects versions
                     // without one; if several overlap pDate the highest Id wins.
-                    verzio = _TorzsadatRepo.Find(s => s.Tipus == (int)TorzsadatVerzioTipus.Alapszolgaltatasi
+                    verzio = _TorzsadatRepo.Find(s => s.Tipus == (int)TorzsadatVerzioTipus.AlapszolgDij
                         && pDate >= s.ErvTol
                         && pDate <= s.ErvIg
                         && s.MegallAzon == pMegallAzon,
@@ -227,8 +227,8 @@ namespace Cimiratkitolto.DataRepository
 
                     dijTorzs = verzio.AlapszolgDijak.Cast<T>().ToList();
                     break;
-                case TorzsadatVerzioTipus.KulonSzolgaltatasi:
-                    verzio = _TorzsadatRepo.Find(s => s.Tipus == (int)TorzsadatVerzioTipus.KulonSzolgaltatasi
+                case TorzsadatVerzioTipus.KulonszolgDij:
+                    verzio = _TorzsadatRepo.Find(s => s.Tipus == (int)TorzsadatVerzioTipus.KulonszolgDij
                         && pDate >= s.ErvTol
                         && pDate <= s.ErvIg
                         && s.MegallAzon == pMegallAzon,
@@ -239,8 +239,8 @@ namespace Cimiratkitolto.DataRepository
 
                     dijTorzs = verzio.KulonszolgDijak.Cast<T>().ToList();
                     break;
-                case TorzsadatVerzioTipus.LepcsosArazasu:
-                    verzio = _TorzsadatRepo.Find(s => s.Tipus == (int)TorzsadatVerzioTipus.LepcsosArazasu
+                case TorzsadatVerzioTipus.LepcsosDij:
+                    verzio = _TorzsadatRepo.Find(s => s.Tipus == (int)TorzsadatVerzioTipus.LepcsosDij
                         && pDate >= s.ErvTol
                         && pDate <= s.ErvIg
                         && s.MegallAzon == pMegallAzon,
@@ -251,8 +251,8 @@ namespace Cimiratkitolto.DataRepository
 
                     dijTorzs = verzio.LepcsosDijak.Cast<T>().ToList();
                     break;
-                case TorzsadatVerzioTipus.SulySzorzoArazasu:
-                    verzio = _TorzsadatRepo.Find(s => s.Tipus == (int)TorzsadatVerzioTipus.SulySzorzoArazasu
+                case TorzsadatVerzioTipus.SzorzosDij:
+                    verzio = _TorzsadatRepo.Find(s => s.Tipus == (int)TorzsadatVerzioTipus.SzorzosDij
                         && pDate >= s.ErvTol
                         && pDate <= s.ErvIg
                         && s.MegallAzon == pMegallAzon,
@@ -263,11 +263,11 @@ namespace Cimiratkitolto.DataRepository
 
                     dijTorzs = verzio.SzorzosDijak.Cast<T>().ToList();
                     break;
-                case TorzsadatVerzioTipus.NemzetkoziSzolgparam:
+                case TorzsadatVerzioTipus.SzolgParam:
                     // Service parameter, condition and VAT versions ignore pMegallAzon and take
                     // the first match with no ordering, so overlapping versions give no defined
                     // winner.
-                    verzio = _TorzsadatRepo.FirstOrDefault(s => s.Tipus == (int)TorzsadatVerzioTipus.NemzetkoziSzolgparam
+                    verzio = _TorzsadatRepo.FirstOrDefault(s => s.Tipus == (int)TorzsadatVerzioTipus.SzolgParam
                         && pDate >= s.ErvTol
                         && pDate <= s.ErvIg,
                         x => x.SzolgParams);
@@ -277,8 +277,8 @@ namespace Cimiratkitolto.DataRepository
 
                     dijTorzs = verzio.SzolgParams.Cast<T>().ToList();
                     break;
-                case TorzsadatVerzioTipus.NemzetkoziSzolgfelt:
-                    verzio = _TorzsadatRepo.FirstOrDefault(s => s.Tipus == (int)TorzsadatVerzioTipus.NemzetkoziSzolgfelt
+                case TorzsadatVerzioTipus.SzolgFelt:
+                    verzio = _TorzsadatRepo.FirstOrDefault(s => s.Tipus == (int)TorzsadatVerzioTipus.SzolgFelt
                         && pDate >= s.ErvTol
                         && pDate <= s.ErvIg,
                         x => x.SzolgFelt);
@@ -288,8 +288,8 @@ namespace Cimiratkitolto.DataRepository
 
                     dijTorzs = verzio.SzolgFelt.Cast<T>().ToList();
                     break;
-                case TorzsadatVerzioTipus.Afakulcs:
-                    verzio = _TorzsadatRepo.FirstOrDefault(s => s.Tipus == (int)TorzsadatVerzioTipus.Afakulcs
+                case TorzsadatVerzioTipus.AfaKulcs:
+                    verzio = _TorzsadatRepo.FirstOrDefault(s => s.Tipus == (int)TorzsadatVerzioTipus.AfaKulcs
                         && pDate >= s.ErvTol
                         && pDate <= s.ErvIg,
                         x => x.AfaKulcsok);

@@ -4,7 +4,6 @@ using System.Linq;
 using Cimiratkitolto.Model;
 using System.Data;
 using System.Data.SQLite;
-using Cimiratkitolto.Config;
 using System.Data.Common;
 using ClsStr1;
 using System.Data.Entity;

@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Data;
 using System.Linq;
 using Cimiratkitolto.Model;
-using Cimiratkitolto.Model.Logger;
 using System.Data.SQLite;
 
 

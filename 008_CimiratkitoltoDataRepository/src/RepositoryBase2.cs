@@ -66,13 +66,13 @@ namespace Cimiratkitolto.DataRepository
                 E attached = null;
                 switch (obj_entry.State)
                 {
-                    case System.Data.EntityState.Detached:
+                    case EntityState.Detached:
                         // A detached instance cannot be removed directly, so the tracked copy is
                         // looked up by keyValues; these must match the key order of E.
                         attached = ConcurrentRepoTry.Find<E>(set, keyValues);
                         break;
 
-                    case System.Data.EntityState.Deleted:
+                    case EntityState.Deleted:
                         // Already marked for deletion, so removing it again is skipped.
                         return;
 

@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Data.Entity;
 using System.Linq;
 using Cimiratkitolto.Model;
-using Cimiratkitolto.Model.Logger;
 using ClsStr1;
 
 
@@ -115,7 +114,7 @@ namespace Cimiratkitolto.DataRepository
         {
             // Parameters belong to the base-service version that is valid at the given time.
             var torzsVer =
-                GetTorzsadatVerzio(Cimiratkitolto.Model.TorzsadatVerzioTipus.Alapszolgaltatosok, mikor);
+                GetTorzsadatVerzio(Cimiratkitolto.Model.TorzsadatVerzioTipus.AlapszolgDij, mikor);
 
             // Ha nincs megfelelő verzió, akkor visszaadjuk, hogy nincs paraméter.
             if (torzsVer == null)

@@ -1,4 +1,3 @@
-using Cimiratkitolto.DataRepository.Security;
 using Cimiratkitolto.Model;
 using Cimiratkitolto.Model.Nemzetkozi;
 using System;

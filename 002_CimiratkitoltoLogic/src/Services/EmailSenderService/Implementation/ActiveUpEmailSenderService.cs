@@ -1,3 +1,4 @@
+using ActiveUp.Net.Common.Extensions.Parameters;
 using ActiveUp.Net.Mail;
 using ActiveUp.Net.Security;
 using Cimiratkitolto.Logic.Services.EmailSenderService.Definition;

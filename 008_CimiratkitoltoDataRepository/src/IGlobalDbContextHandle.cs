@@ -1,0 +1,9 @@
+namespace Cimiratkitolto.DataRepository
+{
+    /// <summary>
+    /// Handle of a context opened on the shared global database.
+    /// </summary>
+    public interface IGlobalDbContextHandle : IDbContextHandle
+    {
+    }
+}
