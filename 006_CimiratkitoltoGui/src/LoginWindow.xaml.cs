@@ -10,6 +10,7 @@ using Cimiratkitolto.Gui.Common.ImplicitStyles;
 using System.Windows.Controls;
 using Microsoft.Win32;
 using Cimiratkitolto.Gui.Services.DialogService;
+using DialogService = Cimiratkitolto.Gui.Services.DialogService.DialogService;
 using Cimiratkitolto.Logic.UgyfelFajl;
 
 namespace Cimiratkitolto.Gui

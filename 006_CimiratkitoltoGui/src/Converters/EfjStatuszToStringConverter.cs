@@ -1,7 +1,7 @@
 using System;
 using System.Windows.Data;
 using Cimiratkitolto.Logic.Common;
-using Cimiratkitolto.Model.Entities;
+using Cimiratkitolto.Model;
 
 namespace Cimiratkitolto.Gui.Converters
 {
@@ -29,22 +29,22 @@ namespace Cimiratkitolto.Gui.Converters
                 // boxed enum convertible to int; anything else falls into the catch.
                 switch ((int) value)
                 {
-                    case ((int) Efj.Statusz.Nem_keszult):
+                    case ((int) EfjAllapot.Nincs):
                         status = "EFJ_STATUSZ_NEM_KESZULT";
                         break;
-                    case ((int) Efj.Statusz.Adathordozora_mentve):
+                    case ((int) EfjAllapot.Adathordozo):
                         status = "EFJ_STATUSZ_ADATHORDOZORA_MENTVE";
                         break;
-                    case ((int) Efj.Statusz.Email_elkuldve):
+                    case ((int) EfjAllapot.EmailSikeres):
                         status = "EFJ_STATUSZ_EMAIL_ELKULDVE";
                         break;
-                    case ((int)Efj.Statusz.Email_sikertelen):
+                    case ((int)EfjAllapot.EmailSikertelen):
                         status = "EFJ_STATUSZ_EMAIL_SIKERTELEN";
                         break;
-                    case ((int)Efj.Statusz.Kozvetlen_elkuldve):
+                    case ((int)EfjAllapot.KozvetlenSikeres):
                         status = "EFJ_STATUSZ_KOZVETLEN_ELKULDVE";
                         break;
-                    case ((int)Efj.Statusz.Kozvetlen_sikertelen):
+                    case ((int)EfjAllapot.KozvetlenSikertelen):
                         status = "EFJ_STATUSZ_KOZVETLEN_SIKERTELEN";
                         break;
                     // Unknown values throw only to reach the catch below, which turns every
@@ -79,19 +79,19 @@ namespace Cimiratkitolto.Gui.Converters
                 switch ((string)value)
                 {
                     case ("EFJ_STATUSZ_NEM_KESZULT"):
-                        return (int)Efj.Statusz.Nem_keszult;
+                        return (int)EfjAllapot.Nincs;
                     case ("EFJ_STATUSZ_ADATHORDOZORA_MENTVE"):
-                        return (int)Efj.Statusz.Adathordozora_mentve;
+                        return (int)EfjAllapot.Adathordozo;
                     case ("EFJ_STATUSZ_EMAIL_ELKULDVE"):
-                        return (int)Efj.Statusz.Email_elkuldve;
+                        return (int)EfjAllapot.EmailSikeres;
                     // This key differs from the "EFJ_STATUSZ_EMAIL_SIKERTELEN" key that Convert
                     // emits for Email_sikertelen, so that key falls through to the default case.
                     case ("EFJ_STATUSZ_EMAIL_FOLYAMATBAN"):
-                        return (int)Efj.Statusz.Email_sikertelen;
+                        return (int)EfjAllapot.EmailSikertelen;
                     case ("EFJ_STATUSZ_KOZVETLEN_ELKULDVE"):
-                        return (int)Efj.Statusz.Kozvetlen_elkuldve;
+                        return (int)EfjAllapot.KozvetlenSikeres;
                     case ("EFJ_STATUSZ_KOZVETLEN_SIKERTELEN"):
-                        return (int)Efj.Statusz.Kozvetlen_sikertelen;
+                        return (int)EfjAllapot.KozvetlenSikertelen;
                     default:
                         throw new ArgumentOutOfRangeException("Ismeretlen EFJ státusz!");
                 }

@@ -287,7 +287,7 @@ namespace Cimiratkitolto.Gui.ViewModel
 					.Add("ALL_FILES", "*.*").ToString()
 			};
 
-			DialogService.Current.DisplayDialog(dlgp, BrowseFirstCallback);
+			Services.DialogService.DialogService.Current.DisplayDialog(dlgp, BrowseFirstCallback);
 		}
 
 		/// <summary>
@@ -307,7 +307,7 @@ namespace Cimiratkitolto.Gui.ViewModel
 					.Add("ALL_FILES", "*.*").ToString()
 
 				};
-				DialogService.Current.DisplayDialog(dlgp, BrowseCallback);
+				Services.DialogService.DialogService.Current.DisplayDialog(dlgp, BrowseCallback);
 			}
 		}
 

@@ -23,7 +23,7 @@ namespace Cimiratkitolto.Gui.ViewModel
             ShowSaveFileDialogRequest?.Invoke(this, new MvvmShowSaveFileDialogEventArgs(dialog, resultAction));
         }
 
-        public void ShowWindow(DialogParameters dp, DialogWindowType dwType, Action<WindowClosedEventArgs> resultAction)
+        public void ShowWindow(DialogParameters dp, DialogWindowType dwType, Action<WindowClosedEventArgs> resultAction = null)
         {
             ShowWindowRequest?.Invoke(this, new MvvmShowWindowEventArgs(dp, dwType, resultAction));
         }

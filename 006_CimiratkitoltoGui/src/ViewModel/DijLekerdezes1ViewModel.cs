@@ -69,7 +69,7 @@ namespace Cimiratkitolto.Gui.ViewModel
                 if (SelectedMegallapodas.VanDijAdat)
                 {
                     DijtablazatWindowViewModel dtwvm = new DijtablazatWindowViewModel(SelectedMegallapodas);
-                    DialogService.Current.DisplayDijtablazatWindow(dtwvm);
+                    Services.DialogService.DialogService.Current.DisplayDijtablazatWindow(dtwvm);
                 }
                 else
                 {

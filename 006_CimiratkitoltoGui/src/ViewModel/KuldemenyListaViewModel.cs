@@ -1044,7 +1044,7 @@ namespace Cimiratkitolto.Gui.ViewModel
 			AdatBekeresViewModel vm = new AdatBekeresViewModel(Lokalizacio.Instance.GetUIString("PROMPT_DARAB"), "1",
 				ValidateDarabszamString, Lokalizacio.Instance.GetUIString("MASOLAS"), displayKicsiAblak: true);
 
-			DialogService.Current.DisplayDialog(vm);
+			Services.DialogService.DialogService.Current.DisplayDialog(vm);
 			if (vm.DialogResult.HasValue && vm.DialogResult.Value)
 			{
 				// The dialog validator accepts only integers of at least 1, so this parse is safe

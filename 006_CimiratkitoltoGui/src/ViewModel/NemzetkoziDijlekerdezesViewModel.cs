@@ -90,7 +90,7 @@ namespace Cimiratkitolto.Gui.ViewModel
                 if (SelectedMegallapodas.VanDijAdat)
                 {
                     var dtwvm = new ViewModel.Nemzetkozi.NemzetkoziDijtablazatWindowViewModel(SelectedMegallapodas);
-                    DialogService.Current.DisplayNemzetkoziDijtablazatWindow(dtwvm);
+                    Services.DialogService.DialogService.Current.DisplayNemzetkoziDijtablazatWindow(dtwvm);
                 }
                 else
                 {

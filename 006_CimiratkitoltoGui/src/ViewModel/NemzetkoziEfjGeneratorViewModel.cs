@@ -320,7 +320,7 @@ namespace Cimiratkitolto.Gui.ViewModel
         private void Browse()
         {
             BrowseFolderDialogParameters param = new BrowseFolderDialogParameters();
-            DialogService.Current.DisplayDialog<BrowseFolderDialogParameters>(param, BrowseCallback);
+            Services.DialogService.DialogService.Current.DisplayDialog<BrowseFolderDialogParameters>(param, BrowseCallback);
         }
 
         private void BrowseCallback(BrowseFolderDialogParameters param)

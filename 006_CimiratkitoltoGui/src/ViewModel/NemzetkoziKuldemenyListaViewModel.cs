@@ -476,7 +476,7 @@ namespace Cimiratkitolto.Gui.ViewModel
         private void CsoportosKijelolesExecute()
         {
             var vm = new KuldemenyListaCsoportosKijelolesViewModel();
-            DialogService.Current.DisplayDialog(vm);
+            Services.DialogService.DialogService.Current.DisplayDialog(vm);
 
             if (vm.DialogResult.HasValue)
             {
@@ -658,7 +658,7 @@ namespace Cimiratkitolto.Gui.ViewModel
             var vm = new AdatBekeresViewModel(
                     Lokalizacio.Instance.GetUIString("PROMPT_DARAB"),
                     "1", ValidateDarabszamString, Lokalizacio.Instance.GetUIString("MASOLAS"), true, 3);
-            DialogService.Current.DisplayDialog(vm);
+            Services.DialogService.DialogService.Current.DisplayDialog(vm);
 
             if (vm.DialogResult.HasValue)
             {

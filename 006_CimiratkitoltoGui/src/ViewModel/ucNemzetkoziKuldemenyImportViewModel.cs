@@ -872,7 +872,7 @@ namespace Cimiratkitolto.Gui.ViewModel
             // finalised. If they do not, an alert is shown and the import does not start.
             if (!App.Current.RagszamEllenorzes(false, true, ImportKuldemenyek.Count, 2)) //Ellenőrzés: Ragszámok
             {
-                MainWindow.Alert(DialogService.HyperlinkDialogs.TrackingNumber(Lokalizacio.Instance.GetUIString("RAGSZAM_ELFOGYOTT")));
+                MainWindow.Alert(Services.DialogService.HyperlinkDialogs.TrackingNumber(Lokalizacio.Instance.GetUIString("RAGSZAM_ELFOGYOTT")));
                 return;
             }
 

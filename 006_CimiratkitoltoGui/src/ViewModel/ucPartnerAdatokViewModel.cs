@@ -2520,18 +2520,18 @@ namespace Cimiratkitolto.Gui.ViewModel
                 {
                     if (this.Cimadat.ErvenyesCimadat())
                     {
-                        Func<PartnerEllenorzes.EllenorzesTipus> egyediPartnerKodErrorMessageEllenorzesTipus = () =>
+                        Func<Logic.PartnerEllenorzes.EllenorzesTipus> egyediPartnerKodErrorMessageEllenorzesTipus = () =>
                         {
                             switch (AktualisUzemmod)
                             {
                                 case Uzemmod.ImportPartnerModositas:
-                                    return PartnerEllenorzes.EllenorzesTipus.Import;
+                                    return Logic.PartnerEllenorzes.EllenorzesTipus.Import;
                                 case Uzemmod.UjPartnerRogzites:
-                                    return PartnerEllenorzes.EllenorzesTipus.UjPartnerRogzites;
+                                    return Logic.PartnerEllenorzes.EllenorzesTipus.UjPartnerRogzites;
                                 case Uzemmod.Modositas:
-                                    return PartnerEllenorzes.EllenorzesTipus.Modositas;
+                                    return Logic.PartnerEllenorzes.EllenorzesTipus.Modositas;
                                 default:
-                                    return PartnerEllenorzes.EllenorzesTipus.Undefined;
+                                    return Logic.PartnerEllenorzes.EllenorzesTipus.Undefined;
                             }
                         };
                         // Name length limit is 120 characters for an international sender and 150
@@ -2549,7 +2549,7 @@ namespace Cimiratkitolto.Gui.ViewModel
                 var ValidationResult = Validator.ValidateAll();
                 return pa && ValidationResult.IsValid;
             }
-            public bool ErvenyesPartnerAdatok(PartnerEllenorzes.EllenorzesTipus EllenorzesTipus, int partnerNevMaximumHossz)
+            public bool ErvenyesPartnerAdatok(Logic.PartnerEllenorzes.EllenorzesTipus EllenorzesTipus, int partnerNevMaximumHossz)
             {
                 return PartnerEllenorzes.ErvenyesPartnerAdat(GetPartnerEntity(), EllenorzesTipus, partnerNevMaximumHossz);
             }
@@ -2631,18 +2631,18 @@ namespace Cimiratkitolto.Gui.ViewModel
                             result = PartnerEllenorzes.PartnerKodHosszEllenorzesErrorMessage(this.PartnerKod);
                             if (String.IsNullOrEmpty(result))
                             {
-                                Func<Uzemmod, PartnerEllenorzes.EllenorzesTipus> egyediPartnerKodErrorMessageEllenorzesTipus = (uz) =>
+                                Func<Uzemmod, Logic.PartnerEllenorzes.EllenorzesTipus> egyediPartnerKodErrorMessageEllenorzesTipus = (uz) =>
                                 {
                                     switch (uz)
                                     {
                                         case Uzemmod.UjPartnerRogzites:
-                                            return PartnerEllenorzes.EllenorzesTipus.UjPartnerRogzites;
+                                            return Logic.PartnerEllenorzes.EllenorzesTipus.UjPartnerRogzites;
                                         case Uzemmod.Modositas:
-                                            return PartnerEllenorzes.EllenorzesTipus.Modositas;
+                                            return Logic.PartnerEllenorzes.EllenorzesTipus.Modositas;
                                         case Uzemmod.ImportPartnerModositas:
-                                            return PartnerEllenorzes.EllenorzesTipus.ImportPartnerModositas;
+                                            return Logic.PartnerEllenorzes.EllenorzesTipus.ImportPartnerModositas;
                                         default:
-                                            return PartnerEllenorzes.EllenorzesTipus.Undefined;
+                                            return Logic.PartnerEllenorzes.EllenorzesTipus.Undefined;
                                     }
                                 };
 
@@ -2720,18 +2720,18 @@ namespace Cimiratkitolto.Gui.ViewModel
                     string partnerKodErrorMessage = PartnerEllenorzes.PartnerKodHosszEllenorzesErrorMessage(this.PartnerKod);
                     if (String.IsNullOrEmpty(partnerKodErrorMessage))
                     {
-                        Func<Uzemmod, PartnerEllenorzes.EllenorzesTipus> egyediPartnerKodErrorMessageEllenorzesTipus = (uz) =>
+                        Func<Uzemmod, Logic.PartnerEllenorzes.EllenorzesTipus> egyediPartnerKodErrorMessageEllenorzesTipus = (uz) =>
                         {
                             switch (uz)
                             {
                                 case Uzemmod.Modositas:
-                                    return PartnerEllenorzes.EllenorzesTipus.Modositas;
+                                    return Logic.PartnerEllenorzes.EllenorzesTipus.Modositas;
                                 case Uzemmod.UjPartnerRogzites:
-                                    return PartnerEllenorzes.EllenorzesTipus.UjPartnerRogzites;
+                                    return Logic.PartnerEllenorzes.EllenorzesTipus.UjPartnerRogzites;
                                 case Uzemmod.ImportPartnerModositas:
-                                    return PartnerEllenorzes.EllenorzesTipus.ImportPartnerModositas;
+                                    return Logic.PartnerEllenorzes.EllenorzesTipus.ImportPartnerModositas;
                                 default:
-                                    return PartnerEllenorzes.EllenorzesTipus.Undefined;
+                                    return Logic.PartnerEllenorzes.EllenorzesTipus.Undefined;
                             }
                         };
                         partnerKodErrorMessage = PartnerEllenorzes.EgyediPartnerKodErrorMessage(this.PartnerKod, this.PartnerId, this.PartnerNev, this.Email, this.Telefonszam, egyediPartnerKodErrorMessageEllenorzesTipus(AktualisUzemmod), ImportSorszam);

@@ -1083,7 +1083,7 @@ namespace Cimiratkitolto.Gui.ViewModel
         /// </summary>
         private void ImportMemoryClean()
         {
-            PartnerEllenorzes.ImportalandoPartnerekClear();
+            Logic.PartnerEllenorzes.ImportalandoPartnerekClear();
             if (_partnerLock.isLocked())
             {
                 _partnerLock.release();
@@ -1109,7 +1109,7 @@ namespace Cimiratkitolto.Gui.ViewModel
                 App.Current.Dispatcher.Invoke(System.Windows.Threading.DispatcherPriority.Background, new Action(() => { }));
 
                 // A PartnerEllenorzesben benne van a logika.
-                PartnerEllenorzes.ImportValtozasokAtvezetese(new ImportPartnerValtozasAtvezeto(null, KivalasztottImportTetelek));
+                Logic.PartnerEllenorzes.ImportValtozasokAtvezetese(new ImportPartnerValtozasAtvezeto(null, KivalasztottImportTetelek));
                 // The remaining items are rebuilt into a new collection instead of removed one by
                 // one. Selected items are matched by reference through Contains.
                 ImportalandoPartnerTetelek = new ObservableCollection<PartnerImportItem>(ImportalandoPartnerTetelek.Where(p => !KivalasztottImportTetelek.Contains(p)));
@@ -1271,7 +1271,7 @@ namespace Cimiratkitolto.Gui.ViewModel
             hasonloPartnerAdatokTetelek.Add(KivalasztottImportTetelek[0]);
 
             // A PartnerEllenorzesben benne van a logika.
-            PartnerEllenorzes.ImportValtozasokAtvezetese(new ImportPartnerValtozasAtvezeto(hasonloPartnerAdatokTetelek, null));
+            Logic.PartnerEllenorzes.ImportValtozasokAtvezetese(new ImportPartnerValtozasAtvezeto(hasonloPartnerAdatokTetelek, null));
 
             // All rows that are still faulty are added to the recheck as well, so errors that
             // depended on the edited partner can clear.
@@ -1466,7 +1466,7 @@ namespace Cimiratkitolto.Gui.ViewModel
             // The address is validated only when the partner data is valid, so an item carries at
             // most one of the two error keys. The limit of 150 is passed to the partner check as
             // is.
-            if (!PartnerEllenorzes.ErvenyesPartnerAdat(newPartner, PartnerEllenorzes.EllenorzesTipus.Modositas, 150))
+            if (!PartnerEllenorzes.ErvenyesPartnerAdat(newPartner, Logic.PartnerEllenorzes.EllenorzesTipus.Modositas, 150))
             {
                 importItem.ImportErrorKeys.Add("ErvenytelenPartnerAdat");
             }
@@ -1597,7 +1597,7 @@ namespace Cimiratkitolto.Gui.ViewModel
             this.Dispatcher.Invoke(new Action(() => { PartnerImportProgressBarMaxValue = _importBgPartnerTetelek.Count; }));
             if (_importBgPartnerTetelek.Count > 0)
             {
-                PartnerEllenorzes.SetImportalandoPartnerek(_importBgPartnerTetelek.Select((ibp) =>
+                Logic.PartnerEllenorzes.SetImportalandoPartnerek(_importBgPartnerTetelek.Select((ibp) =>
                 {
                     PartnerEntity partner = new PartnerEntity();
                     CimekEntity cim = new CimekEntity();
@@ -1647,7 +1647,7 @@ namespace Cimiratkitolto.Gui.ViewModel
                 #region Telefonszám formázás
                 if (!string.IsNullOrEmpty(pit.Telefonszam))
                 {
-                    PartnerEllenorzes.FormazottTelefonszam tsz = PartnerEllenorzes.TelefonszamFormazas(pit.Telefonszam);
+                    Logic.PartnerEllenorzes.FormazottTelefonszam tsz = PartnerEllenorzes.TelefonszamFormazas(pit.Telefonszam);
                     // Phone numbers that cannot be formatted keep their original text.
                     pit.Telefonszam = tsz.isValid ? tsz.FormazottErtek : tsz.EredetiErtek;
                 }

@@ -121,6 +121,29 @@ namespace Telerik.Windows.Controls
         }
     }
 
+    /// <summary>A tab control whose SelectionChanged carries RadSelectionChangedEventArgs.</summary>
+    public class RadTabControl : TabControl
+    {
+        public static readonly RoutedEvent RadSelectionChangedEvent = EventManager.RegisterRoutedEvent(
+            "SelectionChanged", RoutingStrategy.Bubble, typeof(RadSelectionChangedEventHandler), typeof(RadTabControl));
+
+        public new event RadSelectionChangedEventHandler SelectionChanged
+        {
+            add { AddHandler(RadSelectionChangedEvent, value); }
+            remove { RemoveHandler(RadSelectionChangedEvent, value); }
+        }
+
+        protected override void OnSelectionChanged(SelectionChangedEventArgs e)
+        {
+            base.OnSelectionChanged(e);
+            RaiseEvent(new RadSelectionChangedEventArgs(RadSelectionChangedEvent, e.RemovedItems, e.AddedItems));
+        }
+    }
+
+    public class RadTabItem : TabItem
+    {
+    }
+
     /// <summary>Stacked items; clicking one's header selects it and shows its content.</summary>
     public class RadOutlookBar : ItemsControl
     {

@@ -263,7 +263,7 @@ namespace Telerik.Windows.Controls
         /// <summary>The items shown: ItemsSource with the filters applied.</summary>
         public DataItemCollection Items { get; private set; }
         public ObservableCollection<object> SelectedItems { get; private set; }
-        public GridViewColumnCollection Columns { get; private set; }
+        public GridViewColumnCollection Columns { get; }
         public FilterDescriptorCollection FilterDescriptors { get; private set; }
 
         public event EventHandler<SelectionChangeEventArgs> SelectionChanged;

@@ -14,12 +14,12 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
   /// </summary>
   public class Captions : DependencyObject
   {
-   readonly NemzetkoziPartnerEllenorzes.CimadatTipus cimadatTipusa;
+   readonly Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus cimadatTipusa;
    /// <summary>
    /// Default type is used by SzallitasiMod.CreateSzallitasiMod, which only needs the delivery mode
    /// captions.
    /// </summary>
-   public Captions(NemzetkoziPartnerEllenorzes.CimadatTipus cimadatTipusa = NemzetkoziPartnerEllenorzes.CimadatTipus.Alapertelmezett)
+   public Captions(Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus cimadatTipusa = Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.Alapertelmezett)
    {
     this.cimadatTipusa = cimadatTipusa;
    }
@@ -42,9 +42,9 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
      // caption.
      switch (cimadatTipusa)
      {
-      case NemzetkoziPartnerEllenorzes.CimadatTipus.Cimzetti:
+      case Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.Cimzetti:
        return Lokalizacio.Instance.GetUIString("CimzettKeresesCaption");
-      case NemzetkoziPartnerEllenorzes.CimadatTipus.Feladoi:
+      case Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.Feladoi:
        return Lokalizacio.Instance.GetUIString("FeladoKeresesCaption");
       default:
        return Lokalizacio.Instance.GetUIString("PartnerKeresesCaption");
@@ -66,9 +66,9 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
     {
      switch (cimadatTipusa)
      {
-      case NemzetkoziPartnerEllenorzes.CimadatTipus.Cimzetti:
+      case Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.Cimzetti:
        return Lokalizacio.Instance.GetUIString("CimzettKodCaption");
-      case NemzetkoziPartnerEllenorzes.CimadatTipus.Feladoi:
+      case Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.Feladoi:
        return Lokalizacio.Instance.GetUIString("FeladoKodCaption");
       default:
        return Lokalizacio.Instance.GetUIString("PartnerKodCaption");
@@ -90,9 +90,9 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
     {
      switch (cimadatTipusa)
      {
-      case NemzetkoziPartnerEllenorzes.CimadatTipus.Cimzetti:
+      case Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.Cimzetti:
        return Lokalizacio.Instance.GetUIString("CimzettNevCaption");
-      case NemzetkoziPartnerEllenorzes.CimadatTipus.Feladoi:
+      case Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.Feladoi:
        return Lokalizacio.Instance.GetUIString("FeladoNevCaption");
       default:
        return Lokalizacio.Instance.GetUIString("PartnerNevCaption");

@@ -19,7 +19,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
   /// </summary>
   public class Cimadat : DependencyObject, IDataErrorInfo
   {
-   private NemzetkoziPartnerEllenorzes.CimadatTipus cimadatTipus;
+   private Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus cimadatTipus;
    private readonly CimAdatokManager _cimadatManager = CimAdatokManager.GetInstance();
 
    #region Dependency properties
@@ -47,7 +47,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
    #endregion
 
    #region Constructor
-   public Cimadat(NemzetkoziCimekEntity nemzetkoziCimekEntity, NemzetkoziPartnerEllenorzes.CimadatTipus cimadatTipus)
+   public Cimadat(NemzetkoziCimekEntity nemzetkoziCimekEntity, Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus cimadatTipus)
    {
     this.cimadatTipus = cimadatTipus;
     // Loaded before any field is set so the country list is ready when OrszagKod is bound.

@@ -53,7 +53,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
 
    #region Dependency properties
    public static DependencyProperty CimadatTipusProperty = DependencyProperty.Register("CimadatTipus",
-        typeof(NemzetkoziPartnerEllenorzes.CimadatTipus), typeof(ucNemzetkoziPartnerAdatokViewModel.Partner), new PropertyMetadata(OnCimadatTipusPropertyChanged));
+        typeof(Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus), typeof(ucNemzetkoziPartnerAdatokViewModel.Partner), new PropertyMetadata(OnCimadatTipusPropertyChanged));
 
    public static DependencyProperty PartnerIdProperty = DependencyProperty.Register("PartnerId",
         typeof(Int64), typeof(ucNemzetkoziPartnerAdatokViewModel.Partner), new PropertyMetadata(OnPartnerIdPropertyChanged));
@@ -116,7 +116,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
    #endregion
 
    #region Constructor
-   public Partner(NemzetkoziPartnerEllenorzes.CimadatTipus cimadatTipus, ucNemzetkoziPartnerAdatokViewModel.Captions captions, ucNemzetkoziPartnerAdatokViewModel.Uzemmod uzemmod,
+   public Partner(Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus cimadatTipus, ucNemzetkoziPartnerAdatokViewModel.Captions captions, ucNemzetkoziPartnerAdatokViewModel.Uzemmod uzemmod,
       NemzetkoziPartnerEntity nemzetkoziPartnerEntity, NemzetkoziCimekEntity nemzetkoziCimekEntity, bool ugyfeladat1InicializalasAPartnerTorzsbol, bool ugyfeladat2InicializalasAPartnerTorzsbol)
    {
     this._ugyfeladat1InicializalasAPartnerTorzsbol = ugyfeladat1InicializalasAPartnerTorzsbol;
@@ -131,9 +131,9 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
      string partnerKodHosszHiba = NemzetkoziPartnerEllenorzes.PartnerKodHosszEllenorzesErrorMessage(this.PartnerKod);
      if (string.IsNullOrEmpty(partnerKodHosszHiba))
      {
-      Func<Uzemmod, NemzetkoziPartnerEllenorzes.EllenorzesTipus> ellenorzesTipusFactory = (uz) => { return uz == Uzemmod.Modositas ?
-             NemzetkoziPartnerEllenorzes.EllenorzesTipus.Modositas : (uz == Uzemmod.UjPartnerRogzites ? NemzetkoziPartnerEllenorzes.EllenorzesTipus.UjPartner :
-             (uz == Uzemmod.ImportPartnerModositas ? NemzetkoziPartnerEllenorzes.EllenorzesTipus.ImportPartnerModositas : NemzetkoziPartnerEllenorzes.EllenorzesTipus.Alapertelmezett)); };
+      Func<Uzemmod, Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus> ellenorzesTipusFactory = (uz) => { return uz == Uzemmod.Modositas ?
+             Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.Modositas : (uz == Uzemmod.UjPartnerRogzites ? Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.UjPartner :
+             (uz == Uzemmod.ImportPartnerModositas ? Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.ImportPartnerModositas : Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.Alapertelmezett)); };
       partnerKodHosszHiba = NemzetkoziPartnerEllenorzes.EgyediPartnerKodErrorMessage(this.PartnerKod, this.PartnerId, this.PartnerNev, this.Email, this.Telefonszam, ellenorzesTipusFactory(this.AktualisUzemmod), _importSorszam);
      }
      if (string.IsNullOrEmpty(partnerKodHosszHiba)) { return new RuleResult(); } else { return RuleResult.Assert(false, partnerKodHosszHiba); }
@@ -320,9 +320,9 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
     set { SetValue(CimadatProperty, value); }
    }
 
-   public NemzetkoziPartnerEllenorzes.CimadatTipus CimadatTipus
+   public Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus CimadatTipus
    {
-    get { return (NemzetkoziPartnerEllenorzes.CimadatTipus)GetValue(CimadatTipusProperty); }
+    get { return (Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus)GetValue(CimadatTipusProperty); }
     set { SetValue(CimadatTipusProperty, value); }
    }
    #endregion
@@ -378,9 +378,9 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
        result = NemzetkoziPartnerEllenorzes.PartnerKodHosszEllenorzesErrorMessage(this.PartnerKod);
        if (String.IsNullOrEmpty(result))
        {
-        Func<Uzemmod, NemzetkoziPartnerEllenorzes.EllenorzesTipus> ellenorzesTipusFactory = (uz) => { return uz == Uzemmod.Modositas ?
-              NemzetkoziPartnerEllenorzes.EllenorzesTipus.Modositas : (uz == Uzemmod.UjPartnerRogzites ? NemzetkoziPartnerEllenorzes.EllenorzesTipus.UjPartner :
-              (uz == Uzemmod.ImportPartnerModositas ? NemzetkoziPartnerEllenorzes.EllenorzesTipus.ImportPartnerModositas : NemzetkoziPartnerEllenorzes.EllenorzesTipus.Alapertelmezett)); };
+        Func<Uzemmod, Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus> ellenorzesTipusFactory = (uz) => { return uz == Uzemmod.Modositas ?
+              Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.Modositas : (uz == Uzemmod.UjPartnerRogzites ? Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.UjPartner :
+              (uz == Uzemmod.ImportPartnerModositas ? Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.ImportPartnerModositas : Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.Alapertelmezett)); };
         result = NemzetkoziPartnerEllenorzes.EgyediPartnerKodErrorMessage(this.PartnerKod, this.PartnerId, this.PartnerNev, this.Email, this.Telefonszam, ellenorzesTipusFactory(AktualisUzemmod), _importSorszam);
        }
       }
@@ -730,7 +730,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
 
     Partner Partner = d as Partner;
     // Read now, because the tick closure below runs later and uses this copy.
-    NemzetkoziPartnerEllenorzes.CimadatTipus cimTipus = Partner.CimadatTipus;
+    Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus cimTipus = Partner.CimadatTipus;
 
     if (_partnerKeresesTimer != null)
     {
@@ -758,11 +758,11 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
          // other types accept none.
          switch (cimTipus)
          {
-          case NemzetkoziPartnerEllenorzes.CimadatTipus.Cimzetti:
+          case Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.Cimzetti:
            BelekerulhetEBetuvelKezdodoEntityViaTipus = true;
            break;
 
-          case NemzetkoziPartnerEllenorzes.CimadatTipus.Feladoi:
+          case Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.Feladoi:
            switch (CimekEntity.KezbesitesiMod)
            {
             case "HA":
@@ -1004,7 +1004,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
      SetValue(PartnerIdProperty, nemzetkoziPartnerEntity.Id);
      SetValue(PartnerNevProperty, nemzetkoziPartnerEntity.Nev);
      // feladói környezetben a feladó szervezet neve mindig a bejelentkezett felhasználó neve
-     if (this.CimadatTipus == NemzetkoziPartnerEllenorzes.CimadatTipus.Feladoi)
+     if (this.CimadatTipus == Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.Feladoi)
      {
       SetValue(SzervezetNevProperty, App.Current.AktualisFelhasznalo.FelhasznaloNev);
      }
@@ -1083,20 +1083,20 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
     bool ErvenyesPartner = false;
     if (this.Cimadat != null && this.Cimadat.ErvenyesCimadat())
     {
-     Func<NemzetkoziPartnerEllenorzes.EllenorzesTipus> ellenorzesTipusFactory = () =>
+     Func<Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus> ellenorzesTipusFactory = () =>
      {
       switch (this.AktualisUzemmod)
       {
        case Uzemmod.ImportPartnerModositas:
         // Uses EllenorzesTipus.Import here, while the PartnerKod rule maps the same mode to
         // ImportPartnerModositas.
-        return NemzetkoziPartnerEllenorzes.EllenorzesTipus.Import;
+        return Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.Import;
        case Uzemmod.UjPartnerRogzites:
-        return NemzetkoziPartnerEllenorzes.EllenorzesTipus.UjPartner;
+        return Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.UjPartner;
        case Uzemmod.Modositas:
-        return NemzetkoziPartnerEllenorzes.EllenorzesTipus.Modositas;
+        return Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.Modositas;
        default:
-        return NemzetkoziPartnerEllenorzes.EllenorzesTipus.Alapertelmezett;
+        return Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.Alapertelmezett;
       }
      };
 
@@ -1111,7 +1111,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
    /// </summary>
    /// <param name="EllenorzesTipus"></param>
    /// <returns></returns>
-   public Boolean ErvenyesPartnerAdatok(NemzetkoziPartnerEllenorzes.EllenorzesTipus EllenorzesTipus)
+   public Boolean ErvenyesPartnerAdatok(Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus EllenorzesTipus)
    {
     return NemzetkoziPartnerEllenorzes.ErvenyesPartnerAdat(GetPartnerEntity(), EllenorzesTipus);
    }

@@ -103,7 +103,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
   /// Ugyfeladat flags decide whether those fields are taken from the partner register when a
   /// partner is loaded.
   /// </summary>
-  public ucNemzetkoziPartnerAdatokViewModel(NemzetkoziPartnerEllenorzes.CimadatTipus cimadatTipusa, Uzemmod uzemmod,
+  public ucNemzetkoziPartnerAdatokViewModel(Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus cimadatTipusa, Uzemmod uzemmod,
     NemzetkoziPartnerEntity nemzetkoziPartnerEntity, NemzetkoziCimekEntity nemzetkoziCimekEntity,
     bool ugyfeladat1InicializalasAPartnerTorzsbol, bool ugyfeladat2InicializalasAPartnerTorzsbol, bool kuldemenyRogzitesModositas)
   {
@@ -170,7 +170,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
      }
 
      // feladói környezetben a feladó szervezet neve mindig a bejelentkezett felhasználó neve
-     if (cimadatTipusa == NemzetkoziPartnerEllenorzes.CimadatTipus.Feladoi && Partner != null)
+     if (cimadatTipusa == Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.Feladoi && Partner != null)
      {
       Partner.SzervezetNev = App.Current.AktualisFelhasznalo.FelhasznaloNev;
       SzervezetNevIsEnabled = false;

@@ -907,7 +907,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
         /// </summary>
         private void ImportMemoryClean()
         {
-            PartnerEllenorzes.ImportalandoPartnerekClear();
+            Logic.PartnerEllenorzes.ImportalandoPartnerekClear();
             if (_partnerLock.isLocked())
             {
                 _partnerLock.release();
@@ -933,7 +933,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
 
                 // The deleted rows are also taken out of the checker's registered batch. That way
                 // later checks no longer see them.
-                NemzetkoziPartnerEllenorzes.ImportValtozasokAtvezetese(
+                Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.ImportValtozasokAtvezetese(
                     new ImportPartnerValtozasAtvezeto(null, KivalasztottImportTetelek)
                     );
 
@@ -1181,7 +1181,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
 
             // Changes are pushed into the checker's registered batch before re-checking. Otherwise
             // checks would still compare against the old values.
-            NemzetkoziPartnerEllenorzes.ImportValtozasokAtvezetese(
+            Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.ImportValtozasokAtvezetese(
                 new ImportPartnerValtozasAtvezeto(modositottSorok, null)
                 );
 
@@ -1495,7 +1495,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
             {
                 // The whole batch is registered before the checks start. Each row check can then
                 // see every other row of the import.
-                NemzetkoziPartnerEllenorzes.SetImportalandoPartnerek(
+                Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.SetImportalandoPartnerek(
                     _importBgPartnerTetelek.Select(ibp =>
                     {
                         NemzetkoziPartnerEntity pe = new NemzetkoziPartnerEntity();

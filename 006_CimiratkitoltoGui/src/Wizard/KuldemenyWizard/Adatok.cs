@@ -82,7 +82,7 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard
         #region fields
 
         private CimiratNyomtatasBeallitas _CimiratBeallitasok;
-		private Alapbeallitasok _alapbeallitasok;
+		private Cimiratkitolto.Model.Alapbeallitasok _alapbeallitasok;
         private BeallitasokManager _beallitasokManager;
         private NemzetkoziFeladojegyzek _feladojegyzek;
         private NemzetkoziPartnerEntity _importPartner;
@@ -144,7 +144,7 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard
 		/// Loaded once on first read and cached; Finish saves through the same manager, so that
 		/// field is set by this getter before Finish uses it.
 		/// </summary>
-		public Alapbeallitasok Alapbeallitasok
+		public Cimiratkitolto.Model.Alapbeallitasok Alapbeallitasok
         {
 			get
 			{

@@ -1129,7 +1129,7 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard
             {
                 MainWindow.Alert(new Telerik.Windows.Controls.DialogParameters()
                 {
-                    Content = DialogService.HyperlinkDialogs.TrackingNumber(Lokalizacio.Instance.GetUIString("RAGSZAM_ELFOGYOTT"))
+                    Content = Services.DialogService.HyperlinkDialogs.TrackingNumber(Lokalizacio.Instance.GetUIString("RAGSZAM_ELFOGYOTT"))
                 });
                 return false;
             }
