@@ -6,7 +6,6 @@ using Cimiratkitolto.Logic.Common;
 using Telerik.Windows.Controls;
 using Cimiratkitolto.Logic.UgyfelFajl;
 using System.Collections.Concurrent;
-using Cimiratkitolto.Logic.Model;
 
 namespace Cimiratkitolto.Gui
 {

@@ -6,7 +6,6 @@ using Telerik.Windows.Controls;
 using Cimiratkitolto.Gui.ViewModel;
 using Cimiratkitolto.Logic.Common;
 using Cimiratkitolto.Logic;
-using Cimiratkitolto.Gui.Common.ImplicitStyles;
 using System.Windows.Controls;
 using Microsoft.Win32;
 using Cimiratkitolto.Gui.Services.DialogService;

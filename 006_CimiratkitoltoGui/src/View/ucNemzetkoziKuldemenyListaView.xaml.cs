@@ -1,5 +1,4 @@
 using Cimiratkitolto.Gui.Controls;
-using Cimiratkitolto.Gui.View.Common;
 using Cimiratkitolto.Gui.ViewModel;
 using Cimiratkitolto.Gui.ViewModel.Nemzetkozi;
 using Cimiratkitolto.Logic;

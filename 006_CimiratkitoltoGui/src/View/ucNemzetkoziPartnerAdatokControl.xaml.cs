@@ -1,4 +1,3 @@
-using Cimiratkitolto.Gui.View.Common;
 using Cimiratkitolto.Gui.ViewModel.Nemzetkozi;
 using Telerik.Windows.Controls;
 using System;

@@ -1,4 +1,3 @@
-using Cimiratkitolto.Gui.ViewModel.Eszkozok;
 using System.Windows;
 using System.Windows.Controls;
 

@@ -328,7 +328,7 @@ namespace Cimiratkitolto.Gui.ViewModel
 				// A database round trip happens only when a list is already loaded or the register
 				// is not closed, and only when another user of the same company is logged in
 				// (checked at 324). Otherwise the in-memory register is trusted.
-				if (kuldemenyek != null || feladoJegyzek.Allapot != FeladojegyzekAllapot.LEZART)
+				if (kuldemenyek != null || feladoJegyzek.Allapot != FeladojegyzekAllapot.Lezart)
 				{
 					using (var uow = new UnitOfWorkLocalDb())
 					{
@@ -701,7 +701,7 @@ namespace Cimiratkitolto.Gui.ViewModel
 		private bool CheckJegyzekAndKuldemenyAfterReload(List<Kuldemeny> vizsgaltKuldemenyek)
 		{
 			var dp = new DialogParameters();
-			if (feladoJegyzek.Allapot == FeladojegyzekAllapot.LEZART)
+			if (feladoJegyzek.Allapot == FeladojegyzekAllapot.Lezart)
 			{
 				dp = new DialogParameters();
 				dp.Content = Lokalizacio.Instance.GetUIString("CONCURR_JEGYZEK_LEZARVA");
@@ -1634,7 +1634,7 @@ namespace Cimiratkitolto.Gui.ViewModel
 			}
 
 			// A reopened register gets a shipment forecast instead of a new pickup order.
-			if (FeladoJegyzek.Allapot == FeladojegyzekAllapot.KINYITOTT)
+			if (FeladoJegyzek.Allapot == FeladojegyzekAllapot.Nyitott)
 			{
 				OnSzallitasElorejelzesRequested();
 				return;

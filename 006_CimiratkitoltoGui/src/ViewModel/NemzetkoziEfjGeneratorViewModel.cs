@@ -37,7 +37,7 @@ namespace Cimiratkitolto.Gui.ViewModel
             // Fields are set directly here so that no change notifications or validation fire
             // while the view model is being built.
             _csatorna = EfjBeallitasok.Csatorna;
-            _emailCsatorna = EfjBeallitasok.Csatorna == EfjCsatorna.EMAIL;
+            _emailCsatorna = EfjBeallitasok.Csatorna == EfjCsatorna.Email;
             // The subject is fixed at construction. Later changes to the sender or to the list do
             // not update it.
             _targy = GetTargy();
@@ -107,7 +107,7 @@ namespace Cimiratkitolto.Gui.ViewModel
                 RuleResult result = new RuleResult();
                 // A missing sender counts only on the e-mail channel; changing Csatorna does not
                 // re-run this rule.
-                if (this.Csatorna == EfjCsatorna.EMAIL && string.IsNullOrEmpty(FeladoEmail))
+                if (this.Csatorna == EfjCsatorna.Email && string.IsNullOrEmpty(FeladoEmail))
                 {
                     result.AddError(Lokalizacio.Instance.GetUIString("HIANYZO_EMAIL_CIM"));
                 }
@@ -185,7 +185,7 @@ namespace Cimiratkitolto.Gui.ViewModel
                     // Channel changes are written through to the settings at once, and
                     // IsEmailEnabled is notified because it derives from the channel.
                     EfjBeallitasok.Csatorna = this._csatorna;
-                    _emailCsatorna = EfjBeallitasok.Csatorna == EfjCsatorna.EMAIL;
+                    _emailCsatorna = EfjBeallitasok.Csatorna == EfjCsatorna.Email;
                     OnPropertyChanged("Csatorna");
                     OnPropertyChanged("IsEmailEnabled");
                 }

@@ -292,7 +292,7 @@ namespace Cimiratkitolto.Gui.ViewModel
             // Remembered so LoadKuldemenyek restores this selection after the wizard; nothing in
             // the shown code clears it again.
             _selectedItems = GetSelectedItems();
-            OnKuldemenyVarazsloRequested(KuldemenyWizard.KuldemenyWizardMode.Modositas, _kivalasztottKuldemeny.GetEntity());
+            OnKuldemenyVarazsloRequested(KuldemenyWizardMode.Modositas, _kivalasztottKuldemeny.GetEntity());
         }
 
         public RelayCommand TorlesCommand
@@ -330,7 +330,7 @@ namespace Cimiratkitolto.Gui.ViewModel
         {
             DialogParameters dp = new DialogParameters();
             //HA atfordult a LEZÁRT állapotúra a jegyzék
-            if (feladoJegyzek.Allapot == FeladojegyzekAllapot.LEZART)
+            if (feladoJegyzek.Allapot == FeladojegyzekAllapot.Lezart)
             {
                 dp = new DialogParameters();
                 dp.Content = Lokalizacio.Instance.GetUIString("CONCURR_JEGYZEK_LEZARVA");
@@ -588,7 +588,7 @@ namespace Cimiratkitolto.Gui.ViewModel
             // The check before the wizard shows its message (IsSilent false); the inverse wizard
             // below checks silently.
             SetVanElerhetoRagszam(false);
-            OnKuldemenyVarazsloRequested(KuldemenyWizard.KuldemenyWizardMode.Uj);
+            OnKuldemenyVarazsloRequested(KuldemenyWizardMode.Uj);
             UpdateDarabszamok();
         }
 
@@ -599,7 +599,7 @@ namespace Cimiratkitolto.Gui.ViewModel
 
         public event NemzetkoziKuldemenyVarazsloRequestHandler KuldemenyVarazsloRequested;
 
-        private void OnKuldemenyVarazsloRequested(KuldemenyWizard.KuldemenyWizardMode pType, NemzetkoziKuldemenyEntity pItem = null)
+        private void OnKuldemenyVarazsloRequested(KuldemenyWizardMode pType, NemzetkoziKuldemenyEntity pItem = null)
         {
             if (KuldemenyVarazsloRequested != null)
                 KuldemenyVarazsloRequested(this, new NemzetkoziKuldemenyWizardModel.NemzetkoziKuldemenyWizardRequestArgs()
@@ -760,7 +760,7 @@ namespace Cimiratkitolto.Gui.ViewModel
                 }
             }
             SetVanElerhetoRagszam(true);
-            OnKuldemenyVarazsloRequested(KuldemenyWizard.KuldemenyWizardMode.PlusInverz, _kivalasztottKuldemeny.GetEntity());
+            OnKuldemenyVarazsloRequested(KuldemenyWizardMode.PlusInverz, _kivalasztottKuldemeny.GetEntity());
             UpdateDarabszamok();
         }
 
@@ -804,7 +804,7 @@ namespace Cimiratkitolto.Gui.ViewModel
                 }
             }
             SetVanElerhetoRagszam(false);
-            OnKuldemenyVarazsloRequested(KuldemenyWizard.KuldemenyWizardMode.TovabbiCsomag, _kivalasztottKuldemeny.GetEntity());
+            OnKuldemenyVarazsloRequested(KuldemenyWizardMode.TovabbiCsomag, _kivalasztottKuldemeny.GetEntity());
             UpdateDarabszamok();
         }
 
@@ -1329,7 +1329,7 @@ namespace Cimiratkitolto.Gui.ViewModel
 
             // An open list goes to the shipping forecast; any other state goes to the shipping
             // order.
-            if (FeladoJegyzek.Allapot == FeladojegyzekAllapot.NYITOTT)
+            if (FeladoJegyzek.Allapot == FeladojegyzekAllapot.Nyitott)
             {
                 OnSzallitasElorejelzesRequested();
             }
@@ -2035,7 +2035,7 @@ namespace Cimiratkitolto.Gui.ViewModel
                 ObservableCollection<NemzetkoziKuldemeny> loadRes = null;
                 // A closed list is read from the database only if items were already loaded; on
                 // the first load of a closed list this block is skipped and loadRes stays null.
-                if (kuldemenyek != null || feladoJegyzek.Allapot != FeladojegyzekAllapot.LEZART)
+                if (kuldemenyek != null || feladoJegyzek.Allapot != FeladojegyzekAllapot.Lezart)
                 {
                     using (UnitOfWorkLocalDb uow = new UnitOfWorkLocalDb())
                     {

@@ -16,7 +16,6 @@ using Cimiratkitolto.Model;
 using Telerik.Windows.Controls;
 using WPFLocalizeExtension.Engine;
 using System.Windows.Forms;
-using Cimiratkitolto.Gui.ViewModel.Nyomtatvanyok;
 
 namespace Cimiratkitolto.Gui.ViewModel
 {

@@ -1,9 +1,8 @@
 using Cimiratkitolto.DataRepository;
-using Cimiratkitolto.Gui.Wizard;
+using KuldemenyWizard = Cimiratkitolto.Gui.Wizard.KuldemenyWizard;
 using Cimiratkitolto.Logic;
 using Cimiratkitolto.Logic.Common;
 using Cimiratkitolto.Model;
-using EcsGeneral.Contracts;
 using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;

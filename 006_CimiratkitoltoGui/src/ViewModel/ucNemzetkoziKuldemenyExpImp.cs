@@ -12,7 +12,6 @@ using System.Drawing.Printing;
 using Telerik.Windows.Controls;
 using System.Windows.Forms;
 using Cimiratkitolto.Logic;
-using Cimiratkitolto.Gui.ViewModel.Cimirat.Nemzetkozi;
 using System.Collections;
 using Cimiratkitolto.Logic.Common;
 using Cimiratkitolto.Gui.ViewModel.Kereses;

@@ -18,7 +18,6 @@ using Telerik.Windows.Controls;
 using Cimiratkitolto.DataRepository;
 using Cimiratkitolto.Model.Nemzetkozi;
 using Cimiratkitolto.Gui.Services;
-using Cimiratkitolto.Logic.Common.Address;
 
 namespace Cimiratkitolto.Gui.ViewModel
 {

@@ -9,7 +9,6 @@ using System.Linq;
 using System.Windows;
 using System.Windows.Controls;
 using Telerik.Windows.Controls;
-using Cimiratkitolto.Model.ModellHelper;
 
 namespace Cimiratkitolto.Gui.ViewModel
 {

@@ -1,6 +1,5 @@
 using System.Windows;
 using System.Windows.Forms;
-using Cimiratkitolto.Gui.Behaviours;
 using Cimiratkitolto.Gui.View;
 using Cimiratkitolto.Gui.ViewModel;
 using Telerik.Windows.Controls;

@@ -1,9 +1,5 @@
 using System.Windows.Controls;
-using Cimiratkitolto.Logic.Interface.Hibakezeles;
 using Cimiratkitolto.Gui.ViewModel.Beallitasok;
-using Cimiratkitolto.Model.Controls;
-using Cimiratkitolto.Logic.DbService;
-using Cimiratkitolto.Logic.Enum;
 
 namespace Cimiratkitolto.Gui.View.Beallitasok
 {

@@ -1,7 +1,5 @@
 using System.Windows;
 using System.Windows.Controls;
-using Cimiratkitolto.Gui.Resources;
-using Cimiratkitolto.Model.Controls;
 using Cimiratkitolto.Gui.Controls;
 
 namespace Cimiratkitolto.Gui.View.Beallitasok

@@ -1,8 +1,5 @@
 using Cimiratkitolto.Logic.Common;
-using Cimiratkitolto.Logic.Data;
-using Cimiratkitolto.Logic.DbService;
 using Cimiratkitolto.Model;
-using Cimiratkitolto.Model.Controls;
 using Microsoft.Win32;
 using System.Windows;
 using System.Windows.Controls;

@@ -1,12 +1,7 @@
 using System.Windows;
 using System.Windows.Controls;
 using Cimiratkitolto.Gui.ViewModel.JegyzekNyitas;
-using Cimiratkitolto.Logic.DbService;
-using Cimiratkitolto.Logic.Enum;
-using Cimiratkitolto.Model.KeresesiParameterek;
-using Cimiratkitolto.Logic.Interface.Hibakezeles;
 using Telerik.Windows.Controls;
-using Cimiratkitolto.Gui.View.Controls;
 
 namespace Cimiratkitolto.Gui.View.JegyzekNyitas
 {

@@ -1,10 +1,6 @@
 using System.Windows;
 using System.Windows.Controls;
 using Cimiratkitolto.Gui.ViewModel.JegyzekNyitas;
-using Cimiratkitolto.Logic.DbService;
-using Cimiratkitolto.Logic.Enum;
-using Cimiratkitolto.Model.KeresesiParameterek;
-using Cimiratkitolto.Logic.Interface.Hibakezeles;
 using Telerik.Windows.Controls;
 
 namespace Cimiratkitolto.Gui.View.JegyzekNyitas

@@ -1,10 +1,6 @@
 using System.Windows.Controls;
-using Cimiratkitolto.Logic.Interface.Hibakezeles;
-using Cimiratkitolto.Logic.DbService;
-using Cimiratkitolto.Gui.ViewModel.PartnerAdatok;
 using System.Windows;
 using Telerik.Windows.Controls;
-using Cimiratkitolto.Gui.Windows;
 
 namespace Cimiratkitolto.Gui.View.Kereses
 {

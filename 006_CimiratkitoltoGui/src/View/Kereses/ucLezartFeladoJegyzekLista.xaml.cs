@@ -1,18 +1,10 @@
 using System.Windows.Controls;
 using System.Windows;
-using Cimiratkitolto.Logic.Interface.Hibakezeles;
 using Cimiratkitolto.Logic.Common;
-using Cimiratkitolto.Logic.DbService;
 using Telerik.Windows.Controls.GridView;
 using telerik = Telerik.Windows.Controls;
-using Cimiratkitolto.Model.Tetelek;
 using Cimiratkitolto.Gui.Controls;
-using Cimiratkitolto.Logic.Helpers;
-using Cimiratkitolto.Model.Controls;
 using Telerik.Windows.Controls.ChartView;
-using Cimiratkitolto.Gui.View.Controls;
-using Cimiratkitolto.Logic.HibaKezeles;
-using Cimiratkitolto.Model.Kereses;
 
 namespace Cimiratkitolto.Gui.View.Kereses
 {

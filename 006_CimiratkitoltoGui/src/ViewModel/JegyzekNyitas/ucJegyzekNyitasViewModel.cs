@@ -66,8 +66,8 @@ namespace Cimiratkitolto.Gui.ViewModel.JegyzekNyitas
                 _feladojegyzek = new Feladojegyzek();
                 FeladasDatum = DateTime.Now;
 
-                _feladojegyzek.Allapot = FeladojegyzekAllapot.Szalitasra_Vart;
-                _feladojegyzek.EfjStatus = EfjAllapot.KeszenAll;
+                _feladojegyzek.Allapot = FeladojegyzekAllapot.Nyitott;
+                _feladojegyzek.EfjStatus = EfjAllapot.Nincs;
                 _feladojegyzek.IsLehivasos = pIsLehivas;
                 _feladojegyzek.Nyitas = DateTime.Now;
 

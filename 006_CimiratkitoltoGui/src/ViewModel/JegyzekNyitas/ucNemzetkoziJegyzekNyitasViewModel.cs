@@ -1,8 +1,6 @@
-using Cimiratkitolto.Gui.ViewModel.Partner;
 using Cimiratkitolto.Logic;
 using Cimiratkitolto.Logic.Common;
 using Cimiratkitolto.Model;
-using Cimiratkitolto.Model.Common;
 using ClsStr1;
 #region Using
 using MvvmValidation;
@@ -109,7 +107,7 @@ namespace Cimiratkitolto.Gui.ViewModel.JegyzekNyitas
                 // The posting date starts as now; validation later requires it to be today or
                 // later.
                 this.FeladasDatum = DateTime.Now;
-                _feladojegyzek.Allapot = FeladojegyzekAllapot.Uj;
+                _feladojegyzek.Allapot = FeladojegyzekAllapot.Nyitott;
                 _feladojegyzek.EfjStatus = EfjAllapot.Nincs;
                 _feladojegyzek.IsLehivasos = pIsLehivas;
                 _feladojegyzek.Nyitas = DateTime.Now;

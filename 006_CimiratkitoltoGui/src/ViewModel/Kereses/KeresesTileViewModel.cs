@@ -1,13 +1,7 @@
 using System;
-using Cimiratkitolto.Gui.ViewModel.Kereses.Lfj;
 using Cimiratkitolto.Logic;
 using Cimiratkitolto.Logic.Efj;
 using Cimiratkitolto.Model;
-using Cimiratkitolto.Gui.ViewModel.Ugyfelrendelkezes;
-using Cimiratkitolto.Gui.ViewModel.Exportimport;
-using Cimiratkitolto.Gui.ViewModel.Kereses.Nemzetkozi;
-using Cimiratkitolto.Gui.ViewModel.Ugyfelrendelkezes.Nemzetkozi;
-using Cimiratkitolto.Gui.ViewModel.Exportimport.Nemzetkozi;
 using Cimiratkitolto.Gui.Wizard.SzallitasRendelesWizard;
 
 namespace Cimiratkitolto.Gui.ViewModel.Kereses

@@ -1,7 +1,6 @@
 using Cimiratkitolto.DataRepository;
 using Cimiratkitolto.Logic;
 using Cimiratkitolto.Logic.Common;
-using Cimiratkitolto.Logic.Contracts;
 using Cimiratkitolto.Logic.Efj;
 using Cimiratkitolto.Logic.Nyomtatvanyok;
 using Cimiratkitolto.Logic.PdfTools;

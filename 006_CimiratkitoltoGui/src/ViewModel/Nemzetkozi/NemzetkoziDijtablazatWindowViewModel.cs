@@ -1,4 +1,3 @@
-using Cimiratkitolto.Gui.Common.Abstract;
 using Cimiratkitolto.Logic;
 using Cimiratkitolto.Logic.Common;
 using Cimiratkitolto.Model;

@@ -6,7 +6,6 @@ using System.Windows.Controls;
 using System.ComponentModel;
 using System.Windows.Threading;
 
-using Cimiratkitolto.Gui.ViewModel.Common;
 using Cimiratkitolto.Model;
 using Cimiratkitolto.Model.Nemzetkozi;
 using Cimiratkitolto.Logic;

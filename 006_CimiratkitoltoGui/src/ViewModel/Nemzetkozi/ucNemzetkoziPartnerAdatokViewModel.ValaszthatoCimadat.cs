@@ -1,7 +1,5 @@
-using Cimiratkitolto.Gui.Comparer;
 using Cimiratkitolto.Logic;
 using Cimiratkitolto.Logic.Common;
-using Cimiratkitolto.Logic.Grid.FilterControl;
 using Cimiratkitolto.Logic.Nemzetkozi;
 using Cimiratkitolto.Model;
 using Cimiratkitolto.Model.Nemzetkozi;

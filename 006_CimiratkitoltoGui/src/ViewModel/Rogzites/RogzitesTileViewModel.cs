@@ -13,14 +13,9 @@ using System.Threading.Tasks;
 using System.Windows.Controls;
 using Telerik.Windows.Controls;
 using Telerik.Windows.Controls.Docking;
-using Cimiratkitolto.Logic.Nyomtatas;
-using Cimiratkitolto.Gui.DataExchange;
 using Cimiratkitolto.Gui.Wizard.SzallitasRendelesWizard;
 using Cimiratkitolto.Gui.Wizard.WizardControl;
-using Cimiratkitolto.Logic.EgyszerusitettVam;
 using Cimiratkitolto.Logic.Efj;
-using Cimiratkitolto.Gui.Wizard.EfjGenerator;
-using Cimiratkitolto.Logic.EgyszerusitettVam.Impl;
 
 namespace Cimiratkitolto.Gui.ViewModel.Rogzites
 {

@@ -7,29 +7,18 @@ using System.Linq;
 using System.Windows.Shell;
 using System.Windows.Threading;
 using Cimiratkitolto.DataRepository;
-using Cimiratkitolto.DataRepository.Helper;
 using Cimiratkitolto.Model;
 using Cimiratkitolto.Model.Nemzetkozi;
 using Cimiratkitolto.Logic;
-using Cimiratkitolto.Logic.Alapadatok;
 using Cimiratkitolto.Logic.Common;
-using Cimiratkitolto.Logic.Common.Macro;
-using Cimiratkitolto.Logic.IPFramework;
-using Cimiratkitolto.Gui.Common;
 using Cimiratkitolto.Gui.Controls;
 using Cimiratkitolto.Gui.ViewModel;
 using Cimiratkitolto.Gui.ViewModel.Nemzetkozi;
 using Cimiratkitolto.Gui.Wizard.WizardControl;
-using Cimiratkitolto.Model.Interfaces;
-using Cimiratkitolto.Gui.Windows.ReferenciaSzerkesztesDialog;
-using Cimiratkitolto.Gui.Wizard.KuldemenyWizard.Model.Feladojegyzek;
-using Cimiratkitolto.Model.Enums;
-using Cimiratkitolto.Logic.EVIEMenetterv;
 using Cimiratkitolto.Gui.Wizard.KuldemenyWizard.View;
 using ClsStr1;
 using ZallaZa.DralaTo;
 using System.Windows;
-using Cimiratkitolto.Logic.Common.Enums;
 
 namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard
 {

@@ -1,5 +1,4 @@
 using Cimiratkitolto.Gui.ViewModel;
-using Cimiratkitolto.Gui.Wizard.KuldemenyWizard.Entities;
 using Cimiratkitolto.Gui.Wizard.WizardControl.Models;
 using Cimiratkitolto.Logic.Common;
 using MvvmValidation;

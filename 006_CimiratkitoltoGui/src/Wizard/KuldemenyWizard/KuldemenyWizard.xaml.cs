@@ -1,5 +1,3 @@
-using Cimiratkitolto.Gui.Utils;
-using Cimiratkitolto.Gui.Utils.Visual;
 using Cimiratkitolto.Gui.Wizard.WizardControl;
 using Cimiratkitolto.Logic.Common;
 using System.Windows.Controls;

@@ -1,7 +1,6 @@
 using System.Collections.Generic;
 using Cimiratkitolto.Gui.ViewModel;
 using Cimiratkitolto.Gui.Wizard.KuldemenyWizard.Model;
-using Cimiratkitolto.Gui.Wizard.KuldemenyWizard.Model.Feladojegyzek;
 using Cimiratkitolto.Gui.Wizard.WizardControl;
 using Cimiratkitolto.Model;
 using Cimiratkitolto.Logic;

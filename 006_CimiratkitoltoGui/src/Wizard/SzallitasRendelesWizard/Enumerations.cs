@@ -1,5 +1,4 @@
 using System;
-using Cimiratkitolto.Model.Entity.Azonosito;
 
 namespace Cimiratkitolto.Gui.Wizard.SzallitasRendelesWizard
 {

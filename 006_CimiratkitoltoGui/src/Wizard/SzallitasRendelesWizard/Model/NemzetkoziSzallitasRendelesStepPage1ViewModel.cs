@@ -7,7 +7,6 @@ using Cimiratkitolto.Gui.Wizard.WizardControl.Models;
 using System.Collections.ObjectModel;
 using Cimiratkitolto.Gui.ViewModel.JegyzekNyitas;
 using Cimiratkitolto.Model;
-using Cimiratkitolto.Gui.Alapadatok.Model;
 namespace Cimiratkitolto.Gui.Wizard.SzallitasRendelesWizard.Model
 {
     /// <summary>
