@@ -1,5 +1,8 @@
 -- Schema of the shared global database (Global.dat): master data, addresses, users, sessions and
--- locks. GlobalDatabaseTemplate.dat is made from this file (see the DatabaseTemplates tests).
+-- locks. GlobalDatabaseTemplate.dat is made from this file.
+-- DatabaseTemplates.resx embeds GlobalDatabaseTemplate.dat; after a change here, make it anew, e.g. with
+--   python3 -c "import sqlite3,sys; sqlite3.connect(sys.argv[2]).executescript(open(sys.argv[1]).read())" Global.sql GlobalDatabaseTemplate.dat
+-- (delete the old file first). A test (tests/.../DataRepository) checks that the two match.
 -- The Verzio row marks the template as current for the global migrations (SetupHelper).
 
 PRAGMA page_size = 1024;
@@ -50,6 +53,7 @@ CREATE TABLE [sclsKorzetSzam] ([sKorzet] NVARCHAR (20) PRIMARY KEY NOT NULL, [lH
 
 CREATE TABLE [sclsTipusXSzolg] ([Id] INTEGER PRIMARY KEY AUTOINCREMENT NOT NULL, [sKuldTipus] NVARCHAR (20), [iHossz] INTEGER NOT NULL DEFAULT 0, [sOrszKod] NVARCHAR (10), [bCsakKezb] BIT NOT NULL DEFAULT 0, [sSzolg] NVARCHAR (20), [iKezelesiMod] INTEGER NOT NULL DEFAULT 0, [sPTermek] NVARCHAR (20), [sErtRelacio] NVARCHAR (10), [sSzolgViszony] NVARCHAR (20), [sAlapertKSz] NVARCHAR (200), [sKotKSz] NVARCHAR (200), [sErtPosta] NVARCHAR (20), [sNev] NVARCHAR (100), [sEgysRakTip] NVARCHAR (20), [sFormat] NVARCHAR (100), [sMVKO] NVARCHAR (20), [sFormatOld] NVARCHAR (100), [bAlapszValaszt] BIT NOT NULL DEFAULT 0, [sValKSz] NVARCHAR (500));
 
-CREATE TABLE [sclsBOFelsorolasok] ([sLista] NVARCHAR (50) NOT NULL, [sKod] NVARCHAR (20) NOT NULL, [sNev] NVARCHAR (100), [sRovNev] NVARCHAR (50), [sParam] NVARCHAR (100), PRIMARY KEY ([sLista], [sKod]));
+CREATE TABLE [sclsBOFelsorolasok] ([Id] INTEGER PRIMARY KEY AUTOINCREMENT NOT NULL, [sLista] NVARCHAR (50) NOT NULL, [sKod] NVARCHAR (20) NOT NULL, [sNev] NVARCHAR (100), [sRovNev] NVARCHAR (50), [sParam] NVARCHAR (100));
+CREATE UNIQUE INDEX [sclsBOFelsorolasok_uc_ListaKod] ON [sclsBOFelsorolasok] ([sLista], [sKod]);
 
 INSERT INTO [Beallitasok] ([Kulcs], [Ertek]) VALUES ('Verzio', '8.25.3.2');

@@ -1,7 +1,10 @@
 -- Schema of a company's local database (written by AdatbazisManager.CreateNewLocalDatabse) and of
 -- the archive database (CreateNewArchiveDatabase), which is opened through the same
--- LocalDataContext and altered by the same migrations. LocalDatabaseTemplate.dat and
--- ArchiveTemplate.dat are made from this file (see the DatabaseTemplates tests).
+-- LocalDataContext and altered by the same migrations. LocalDatabaseTemplate.dat (the
+-- resource of both LocalDatabaseTemplate and ArchiveTemplate) is made from this file.
+-- DatabaseTemplates.resx embeds LocalDatabaseTemplate.dat; after a change here, make it anew, e.g. with
+--   python3 -c "import sqlite3,sys; sqlite3.connect(sys.argv[2]).executescript(open(sys.argv[1]).read())" Local.sql LocalDatabaseTemplate.dat
+-- (delete the old file first). A test (tests/.../DataRepository) checks that the two match.
 -- The Verzio row marks the template as current for MigracioManager, which skips every step
 -- whose target version is lower.
 
