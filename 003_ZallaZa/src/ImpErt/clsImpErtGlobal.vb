@@ -105,7 +105,7 @@ Namespace ImpErt
                 ' 0) and the same country code is returned at once. Otherwise the last matching
                 ' entry with an empty country code is returned, so table order decides between
                 ' such entries.
-                For Each sc As sclsTipusXSzolg In POB.clsPOBGlobal.gsocolTipusXSzolg
+                For Each sc As sclsTipusXSzolg In POB.clsPOBGlobal.gsocolTipusXSzolg.Values
                     If sc.sKuldTipus = sKuldTipus And (sc.iHossz = iHossz Or iHossz = 0) Then
                         If sc.sOrszKod = sOrszKod Then
                             Return sc

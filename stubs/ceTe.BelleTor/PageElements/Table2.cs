@@ -94,7 +94,7 @@ namespace ceTe.BelleTor.PageElements
                         cellHeight += heights[i];
                         for (int c = column; c < column + columnSpan; c++) taken.Add(((long)i << 32) | (uint)c);
                     }
-                    float left = x + SpanWidth(0, column), cellWidth = SpanWidth(column, columnSpan);
+                    float left = x + (column == 0 ? 0 : SpanWidth(0, column)), cellWidth = SpanWidth(column, columnSpan);
                     DrawCell(gfx, cell, left, top, cellWidth, cellHeight);
                     column += columnSpan;
                 }

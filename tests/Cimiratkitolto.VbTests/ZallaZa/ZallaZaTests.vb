@@ -1,0 +1,208 @@
+Imports System.Data.SQLite
+Imports System.IO
+Imports Cimiratkitolto.DataRepository
+Imports Cimiratkitolto.Model
+Imports ZallaZa
+Imports ZallaZa.DralaTo
+Imports ZallaZa.ImpErt
+
+''' <summary>
+''' Global.dat and the company's database (Teszt.dat), made from 008's templates under the folder
+''' that |DataDirectory| points at (adatbazisok), as the program keeps them.
+''' </summary>
+Public Class ZallaZaAdatbazis
+    Implements IDisposable
+
+    Public ReadOnly Mappa As String = Path.Combine(Path.GetTempPath(), "zz_" & Guid.NewGuid().ToString("N"))
+    Public ReadOnly Globalis As String
+    Public ReadOnly Lokalis As String
+
+    Public Sub New()
+        Directory.CreateDirectory(Path.Combine(Mappa, "adatbazisok"))
+        AppDomain.CurrentDomain.SetData("DataDirectory", Mappa)
+        Globalis = Fajl("Global.dat")
+        Lokalis = Fajl("Teszt.dat")
+        Dim oManager As New AdatbazisManager()
+        oManager.CreateNewGlobalDatabase(Globalis)
+        oManager.CreateNewLocalDatabse(Lokalis, True)
+        Config.Database.LocalDbFileName = "Teszt.dat"
+        FelhasznaloEntity.AktualisFelhasznalo = New FelhasznaloEntity With {.Azonosito = "T1", .AdatFajl = "Teszt.dat", .UgyfelKod = "ABC"}
+        Using oUow As New UnitOfWorkGlobalDb()
+            LockManager.Session = oUow.SessionRepo.SessionStart()
+            oUow.Commit()
+        End Using
+        ' The service catalogue: a business parcel with three variants and bulky handling (K_TER).
+        Sql(Globalis, "INSERT INTO sclsSzolgaltatas (sSzolgId, sNev, sRovNev, iKezelesiMod, sErtRelacio) VALUES ('A_175_UZL', 'Üzleti csomag', 'UZL', 2, 'B')")
+        Sql(Globalis, "INSERT INTO sclsKulonSzolg (sKSzolgId, sSzolgCsopKod, sNev, sKSzolgKod, sAlapKSzolg, sKizartKSzolgok, sErtRelacio, sCsereKSzolgok, sTartKSzolgok, sCimDijKisero) VALUES ('K_TER', 'A_175', 'Terjedelmes', 'TER', '', '', 'B', '', '', '1')")
+        Sql(Globalis, "INSERT INTO sclsKulonSzolg (sKSzolgId, sSzolgCsopKod, sNev, sKSzolgKod, sAlapKSzolg, sKizartKSzolgok, sErtRelacio, sCsereKSzolgok, sTartKSzolgok, sCimDijKisero) VALUES ('K_ORZ', 'A_175', 'Őrzés', 'ORZ', '', '', 'B', '', '', '1')")
+        For Each sValtozat As String In {"V_UZL_1", "V_UZL_2", "V_UZL_3"}
+            Sql(Globalis, "INSERT INTO sclsSzolgValtozat (sValtozatId, sNev, sSzolg, sAlapKSzolg, sValKSzolgok) VALUES (@p0, @p0, 'A_175_UZL', '', 'K_TER,K_ORZ')", sValtozat)
+        Next
+        Sql(Globalis, "INSERT INTO sclsTipusXSzolg (sKuldTipus, iHossz, sOrszKod, sSzolg, sEgysRakTip, sErtRelacio) VALUES ('PN', 13, '', 'A_175_UZL', 'CS', 'B')")
+        ' The customer's agreement with its tariff and tracking-number range, loaded the way a
+        ' customer file is.
+        Using oUow As New UnitOfWorkLocalDb()
+            Dim oAdat As New IrasvedettAdatEntity With {.FajlNev = "teszt.ugyfelfajl", .BetoltesDatuma = Date.Now, .EloallitasDatuma = Date.Now, .LetoltesDatuma = Date.Now, .TorzsadatVerziok = New List(Of TorzsadatVerziokEntity)}
+            Dim oMegall As TorzsadatVerziokEntity = Verzio(oAdat, TorzsadatVerzioTipus.Megallapodas, "M1")
+            oMegall.Megallapodasok.Add(New MegallapodasEntity With {.Azonosito = "M1", .TorzsadatVerzio = oMegall})
+            oMegall.Ragszamok.Add(New RagszamEntity With {.Kezdo = 7001, .Zaro = 7002, .ErvTol = oMegall.ErvTol, .ErvIg = oMegall.ErvIg, .Kategoria = 7, .TorzsadatVerzio = oMegall})
+            Verzio(oAdat, TorzsadatVerzioTipus.AlapszolgDij, "M1").AlapszolgDijak.Add(New ClsStr1.sclsAlapszolgDij With {.sSzolg = "A_175_UZL", .sSulyhatarok = "1000,5000", .sDijak = "1500,2500"})
+            With Verzio(oAdat, TorzsadatVerzioTipus.KulonszolgDij, "M1").KulonszolgDijak
+                .Add(New ClsStr1.sclsKulonszolgDij With {.sSzolg = "K_ORZ", .sDijak = "0"})
+            End With
+            ' Bulky handling costs half the base fee.
+            Verzio(oAdat, TorzsadatVerzioTipus.SzorzosDij, "M1").SzorzosDijak.Add(New ClsStr1.sclsSzorzosDij With {.sSzolg = "K_TER", .sSzorzando = "ALAPDIJ", .dSzorzo = 0.5D})
+            Verzio(oAdat, TorzsadatVerzioTipus.LepcsosDij, "M1")
+            ' Conditions: the parcel and its bulky handling (K_TER) may be taken domestically ("B").
+            With Verzio(oAdat, TorzsadatVerzioTipus.SzolgFelt, Nothing).SzolgFelt
+                .Add(New ClsStr1.sclsSzolgFelt With {.sSzolg = "A_175_UZL", .sSzolgCsopKod = "", .sRelacio = "B", .sFKod1 = "def"})
+                .Add(New ClsStr1.sclsSzolgFelt With {.sSzolg = "K_TER", .sSzolgCsopKod = "A_175", .sRelacio = "B", .sFKod1 = "def"})
+                .Add(New ClsStr1.sclsSzolgFelt With {.sSzolg = "K_ORZ", .sSzolgCsopKod = "A_175", .sRelacio = "B", .sFKod1 = "def"})
+            End With
+            With Verzio(oAdat, TorzsadatVerzioTipus.SzolgParam, Nothing).SzolgParams
+                .Add(New ClsStr1.sclsSzolgParam With {.sSzolgId = "A_175_UZL", .sSzolgCsopKod = "", .sParNev = "orz_ido_HA", .sParErtek = "0,5"})
+                .Add(New ClsStr1.sclsSzolgParam With {.sSzolgId = "K_ENY", .sSzolgCsopKod = "A_175", .sParNev = "sulytol_kotelezo", .sParErtek = "20000"})
+            End With
+            Verzio(oAdat, TorzsadatVerzioTipus.AfaKulcs, Nothing)
+            oUow.IrasvedettAdatRepo.AddIrasvedettAdatToLocal(oAdat)
+            oUow.Commit()
+        End Using
+    End Sub
+
+    Private Shared Function Verzio(ByVal oAdat As IrasvedettAdatEntity, ByVal eTipus As TorzsadatVerzioTipus, ByVal sMegallAzon As String) As TorzsadatVerziokEntity
+        Dim oVerzio As New TorzsadatVerziokEntity With {
+            .Torzs = eTipus.ToString(), .Tipus = eTipus, .MegallAzon = sMegallAzon, .ErvTol = Date.Today.AddDays(-1), .ErvIg = Date.Today.AddYears(1),
+            .Megallapodasok = New List(Of MegallapodasEntity), .Ragszamok = New List(Of RagszamEntity),
+            .AlapszolgDijak = New List(Of ClsStr1.sclsAlapszolgDij), .KulonszolgDijak = New List(Of ClsStr1.sclsKulonszolgDij),
+            .SzorzosDijak = New List(Of ClsStr1.sclsSzorzosDij), .LepcsosDijak = New List(Of ClsStr1.sclsLepcsosDij),
+            .SzolgFelt = New List(Of ClsStr1.sclsSzolgFelt), .SzolgParams = New List(Of ClsStr1.sclsSzolgParam), .AfaKulcsok = New List(Of ClsStr1.sclsAFAKulcs)}
+        oAdat.TorzsadatVerziok.Add(oVerzio)
+        Return oVerzio
+    End Function
+
+    ''' <summary>
+    ''' The file SQLite opens for |DataDirectory|\adatbazisok\sNev, the form the code names it in.
+    ''' </summary>
+    Private Shared Function Fajl(ByVal sNev As String) As String
+        Dim sFajl As String
+        Using oConn As New SQLiteConnection("Data Source=|DataDirectory|\adatbazisok\" & sNev)
+            oConn.Open()
+            sFajl = oConn.FileName
+        End Using
+        File.Delete(sFajl)
+        Return sFajl
+    End Function
+
+    Public Shared Sub Sql(ByVal sFajl As String, ByVal sSql As String, ParamArray aErtekek() As Object)
+        Using oConn As New SQLiteConnection("Data Source=" & sFajl)
+            Using oCmd As New SQLiteCommand(sSql, oConn)
+                For i As Integer = 0 To aErtekek.Length - 1
+                    oCmd.Parameters.AddWithValue("@p" & i, aErtekek(i))
+                Next
+                oConn.Open()
+                oCmd.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Try
+            Directory.Delete(Mappa, True)
+        Catch ex As IOException
+        End Try
+    End Sub
+End Class
+
+<CollectionDefinition("ZallaZa")>
+Public Class ZallaZaCollection
+    Implements ICollectionFixture(Of ZallaZaAdatbazis)
+End Class
+
+<Collection("ZallaZa")>
+Public Class ZallaZaTests
+
+    Private ReadOnly moDb As ZallaZaAdatbazis
+
+    Public Sub New(ByVal oDb As ZallaZaAdatbazis)
+        moDb = oDb
+    End Sub
+
+    <Fact>
+    Public Sub Ragszam_ATartomanybolAdKiMajdElfogyvaVisszautasit()
+        Dim oLock As New clsSorszamLock()
+        Try
+            Assert.Equal("", oLock.Lock())
+            Assert.Equal(7001, oLock.AktualisSorszamElhasznal(7))
+            Assert.Equal(7002, oLock.AktualisSorszamElhasznal(7))
+            Assert.Equal("55", Assert.Throws(Of Exception)(Function() oLock.AktualisSorszamElhasznal(7)).Message)
+        Finally
+            oLock.ReleaseLock()
+        End Try
+        Using oUow As New UnitOfWorkLocalDb()
+            Assert.Null(oUow.Ragszamok.GetAktivRagszam(7))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ImpErt_RosszEllenorzoSzamotJelez()
+        Using oUow As New UnitOfWorkLocalDb()
+            Assert.Equal("", Inicializal(oUow.JegyzekRepo))
+        End Using
+        Dim oImpErt As New clsImpErt()
+        Assert.Equal("CS", Assert.IsType(Of clsLeolvasottTeteles)(oImpErt.KiertekelAzon("PNABC12345670")).sTipus)
+        Dim oHiba = Assert.IsType(Of clsLeolvasottHiba)(oImpErt.KiertekelAzon("PNABC12345671"))
+        Assert.Equal("Hibás azonosító! (CDV)", oHiba.sHibaSzoveg)
+        Assert.IsType(Of clsLeolvasottHiba)(oImpErt.KiertekelAzon("QQABC12345670"))
+    End Sub
+
+    ''' <summary>
+    ''' The engine's tariff from the agreement and the reference data, as Feladojegyzek.LoadDalvorixJegyzek
+    ''' hands it to clsPBFGlobal.Initialize.
+    ''' </summary>
+    Private Shared Function Inicializal(ByVal oRepo As IFeladojegyzekRepository) As String
+        Dim oAlap As IAlapAdatRepository = New UnitOfWorkGlobalDb().Alapadatok
+        Dim dMa As Date = Date.Now
+        Dim oInitData As New ClsStr1.POB.clsInitData With {
+            .listAlapszolgDij = oRepo.GetErvenyesDijTorzs(Of ClsStr1.sclsAlapszolgDij)(TorzsadatVerzioTipus.AlapszolgDij, dMa, "M1"),
+            .listBOFelsorolasok = oAlap.ListsclsBOFelsorolasok(),
+            .listIranyitoszam = New List(Of ClsStr1.sclsIranyitoszam), .listKorzetszam = oAlap.ListKorzetSzam(),
+            .listKulonSzolg = oAlap.ListsclsKulonSzolg(),
+            .listKulonszolgDij = oRepo.GetErvenyesDijTorzs(Of ClsStr1.sclsKulonszolgDij)(TorzsadatVerzioTipus.KulonszolgDij, dMa, "M1"),
+            .listSzorzosDij = oRepo.GetErvenyesDijTorzs(Of ClsStr1.sclsSzorzosDij)(TorzsadatVerzioTipus.SzorzosDij, dMa, "M1"),
+            .listLepcsosDij = oRepo.GetErvenyesDijTorzs(Of ClsStr1.sclsLepcsosDij)(TorzsadatVerzioTipus.LepcsosDij, dMa, "M1"),
+            .listPostaiTermek = oAlap.ListsclsPostaiTermek(), .listSzolgaltatas = oAlap.ListsclsSzolgaltatas(),
+            .listSzolgFelt = oRepo.GetErvenyesDijTorzs(Of ClsStr1.sclsSzolgFelt)(TorzsadatVerzioTipus.SzolgFelt, dMa),
+            .listSzolgParam = oRepo.GetErvenyesDijTorzs(Of ClsStr1.sclsSzolgParam)(TorzsadatVerzioTipus.SzolgParam, dMa),
+            .listSzolgValtozat = oAlap.ListsclsSzolgValtozat(), .listTipusXSzolg = oAlap.ListsclsTipusXSzolg(),
+            .listIdoablak = oAlap.ListsclsIdoablakok(), .listHulladek = oAlap.ListsclsHulladekok(),
+            .sPHDijTipus = "PH", .listAFAKulcs = oRepo.GetErvenyesDijTorzs(Of ClsStr1.sclsAFAKulcs)(TorzsadatVerzioTipus.AfaKulcs, dMa)}
+        Return clsPBFGlobal.Initialize(True, oInitData, New List(Of MeretBeallitas))
+    End Function
+
+    <Fact>
+    Public Sub BelfoldiDij_SulyhatarSzerintiAlapdijEsKulonszolgDij()
+        Using oUow As New UnitOfWorkLocalDb()
+            Dim oMegallapodas = oUow.JegyzekRepo.ListAktivMegallapodasok(Date.Now).First(Function(m) m.Azonosito = "M1")
+            Assert.Equal("", Inicializal(oUow.JegyzekRepo))
+            Dim oJegyzekE As New FeladojegyzekEntity With {.Nev = "Teszt", .Nyitas = Date.Now, .Feladas = Date.Now, .Allapot = FeladojegyzekAllapot.Nyitott,
+                .MegallapodasId = oMegallapodas.Id, .Megallapodas = oMegallapodas, .FeladoIranyitoszam = "1011"}
+            oUow.JegyzekRepo.AddJegyzek(oJegyzekE)
+            oUow.Commit()
+            Dim oJegyzek As New clsDALVORIXJegyzek(oJegyzekE, oUow.JegyzekRepo)
+            Dim oVarazslo As clsDALVORIXVarazslo = oJegyzek.UjKuldemeny(False)
+            oVarazslo.Reset(False)
+            Dim oCim As New clsSzallitmanyCimadat With {.sNev = "Kiss Anna", .sIrsz = "1011", .sTelepules = "Budapest", .sKozteruletNev = "Fő",
+                .sKozteruletJelleg = "utca", .sHazszam = "1", .sKezbesitesHelye = "HA"}
+            Dim bUj As Boolean = False
+            Assert.Equal("", oVarazslo.PreSetCimadat(oCim, bUj))
+            Assert.Equal("", oVarazslo.SetCimadat(oCim, bUj))
+            Dim oKuld As New KuldemenyEntity With {.CimzettNev = "Kiss Anna", .CimzettIrsz = "1011", .Suly = 3000, .KezbHely = "HA", .OrzIdo = "0"}
+            oKuld.Kulonszolgaltatasok.Add("K_TER")
+            Dim iImport As Integer = 0
+            Assert.Equal("", oVarazslo.SetKuldemenyAdatok(oKuld, iImport))
+            Assert.Equal(2500D, oKuld.AlapDij)
+            Assert.Equal(2500D + 1250D, oKuld.FizDij)
+        End Using
+    End Sub
+
+End Class
