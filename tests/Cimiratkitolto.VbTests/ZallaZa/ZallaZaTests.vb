@@ -39,13 +39,22 @@ Public Class ZallaZaAdatbazis
             Sql(Globalis, "INSERT INTO sclsSzolgValtozat (sValtozatId, sNev, sSzolg, sAlapKSzolg, sValKSzolgok) VALUES (@p0, @p0, 'A_175_UZL', '', 'K_TER,K_ORZ')", sValtozat)
         Next
         Sql(Globalis, "INSERT INTO sclsTipusXSzolg (sKuldTipus, iHossz, sOrszKod, sSzolg, sEgysRakTip, sErtRelacio) VALUES ('PN', 13, '', 'A_175_UZL', 'CS', 'B')")
+        ' The international services, one variant each, as clsNemzetkoziVarazslo builds them all; Austria, paid in euro.
+        For Each sSzolg As String In {"A_121_CSG V_CSG_1", "A_122_ECS V_CSE_1", "A_13_EMS V_EMS_1", "A_123_EUP V_EUP_2", "A_125_HAR V_HAR_1", "A_125_HAI V_HAI_1"}
+            Sql(Globalis, "INSERT INTO sclsSzolgaltatas (sSzolgId, sNev, sRovNev, iKezelesiMod, sErtRelacio) VALUES (@p0, @p0, @p0, 2, 'N')", sSzolg.Split(" "c)(0))
+            Sql(Globalis, "INSERT INTO sclsSzolgValtozat (sValtozatId, sNev, sSzolg, sAlapKSzolg, sValKSzolgok) VALUES (@p1, @p1, @p0, '', '')", sSzolg.Split(" "c)(0), sSzolg.Split(" "c)(1))
+        Next
+        Sql(Globalis, "INSERT INTO Orszagok (objectname, sOrszId, sNev, sCsomVszlt, bShengeni, sNevA) VALUES ('AT', 'AT', 'Ausztria', '1', 1, 'Austria')")
+        Sql(Globalis, "INSERT INTO Valutak (objectname, sValutanemId, sNev, sTipus, sJel) VALUES ('EUR', 'EUR', 'Euró', 'V', '€')")
         ' The customer's agreement with its tariff and tracking-number range, loaded the way a
         ' customer file is.
         Using oUow As New UnitOfWorkLocalDb()
             Dim oAdat As New IrasvedettAdatEntity With {.FajlNev = "teszt.ugyfelfajl", .BetoltesDatuma = Date.Now, .EloallitasDatuma = Date.Now, .LetoltesDatuma = Date.Now, .TorzsadatVerziok = New List(Of TorzsadatVerziokEntity)}
             Dim oMegall As TorzsadatVerziokEntity = Verzio(oAdat, TorzsadatVerzioTipus.Megallapodas, "M1")
             oMegall.Megallapodasok.Add(New MegallapodasEntity With {.Azonosito = "M1", .TorzsadatVerzio = oMegall})
+            oMegall.NemzetkoziMegallapodasok = New List(Of NemzetkoziMegallapodasEntity) From {New NemzetkoziMegallapodasEntity With {.Azonosito = "N1", .IsBarholFelveheto = True, .TorzsadatVerzio = oMegall}}
             oMegall.Ragszamok.Add(New RagszamEntity With {.Kezdo = 7001, .Zaro = 7002, .ErvTol = oMegall.ErvTol, .ErvIg = oMegall.ErvIg, .Kategoria = 7, .TorzsadatVerzio = oMegall})
+            oMegall.Ragszamok.Add(New RagszamEntity With {.Kezdo = 1000, .Zaro = 1099, .ErvTol = oMegall.ErvTol, .ErvIg = oMegall.ErvIg, .Kategoria = 1, .TorzsadatVerzio = oMegall})
             Verzio(oAdat, TorzsadatVerzioTipus.AlapszolgDij, "M1").AlapszolgDijak.Add(New ClsStr1.sclsAlapszolgDij With {.sSzolg = "A_175_UZL", .sSulyhatarok = "1000,5000", .sDijak = "1500,2500"})
             With Verzio(oAdat, TorzsadatVerzioTipus.KulonszolgDij, "M1").KulonszolgDijak
                 .Add(New ClsStr1.sclsKulonszolgDij With {.sSzolg = "K_ORZ", .sDijak = "0"})
@@ -53,11 +62,17 @@ Public Class ZallaZaAdatbazis
             ' Bulky handling costs half the base fee.
             Verzio(oAdat, TorzsadatVerzioTipus.SzorzosDij, "M1").SzorzosDijak.Add(New ClsStr1.sclsSzorzosDij With {.sSzolg = "K_TER", .sSzorzando = "ALAPDIJ", .dSzorzo = 0.5D})
             Verzio(oAdat, TorzsadatVerzioTipus.LepcsosDij, "M1")
-            ' Conditions: the parcel and its bulky handling (K_TER) may be taken domestically ("B").
+            ' International agreement N1: the parcel A_121_CSG costs 9000 up to 1000 g, 12000 up to 5000 g.
+            Verzio(oAdat, TorzsadatVerzioTipus.AlapszolgDij, "N1").AlapszolgDijak.Add(New ClsStr1.sclsAlapszolgDij With {.sSzolg = "A_121_CSG", .sSulyhatarok = "1000,5000", .sDijak = "9000,12000"})
+            For Each eTipus In {TorzsadatVerzioTipus.KulonszolgDij, TorzsadatVerzioTipus.SzorzosDij, TorzsadatVerzioTipus.LepcsosDij}
+                Verzio(oAdat, eTipus, "N1")
+            Next
+            ' Conditions: the parcel and its bulky handling (K_TER) may be taken domestically ("B"), A_121_CSG abroad ("K").
             With Verzio(oAdat, TorzsadatVerzioTipus.SzolgFelt, Nothing).SzolgFelt
                 .Add(New ClsStr1.sclsSzolgFelt With {.sSzolg = "A_175_UZL", .sSzolgCsopKod = "", .sRelacio = "B", .sFKod1 = "def"})
                 .Add(New ClsStr1.sclsSzolgFelt With {.sSzolg = "K_TER", .sSzolgCsopKod = "A_175", .sRelacio = "B", .sFKod1 = "def"})
                 .Add(New ClsStr1.sclsSzolgFelt With {.sSzolg = "K_ORZ", .sSzolgCsopKod = "A_175", .sRelacio = "B", .sFKod1 = "def"})
+                .Add(New ClsStr1.sclsSzolgFelt With {.sSzolg = "A_121_CSG", .sSzolgCsopKod = "", .sRelacio = "K", .sOrszag = "", .sFKod1 = "def"})
             End With
             With Verzio(oAdat, TorzsadatVerzioTipus.SzolgParam, Nothing).SzolgParams
                 .Add(New ClsStr1.sclsSzolgParam With {.sSzolgId = "A_175_UZL", .sSzolgCsopKod = "", .sParNev = "orz_ido_HA", .sParErtek = "0,5"})
@@ -159,28 +174,29 @@ Public Class ZallaZaTests
     ''' The engine's tariff from the agreement and the reference data, as Feladojegyzek.LoadDalvorixJegyzek
     ''' hands it to clsPBFGlobal.Initialize.
     ''' </summary>
-    Private Shared Function Inicializal(ByVal oRepo As IFeladojegyzekRepository) As String
+    Private Shared Function Inicializal(ByVal oRepo As IFeladojegyzekRepository, Optional ByVal sMegall As String = "M1") As String
         Dim oAlap As IAlapAdatRepository = New UnitOfWorkGlobalDb().Alapadatok
         Dim dMa As Date = Date.Now
         Dim oInitData As New ClsStr1.POB.clsInitData With {
-            .listAlapszolgDij = oRepo.GetErvenyesDijTorzs(Of ClsStr1.sclsAlapszolgDij)(TorzsadatVerzioTipus.AlapszolgDij, dMa, "M1"),
+            .listAlapszolgDij = oRepo.GetErvenyesDijTorzs(Of ClsStr1.sclsAlapszolgDij)(TorzsadatVerzioTipus.AlapszolgDij, dMa, sMegall),
             .listBOFelsorolasok = oAlap.ListsclsBOFelsorolasok(),
             .listIranyitoszam = New List(Of ClsStr1.sclsIranyitoszam), .listKorzetszam = oAlap.ListKorzetSzam(),
             .listKulonSzolg = oAlap.ListsclsKulonSzolg(),
-            .listKulonszolgDij = oRepo.GetErvenyesDijTorzs(Of ClsStr1.sclsKulonszolgDij)(TorzsadatVerzioTipus.KulonszolgDij, dMa, "M1"),
-            .listSzorzosDij = oRepo.GetErvenyesDijTorzs(Of ClsStr1.sclsSzorzosDij)(TorzsadatVerzioTipus.SzorzosDij, dMa, "M1"),
-            .listLepcsosDij = oRepo.GetErvenyesDijTorzs(Of ClsStr1.sclsLepcsosDij)(TorzsadatVerzioTipus.LepcsosDij, dMa, "M1"),
+            .listKulonszolgDij = oRepo.GetErvenyesDijTorzs(Of ClsStr1.sclsKulonszolgDij)(TorzsadatVerzioTipus.KulonszolgDij, dMa, sMegall),
+            .listSzorzosDij = oRepo.GetErvenyesDijTorzs(Of ClsStr1.sclsSzorzosDij)(TorzsadatVerzioTipus.SzorzosDij, dMa, sMegall),
+            .listLepcsosDij = oRepo.GetErvenyesDijTorzs(Of ClsStr1.sclsLepcsosDij)(TorzsadatVerzioTipus.LepcsosDij, dMa, sMegall),
             .listPostaiTermek = oAlap.ListsclsPostaiTermek(), .listSzolgaltatas = oAlap.ListsclsSzolgaltatas(),
             .listSzolgFelt = oRepo.GetErvenyesDijTorzs(Of ClsStr1.sclsSzolgFelt)(TorzsadatVerzioTipus.SzolgFelt, dMa),
             .listSzolgParam = oRepo.GetErvenyesDijTorzs(Of ClsStr1.sclsSzolgParam)(TorzsadatVerzioTipus.SzolgParam, dMa),
             .listSzolgValtozat = oAlap.ListsclsSzolgValtozat(), .listTipusXSzolg = oAlap.ListsclsTipusXSzolg(),
             .listIdoablak = oAlap.ListsclsIdoablakok(), .listHulladek = oAlap.ListsclsHulladekok(),
+            .listOrszag = oAlap.ListsclsOrszagok(), .listValuta = oAlap.ListsclsValutak(), .listValasztas = oAlap.ListsclsValasztasok(),
             .sPHDijTipus = "PH", .listAFAKulcs = oRepo.GetErvenyesDijTorzs(Of ClsStr1.sclsAFAKulcs)(TorzsadatVerzioTipus.AfaKulcs, dMa)}
         Return clsPBFGlobal.Initialize(True, oInitData, New List(Of MeretBeallitas))
     End Function
 
     <Fact>
-    Public Sub BelfoldiDij_SulyhatarSzerintiAlapdijEsKulonszolgDij()
+    Public Sub BelfoldiDij_SulyhatarSzerintiAlapdijEsKulonszolgDij_ModositasUtanIs()
         Using oUow As New UnitOfWorkLocalDb()
             Dim oMegallapodas = oUow.JegyzekRepo.ListAktivMegallapodasok(Date.Now).First(Function(m) m.Azonosito = "M1")
             Assert.Equal("", Inicializal(oUow.JegyzekRepo))
@@ -202,6 +218,33 @@ Public Class ZallaZaTests
             Assert.Equal("", oVarazslo.SetKuldemenyAdatok(oKuld, iImport))
             Assert.Equal(2500D, oKuld.AlapDij)
             Assert.Equal(2500D + 1250D, oKuld.FizDij)
+            ' Saved with the next tracking number of the domestic range, then made lighter.
+            Assert.Equal("", oVarazslo.Lezar("", 0, False, False, False))
+            Dim oMentett As KuldemenyEntity = oJegyzek.oUtoljaraVarazsoltEntitas
+            Assert.Equal(1000L, oMentett.Ragszam)
+            oVarazslo = oJegyzek.KuldemenyModositas(oMentett, False)
+            oMentett.Suly = 800
+            Assert.Equal("", oVarazslo.SetKuldemenyAdatok(oMentett, iImport))
+            Assert.Equal(1500D, oMentett.AlapDij)
+            Assert.Equal(1500D + 750D, oMentett.FizDij)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub NemzetkoziDij_SulyhatarSzerintiAlapdij()
+        Using oUow As New UnitOfWorkLocalDb()
+            Assert.Equal("", Inicializal(oUow.JegyzekRepo, "N1"))
+            Dim oMegallapodas = oUow.NemzetkoziJegyzekRepo.ListAktivMegallapodasok(Date.Now).First(Function(m) m.Azonosito = "N1")
+            Dim oJegyzekE As New NemzetkoziFeladojegyzekEntity With {.Nev = "Teszt", .Nyitas = Date.Now, .Feladas = Date.Now,
+                .MegallapodasId = oMegallapodas.Id, .Megallapodas = oMegallapodas, .FeladoIranyitoszam = "1011"}
+            Dim oVarazslo As clsNemzetkoziVarazslo = New clsNemzetkoziJegyzek(oJegyzekE, oUow.NemzetkoziJegyzekRepo).UjKuldemeny()
+            oVarazslo.SetKuldemenyTipus(clsNemzetkoziJegyzek.NemzetkoziKuldemenyTipus.PostaCsomag)
+            Dim oKuld As New NemzetkoziKuldemenyEntity With {.CimzettNev = "Anna Huber", .CimzettOrszag = "AT", .CimzettIrsz = "1010",
+                .CimzettTelepules = "Wien", .CimzettCim = "Ring 1", .Suly = 3000}
+            Dim iImport As Integer = 0
+            Assert.Equal("", oVarazslo.SetKuldemenyAdatok(oKuld, iImport))
+            Assert.Equal(12000D, oKuld.AlapDij)
+            Assert.Equal(12000D, oKuld.FizDij)
         End Using
     End Sub
 
