@@ -22,9 +22,9 @@ namespace Cimiratkitolto.Logic
         static NemzetkoziKuldemenyImportSzerkezet _nemzetkoziKuldemenyImportSzerkezet;
         private const string nemzetkozi_elotag = "nemzetkozi_";
 
-        private string CimiratkitoltoImportImportFajlok = $"{Path.GetPathRoot(Environment.SystemDirectory)}Cimiratkitolto\\Import\\Import fajlok";
-        private string CimiratkitoltoImportImportaltFajlok = $"{Path.GetPathRoot(Environment.SystemDirectory)}Cimiratkitolto\\Import\\Importalt fajlok";
-        private string CimiratkitoltoImportHibasImportFajlok = $"{Path.GetPathRoot(Environment.SystemDirectory)}Cimiratkitolto\\Import\\Hibas import fajlok";        
+        private string CimiratkitoltoImportImportFajlok = $"{Path.GetPathRoot(Environment.SystemDirectory + Path.DirectorySeparatorChar)}Cimiratkitolto\\Import\\Import fajlok";
+        private string CimiratkitoltoImportImportaltFajlok = $"{Path.GetPathRoot(Environment.SystemDirectory + Path.DirectorySeparatorChar)}Cimiratkitolto\\Import\\Importalt fajlok";
+        private string CimiratkitoltoImportHibasImportFajlok = $"{Path.GetPathRoot(Environment.SystemDirectory + Path.DirectorySeparatorChar)}Cimiratkitolto\\Import\\Hibas import fajlok";        
 
         private static bool? _isMultiUser = null;
 
@@ -1324,7 +1324,7 @@ namespace Cimiratkitolto.Logic
                 {
                     return string.Empty;
                 }
-                return Crypto.Decryption(encodedPass, "");
+                return Crypto.Decryption(encodedPass, "SMTP_PASSWORD_ENCRYPTION_KEY_PLACEHOLDER");
             }
             catch (Exception e)
             {
