@@ -16,7 +16,7 @@ using System.Windows.Media;
 using System.Windows.Media.Animation;
 using System.Windows.Threading;
 using Cimiratkitolto.DataRepository;
-using Cimiratkitolto.DataRepository.Config;
+using static Cimiratkitolto.DataRepository.Config;
 using Cimiratkitolto.Gui.View;
 using Cimiratkitolto.Gui.ViewModel;
 using Cimiratkitolto.Logic;

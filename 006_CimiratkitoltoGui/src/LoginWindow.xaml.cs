@@ -11,6 +11,7 @@ using Microsoft.Win32;
 using Cimiratkitolto.Gui.Services.DialogService;
 using DialogService = Cimiratkitolto.Gui.Services.DialogService.DialogService;
 using Cimiratkitolto.Logic.UgyfelFajl;
+using Application = System.Windows.Application;
 
 namespace Cimiratkitolto.Gui
 {

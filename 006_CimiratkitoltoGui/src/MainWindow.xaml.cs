@@ -180,11 +180,11 @@ namespace Cimiratkitolto.Gui
         /// </summary>
         public string BelfoldiNyitottFeladas
         {
-            get { return new UnitOfWorkLocalDb().JegyzekRepo.GetNyitottFeladojegyzek() == null ? "" : Lokalizacio.Instance.GetUIString("NYITOTT_FELADAS"); }
+            get { return new UnitOfWorkLocalDb().JegyzekRepo.GetNyitottFeladojegyzek(false) == null ? "" : Lokalizacio.Instance.GetUIString("NYITOTT_FELADAS"); }
         }
         public string NemzetkoziNyitottFeladas
         {
-            get { return new UnitOfWorkLocalDb().NemzetkoziJegyzekRepo.GetNyitottFeladojegyzek() == null ? "" : Lokalizacio.Instance.GetUIString("NYITOTT_FELADAS"); }
+            get { return new UnitOfWorkLocalDb().NemzetkoziJegyzekRepo.GetNyitottFeladojegyzek(false) == null ? "" : Lokalizacio.Instance.GetUIString("NYITOTT_FELADAS"); }
         }
         #endregion
 
@@ -1258,11 +1258,11 @@ namespace Cimiratkitolto.Gui
                     {
                         Alert(new DialogParameters() { Content = Lokalizacio.Instance.GetUIString("NINCS_AKTIV_MEGALLAPODAS") });
                     }
-                    else if (UoW.JegyzekRepo.GetNyitottFeladojegyzek() != null || RagszamEllenorzes(true, false, 1, 1))
+                    else if (UoW.JegyzekRepo.GetNyitottFeladojegyzek(false) != null || RagszamEllenorzes(true, false, 1, 1))
                     {
 
                         // Same rule as for pick-ups, using the shared list-opening lock.
-                        if (UoW.JegyzekRepo.GetNyitottFeladojegyzek() == null && App.Current.JegyzekNyitasLock.isLocked() == false)
+                        if (UoW.JegyzekRepo.GetNyitottFeladojegyzek(false) == null && App.Current.JegyzekNyitasLock.isLocked() == false)
                         {
                             if (App.Current.TryAquireLock(App.Current.JegyzekNyitasLock))
                             {
@@ -1292,12 +1292,12 @@ namespace Cimiratkitolto.Gui
                     {
                         Alert(new DialogParameters() { Content = Lokalizacio.Instance.GetUIString("NINCS_AKTIV_MEGALLAPODAS") });
                     }
-                    else if (UoW.NemzetkoziJegyzekRepo.GetNyitottFeladojegyzek() != null || RagszamEllenorzes(true, false, 1, 2))
+                    else if (UoW.NemzetkoziJegyzekRepo.GetNyitottFeladojegyzek(false) != null || RagszamEllenorzes(true, false, 1, 2))
                     {
 
                         // International entry shares JegyzekNyitasLock with domestic entry, so
                         // only one new list can be opened at a time across both.
-                        if (UoW.NemzetkoziJegyzekRepo.GetNyitottFeladojegyzek() == null && App.Current.JegyzekNyitasLock.isLocked() == false)
+                        if (UoW.NemzetkoziJegyzekRepo.GetNyitottFeladojegyzek(false) == null && App.Current.JegyzekNyitasLock.isLocked() == false)
                         {
                             if (App.Current.TryAquireLock(App.Current.JegyzekNyitasLock))
                             {

@@ -63,16 +63,16 @@ namespace Cimiratkitolto.Gui.Controls
                 switch ((KuldemenyIrany)uriString)
                 {
                     // An enum value not listed here also leaves the source null.
-                    case KuldemenyIrany.Bejovo:
+                    case KuldemenyIrany.Inverz:
                         source = Left;
                         break;
-                    case KuldemenyIrany.Kimeno:
+                    case KuldemenyIrany.Lehivasos:
                         source = Down;
                         break;
-                    case KuldemenyIrany.BelfoldiAtiranyu:
+                    case KuldemenyIrany.NormalInverzNelkul:
                         source = Right;
                         break;
-                    case KuldemenyIrany.NemzetkoziAtiranyu:
+                    case KuldemenyIrany.NormalInverzzel:
                         source = Leftright;
                         break;
                 }

@@ -7,7 +7,7 @@ using Telerik.Windows.Controls.GridView;
 
 namespace Cimiratkitolto.Gui.View
 {
-    class RadGridViewRowNumberColumn : GridViewColumn
+    class RadGridViewRowNumberColumn : Telerik.Windows.Controls.GridViewColumn
     {
         public override FrameworkElement CreateCellElement(GridViewCell cell, object dataItem)
         {

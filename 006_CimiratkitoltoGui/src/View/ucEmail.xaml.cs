@@ -116,7 +116,7 @@ namespace Cimiratkitolto.Gui.View
                     // Removes the note before Start, so it leaves the upload list even if the
                     // generator fails.
                     App.Current.EmailManager.efjUploadList.Remove(item);
-                    efjGenerator.Start(EfjCsatorna.Webszerviz);
+                    efjGenerator.Start(EfjCsatorna.Kozvetlen);
                 }
             }
         }

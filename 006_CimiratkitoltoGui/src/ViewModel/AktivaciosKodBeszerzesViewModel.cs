@@ -269,7 +269,7 @@ namespace Cimiratkitolto.Gui.ViewModel
 			// created.
 			if (url != null)
 			{
-				Download = new LetoltesViewModel(DownloadManager.Instance.NewDownloadTask(DownloadType.UgyfelFajl, url, FelhasznaloEntity.AktualisFelhasznalo.TorzsKonyvtarPath, null));
+				Download = new LetoltesViewModel(DownloadManager.Instance.NewDownloadTask(DownloadType.LocalTorzs, url, FelhasznaloEntity.AktualisFelhasznalo.TorzsKonyvtarPath, null));
 				DownloadInProgress = true;
 				DownloadErrorOccured = false;
 			}
@@ -478,7 +478,7 @@ namespace Cimiratkitolto.Gui.ViewModel
 			public void UpdateIndeterminateState()
 			{
 				// Only Starting shows an indeterminate bar; Waiting shows a normal one.
-				IsIndeterminateState = (State == DownloadState.Starting);
+				IsIndeterminateState = (State == DownloadState.NotStarted);
 			}
 
 			private string GetStatusText()
@@ -486,9 +486,9 @@ namespace Cimiratkitolto.Gui.ViewModel
 				switch (_state)
 				{
 					case DownloadState.Waiting:
-					case DownloadState.Starting:
+					case DownloadState.NotStarted:
 						return Lokalizacio.Instance.GetUIString("VARAKOZAS_FAJLRA");
-					case DownloadState.Progressing:
+					case DownloadState.Downloading:
 						return Lokalizacio.Instance.GetUIString("LETOLTES");
 					case DownloadState.Error:
 						return Lokalizacio.Instance.GetUIString("LETOLTES_HIBA");

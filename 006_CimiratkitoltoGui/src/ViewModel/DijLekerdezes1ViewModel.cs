@@ -27,7 +27,7 @@ namespace Cimiratkitolto.Gui.ViewModel
         public Dijlekerdezes1ViewModel()
             : base(false)
         {
-            _uow = new UnitOfWorkLocalDb(null);
+            _uow = new UnitOfWorkLocalDb();
             _repo = _uow.JegyzekRepo;
             // Setting the date here fills MegallapodasokLista, which auto-selects when only one
             // agreement is active, so the rule below can pass on first validation.
@@ -175,7 +175,7 @@ namespace Cimiratkitolto.Gui.ViewModel
                 // Loaded lazily once with its own short-lived unit of work; later reads return the
                 // same collection without refreshing.
                 if (ragszamTartomanyok == null)
-                    using (UnitOfWorkLocalDb uow = new UnitOfWorkLocalDb(null))
+                    using (UnitOfWorkLocalDb uow = new UnitOfWorkLocalDb())
                     {
                         IEnumerable<RagszamTartomany> rel = uow.Ragszamok.GetRagszamHistory(1);
                         ragszamTartomanyok = new ObservableCollection<RagszamTartomany>(rel);

@@ -33,7 +33,7 @@ namespace Cimiratkitolto.Gui.ViewModel
             // The setter ignores the value and only raises change notification, so this just
             // refreshes bindings to the computed IsRendben.
             IsRendben = false;
-            _model = new Hibajelzes(Hibajelzes.JelzesMuvelet.Adatbazis, App.Current.AktualisFelhasznalo);
+            _model = new Hibajelzes(Hibajelzes.JelzesMuvelet.Hiba, App.Current.AktualisFelhasznalo);
             _model.UpdateRequired += model_UpdateRequired;
 
             Validator.AddRule(() => CimzettEmail, () =>

@@ -43,7 +43,7 @@ namespace Cimiratkitolto.Gui.ViewModel
         {
             // Shipment ordering needs at least one agreement active at the current time. Otherwise
             // an alert is shown and the menu stays.
-            if (new UnitOfWorkLocalDb(null).JegyzekRepo.ListAktivMegallapodasok(DateTime.Now).Count == 0)
+            if (new UnitOfWorkLocalDb().JegyzekRepo.ListAktivMegallapodasok(DateTime.Now).Count == 0)
             {
                 MainWindow.Alert(new DialogParameters() { Content = Lokalizacio.Instance.GetUIString("NINCS_AKTIV_MEGALLAPODAS") });
                 return;

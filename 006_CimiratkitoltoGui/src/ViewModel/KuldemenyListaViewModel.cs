@@ -433,8 +433,8 @@ namespace Cimiratkitolto.Gui.ViewModel
 			// Automatic label printing applies only when it is enabled, the item has never been
 			// printed, and its label was not already sent by email.
 			if (mCimiratNyomtatasBeallitas.bAutomatikusNyomtatas
-				&& kuldemeny.CimiratStatusz == Kuldemeny.CimiratNyomtatasiStatus.NemNyomtatott
-				&& kuldemeny.EmailStatusz != Kuldemeny.CimiratEmailStatus.Elkuldott)
+				&& kuldemeny.CimiratStatusz == Kuldemeny.CimiratNyomtatasiStatus.NincsNyomtatva
+				&& kuldemeny.EmailStatusz != Kuldemeny.CimiratEmailStatus.Elkuldve)
 			{
 				var nyomtatandok = new List<Kuldemeny>();
 				nyomtatandok.Add(kuldemeny);
@@ -448,7 +448,7 @@ namespace Cimiratkitolto.Gui.ViewModel
 			// in a single print job.
 			if (mCimiratNyomtatasBeallitas.bAutomatikusNyomtatasBCR)
 			{
-				var nyomtatandok = GetSelectedItems().Where(x => x.CimiratStatusz == Kuldemeny.CimiratNyomtatasiStatus.NemNyomtatott).ToList();
+				var nyomtatandok = GetSelectedItems().Where(x => x.CimiratStatusz == Kuldemeny.CimiratNyomtatasiStatus.NincsNyomtatva).ToList();
 				if (nyomtatandok != null && nyomtatandok.Count > 0)
 				{
 					CimiratNyomtatas(nyomtatandok, true);
@@ -1042,7 +1042,7 @@ namespace Cimiratkitolto.Gui.ViewModel
 			}
 
 			AdatBekeresViewModel vm = new AdatBekeresViewModel(Lokalizacio.Instance.GetUIString("PROMPT_DARAB"), "1",
-				ValidateDarabszamString, Lokalizacio.Instance.GetUIString("MASOLAS"), displayKicsiAblak: true);
+				ValidateDarabszamString, Lokalizacio.Instance.GetUIString("MASOLAS"), true, 3);
 
 			Services.DialogService.DialogService.Current.DisplayDialog(vm);
 			if (vm.DialogResult.HasValue && vm.DialogResult.Value)
@@ -1763,7 +1763,7 @@ namespace Cimiratkitolto.Gui.ViewModel
 			}
 			else
 			{
-				var printerSettings = App.Current.GetPrinterSettings(CimiratNyomtatasBeallitas.NyomtatvanyTipusok.Jegyzek, null, true, 1);
+				var printerSettings = App.Current.GetPrinterSettings(CimiratNyomtatasBeallitas.NyomtatvanyTipusok.Feladojegyzek, null, true, 1);
 
 				if (printerSettings != null)
 				{
@@ -1804,7 +1804,7 @@ namespace Cimiratkitolto.Gui.ViewModel
 			}
 			else
 			{
-				var printerSettings = App.Current.GetPrinterSettings(CimiratNyomtatasBeallitas.NyomtatvanyTipusok.Jegyzek, null, true, 1);
+				var printerSettings = App.Current.GetPrinterSettings(CimiratNyomtatasBeallitas.NyomtatvanyTipusok.Feladojegyzek, null, true, 1);
 
 				if (printerSettings != null)
 				{
@@ -1845,7 +1845,7 @@ namespace Cimiratkitolto.Gui.ViewModel
 			{
 				// The register uses printer settings variant 2, while the summary and pallet lists
 				// use 1.
-				var printerSettings = App.Current.GetPrinterSettings(CimiratNyomtatasBeallitas.NyomtatvanyTipusok.Jegyzek, null, true, 2);
+				var printerSettings = App.Current.GetPrinterSettings(CimiratNyomtatasBeallitas.NyomtatvanyTipusok.Feladojegyzek, null, true, 2);
 
 				if (printerSettings != null)
 				{
@@ -1931,7 +1931,7 @@ namespace Cimiratkitolto.Gui.ViewModel
 			IList<OszlopHelper> l_SourceCollection = GlobalStatic.GetKuldemenyOszlopok();
 
 			// Mentett oszlopsorrend átvétele
-			ObservableCollection<OszlopHelper> mOszlopSorrendExp = ImpSzerkezet.GetExpOszlopSorrendMent(ImpSzerkezet.ImportTipus.TIPUS_KULDEMENY);
+			ObservableCollection<OszlopHelper> mOszlopSorrendExp = ImpSzerkezet.GetExpOszlopSorrendMent(ImpSzerkezet.ImportTipus.Kuldemeny);
 
 			// The saved column order is used only when it has as many columns as the current
 			// definition. Otherwise the default order is used, so a changed column set never

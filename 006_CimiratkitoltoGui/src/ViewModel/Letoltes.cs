@@ -7,6 +7,7 @@ using Cimiratkitolto.Logic.Common;
 using Cimiratkitolto.Logic.Download;
 using Cimiratkitolto.Logic.UgyfelFajl;
 using Telerik.Windows.Controls;
+using Application = System.Windows.Application;
 
 namespace Cimiratkitolto.Gui.ViewModel
 {
@@ -40,37 +41,37 @@ namespace Cimiratkitolto.Gui.ViewModel
                 case DownloadType.Full:
                     LetoltesNev = Lokalizacio.Instance.GetUIString("LETOLTES_FULL");
                     break;
-                case DownloadType.CimAdatok:
+                case DownloadType.GlobalCimadatok:
                     LetoltesNev = Lokalizacio.Instance.GetUIString("LETOLTES_CIMADATOK");
                     break;
-                case DownloadType.IranyitoSzamok:
+                case DownloadType.GlobalIranyitoszamok:
                     LetoltesNev = Lokalizacio.Instance.GetUIString("LETOLTES_IRANYITOSZAMOK");
                     break;
-                case DownloadType.Jellegek:
+                case DownloadType.GlobalJellegek:
                     LetoltesNev = Lokalizacio.Instance.GetUIString("LETOLTES_JELLEGEK");
                     break;
-                case DownloadType.Kozteruletek:
+                case DownloadType.GlobalKozteruletek:
                     LetoltesNev = Lokalizacio.Instance.GetUIString("LETOLTES_KOZTERULETEK");
                     break;
-                case DownloadType.Korzetszamok:
+                case DownloadType.GlobalKorzetszamok:
                     LetoltesNev = Lokalizacio.Instance.GetUIString("LETOLTES_KORZETSZAMOK");
                     break;
-                case DownloadType.IdoAblakok:
+                case DownloadType.GlobalIdoablakok:
                     LetoltesNev = Lokalizacio.Instance.GetUIString("LETOLTES_IDOABLAKOK");
                     break;
-                case DownloadType.Hulladekok:
+                case DownloadType.GlobalHulladekok:
                     LetoltesNev = Lokalizacio.Instance.GetUIString("LETOLTES_HULLADEKOK");
                     break;
-                case DownloadType.Orszagok:
+                case DownloadType.GlobalOrszagok:
                     LetoltesNev = Lokalizacio.Instance.GetUIString("LETOLTES_ORSZAGOK");
                     break;
-                case DownloadType.Valuta:
+                case DownloadType.GlobalValutak:
                     LetoltesNev = Lokalizacio.Instance.GetUIString("LETOLTES_VALUTAK");
                     break;
-                case DownloadType.Ugyfel:
+                case DownloadType.LocalTorzs:
                     LetoltesNev = Lokalizacio.Instance.GetUIString("LETOLTES_UGYFEL");
                     break;
-                case DownloadType.Szoftver:
+                case DownloadType.SoftwareUpdate:
                     LetoltesNev = Lokalizacio.Instance.GetUIString("LETOLTES_SZOFTVER");
                     break;
             }
@@ -203,13 +204,13 @@ namespace Cimiratkitolto.Gui.ViewModel
                     IsTelepitheto = false;
                     IsIndeterminate = false;
                     break;
-                case DownloadState.Finished:
+                case DownloadState.Completed:
                     allapot = "BEFEJEZVE";
                     IsFolyamatban = false;
                     IsTelepitheto = true;
                     IsIndeterminate = false;
                     break;
-                case DownloadState.InProgress:
+                case DownloadState.Downloading:
                     allapot = "FOLYAMATBAN";
                     IsFolyamatban = true;
                     IsTelepitheto = false;
@@ -221,13 +222,13 @@ namespace Cimiratkitolto.Gui.ViewModel
                     IsTelepitheto = false;
                     IsIndeterminate = false;
                     break;
-                case DownloadState.Initializing:
+                case DownloadState.NotStarted:
                     allapot = "INICIALIZALAS";
                     IsFolyamatban = true;
                     IsTelepitheto = false;
                     IsIndeterminate = true;
                     break;
-                case DownloadState.WaitingForResponse:
+                case DownloadState.Waiting:
                     allapot = "VARAKOZAS_FAJLRA";
                     IsFolyamatban = true;
                     IsTelepitheto = false;
@@ -257,7 +258,7 @@ namespace Cimiratkitolto.Gui.ViewModel
 
 			switch (_task.Type)
             {
-                case DownloadType.Szoftver:
+                case DownloadType.SoftwareUpdate:
                 {
                     bool? accepted = null;
 
@@ -281,7 +282,7 @@ namespace Cimiratkitolto.Gui.ViewModel
 
                     break;
                 }
-                case DownloadType.Ugyfel:
+                case DownloadType.LocalTorzs:
                 {
                     if (FeladojegyzekManager.Instance.VanNyitottFeladojegyzek())
                     {
@@ -293,13 +294,13 @@ namespace Cimiratkitolto.Gui.ViewModel
 					break;
                 }
 
-                case DownloadType.CimAdatok:
-                case DownloadType.IranyitoSzamok:
-                case DownloadType.Jellegek:
-                case DownloadType.Kozteruletek:
-                case DownloadType.Korzetszamok:
-                case DownloadType.IdoAblakok:
-                case DownloadType.Hulladekok:
+                case DownloadType.GlobalCimadatok:
+                case DownloadType.GlobalIranyitoszamok:
+                case DownloadType.GlobalJellegek:
+                case DownloadType.GlobalKozteruletek:
+                case DownloadType.GlobalKorzetszamok:
+                case DownloadType.GlobalIdoablakok:
+                case DownloadType.GlobalHulladekok:
                 {
 					var mgr = new UgyfelFajlManager();
 					mgr.UgyfelFajlBetoltes(_task.TargetPath, null, isOnlineMode, maxElteresInOnline, maxElteresInOffline);

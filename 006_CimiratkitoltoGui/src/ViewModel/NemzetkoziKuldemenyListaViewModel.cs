@@ -1016,7 +1016,7 @@ namespace Cimiratkitolto.Gui.ViewModel
 
                 foreach (NemzetkoziKuldemeny itUpdate in nyomtatasParameterek.pKuldemenyek)
                 {
-                    itUpdate.CimiratStatusz = NemzetkoziKuldemeny.CimiratNyomtatasiStatus.NYOMTATVA;
+                    itUpdate.CimiratStatusz = NemzetkoziKuldemeny.CimiratNyomtatasiStatus.Nyomtatva;
                 }
             
                 // The selection is cleared after PDF creation, unlike after printing.
@@ -1154,7 +1154,7 @@ namespace Cimiratkitolto.Gui.ViewModel
 
                 // The trailing true and 1 are passed unchanged to the printer settings lookup; a
                 // null result means no A4 label printer is set.
-                var printerSettings = App.Current.GetPrinterSettings(CimiratNyomtatasBeallitas.NyomtatvanyTipusok.CIMIRAT_A4, manager.NyomtatasiBeallitasok, true, 1);
+                var printerSettings = App.Current.GetPrinterSettings(CimiratNyomtatasBeallitas.NyomtatvanyTipusok.CimiratA4, manager.NyomtatasiBeallitasok, true, 1);
 
                 if (printerSettings == null)
                 {
@@ -1165,7 +1165,7 @@ namespace Cimiratkitolto.Gui.ViewModel
                 
                 foreach (NemzetkoziKuldemeny itUpdate in nyomtatasParameterek.pKuldemenyek)
                 {
-                    itUpdate.CimiratStatusz = NemzetkoziKuldemeny.CimiratNyomtatasiStatus.NYOMTATVA;
+                    itUpdate.CimiratStatusz = NemzetkoziKuldemeny.CimiratNyomtatasiStatus.Nyomtatva;
                 }
             
                 App.Current.Dispatcher.Invoke(new Action(() => { NyomtatasElinditva(nyomtatasLock); }));
@@ -1456,7 +1456,7 @@ namespace Cimiratkitolto.Gui.ViewModel
             else
             {
                 // A null printer setting means no printer was chosen, and then nothing is printed.
-                var printSettings = App.Current.GetPrinterSettings(CimiratNyomtatasBeallitas.NyomtatvanyTipusok.NEMZETKOZI_JEGYZEK, null, true, 2);
+                var printSettings = App.Current.GetPrinterSettings(CimiratNyomtatasBeallitas.NyomtatvanyTipusok.Feladojegyzek, null, true, 2);
                 if (printSettings != null)
                 {
                     var peldanyszam = App.Current.AutomatikusNyomtatasJegyzekPeldany();
@@ -2145,7 +2145,7 @@ namespace Cimiratkitolto.Gui.ViewModel
         {
             if (mCimiratNyomtatasBeallitas.bAutomatikusNyomtatas)
             {
-                if (kuldemeny.CimiratStatusz == NemzetkoziKuldemeny.CimiratNyomtatasiStatus.UGY_NEM_NYOMTATVA && kuldemeny.EmailStatusz != NemzetkoziKuldemeny.CimiratEmailStatus.EMAIL_MAR_KULDVE)
+                if (kuldemeny.CimiratStatusz == NemzetkoziKuldemeny.CimiratNyomtatasiStatus.NincsNyomtatva && kuldemeny.EmailStatusz != NemzetkoziKuldemeny.CimiratEmailStatus.Elkuldve)
                 {
                     List<NemzetkoziKuldemeny> pKuldemenyek =
                         new List<NemzetkoziKuldemeny>();
@@ -2164,7 +2164,7 @@ namespace Cimiratkitolto.Gui.ViewModel
         {
             if (mCimiratNyomtatasBeallitas.bAutomatikusNyomtatasBCR)
             {
-                var nem_nyomtatott_kuldemenyek = GetSelectedItems().Where(x => x.CimiratStatusz == NemzetkoziKuldemeny.CimiratNyomtatasiStatus.UGY_NEM_NYOMTATVA).ToList();
+                var nem_nyomtatott_kuldemenyek = GetSelectedItems().Where(x => x.CimiratStatusz == NemzetkoziKuldemeny.CimiratNyomtatasiStatus.NincsNyomtatva).ToList();
                 if (nem_nyomtatott_kuldemenyek != null && nem_nyomtatott_kuldemenyek.Count > 0)
                 {
                     CimiratNyomtatas(nem_nyomtatott_kuldemenyek);
@@ -2278,7 +2278,7 @@ namespace Cimiratkitolto.Gui.ViewModel
             // The saved column order replaces the default one unless its column count differs. In
             // that case the default list is used as is, so a layout saved before columns were
             // added or removed is ignored.
-            oszlopLista = ImpSzerkezet.GetExpOszlopSorrendMent(ImpSzerkezet.ImportTipus.NemzetkoziKuldemenyExcel);
+            oszlopLista = ImpSzerkezet.GetExpOszlopSorrendMent(ImpSzerkezet.ImportTipus.NemzetkoziKuldemeny);
 
             if (oszlopLista.Count != mLapertekJellemzoLista.Count)
             {

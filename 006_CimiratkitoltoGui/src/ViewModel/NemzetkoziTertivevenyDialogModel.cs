@@ -136,7 +136,7 @@ namespace Cimiratkitolto.Gui.ViewModel
                     BeallitasokMentese();
                     foreach (NemzetkoziKuldemeny kuldemeny in _kuldemenyek)
                     {
-                        kuldemeny.TertivevenyStatusz = NemzetkoziKuldemeny.TertivevenyNyomtatasiStatus.Nyomtatott;
+                        kuldemeny.TertivevenyStatusz = NemzetkoziKuldemeny.TertivevenyNyomtatasiStatus.Nyomtatva;
                     }
                     // The shipments' record is saved through the first filtered shipment. An empty
                     // filtered list makes this index throw.
@@ -177,7 +177,7 @@ namespace Cimiratkitolto.Gui.ViewModel
         {
             // Reset so that a repeated print starts again from the first shipment.
             counter = 0;
-            PrinterSettings printerSettings = App.Current.GetPrinterSettings(CimiratNyomtatasBeallitas.NyomtatvanyTipusok.NemzetkoziTertiveveny, null, true, 1);
+            PrinterSettings printerSettings = App.Current.GetPrinterSettings(CimiratNyomtatasBeallitas.NyomtatvanyTipusok.Tertiveveny, null, true, 1);
             if (printerSettings != null)
             {
                 PrintDocument = new PrintDocument();
@@ -264,7 +264,7 @@ namespace Cimiratkitolto.Gui.ViewModel
             // An "X" marks cash on delivery whenever the amount is positive.
             if (kuldemeny.Utanvetel > 0)
                 Nyomtat("X", "//x_uv", e, xEltolas, yEltolas);
-            kuldemeny.TertivevenyStatusz = NemzetkoziKuldemeny.TertivevenyNyomtatasiStatus.Nyomtatott;
+            kuldemeny.TertivevenyStatusz = NemzetkoziKuldemeny.TertivevenyNyomtatasiStatus.Nyomtatva;
 
             // HasMorePages stays false after the last shipment, which ends the job and raises
             // EndPrint.

@@ -32,7 +32,7 @@ namespace Cimiratkitolto.Gui.ViewModel
         {
             // The setter only raises a notification. The value itself is derived from colRendben.
             IsRendben = false;
-            _model = new Hibajelzes(Hibajelzes.JelzesMuvelet.NemzetkoziUFRendelkezes, App.Current.AktualisFelhasznalo);
+            _model = new Hibajelzes(Hibajelzes.JelzesMuvelet.Ugyfelrendelkezes, App.Current.AktualisFelhasznalo);
             _model.SetNemzetkoziKuldemeny(kuldemeny);
             VMFeltolt();
             // The recipient address is required and must match a single-address pattern.

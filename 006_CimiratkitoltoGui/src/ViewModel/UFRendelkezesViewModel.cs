@@ -158,7 +158,7 @@ namespace Cimiratkitolto.Gui.ViewModel {
         /// </summary>
         public UfRendelkezesViewModel(Kuldemeny kuldemeny) : base(false) {
             IsRendben = false;
-            this._model = new Logic.Hibajelzes(Logic.Hibajelzes.JelzesMuvelet.ugyfel, App.Current.AktualisFelhasznalo);
+            this._model = new Logic.Hibajelzes(Logic.Hibajelzes.JelzesMuvelet.Ugyfelrendelkezes, App.Current.AktualisFelhasznalo);
             this._model.SetKuldemeny(kuldemeny);
             // VMFeltolt runs here before the rules below are added, so the validation inside the
             // setters during this call has no rules to apply yet.

@@ -151,7 +151,7 @@ namespace Cimiratkitolto.Gui.ViewModel {
         /// </summary>
         public UfSzolgMegkeresesViewModel() : base(false) {
             IsRendben = false;
-            this._model = new Logic.Hibajelzes(Logic.Hibajelzes.JelzesMuvelet.szolg, App.Current.AktualisFelhasznalo);
+            this._model = new Logic.Hibajelzes(Logic.Hibajelzes.JelzesMuvelet.Ugyfelszolgalat, App.Current.AktualisFelhasznalo);
             // email rendben
             this.Validator.AddRule(() => this.CimzettEmail, 
                             () => {

@@ -374,6 +374,55 @@ namespace Cimiratkitolto.Gui.ViewModel
             // reached on every path, or the loop waits until it is stopped.
             evtAutoImportFinished.Set();
         }
+
+        internal void ImportCimiratNyomtatas(List<Kuldemeny> pKuldemenyek)
+        {
+            // With automatic printing off, completion is still signalled so the caller's flow
+            // continues.
+            if (!mNyomtatasiBeallitasok.bAutomatikusNyomtatas)
+            {
+                this.OnNyomtatasCompleted();
+                return;
+            }
+            try
+            {
+                // Only the list's shipments whose identifier matches an imported one are printed
+                // and then marked as printed.
+                var nyomtatandok = _feladojegyzek.Kuldemenyek.Where(fk => pKuldemenyek.Any(pk => pk.Azonosito == fk.Azonosito)).ToList();
+                var cimiratManager = new Logic.Cimirat.CimiratManager(new QrKodManager(App.Current.QrCodeGenerateFunc), mNyomtatasiBeallitasok) { Kuldemenyek = nyomtatandok };
+                if (cimiratManager.IsVanNormalKuldemeny)
+                {
+                    var pSettingsCimirat = App.Current.GetPrinterSettings(CimiratNyomtatasBeallitas.NyomtatvanyTipusok.CimiratA4, cimiratManager.NyomtatasiBeallitasok);
+                    if (pSettingsCimirat == null)
+                    {
+                        throw new Exception("Nincsen kiválasztott nyomtató! (Cimirat A4)");
+                    }
+                    cimiratManager.Nyomtatas(pSettingsCimirat, Logic.Cimirat.CimiratManager.NyomtatandoCimiratTipus.Normal);
+                }
+                if (cimiratManager.IsVanInverzNetKuldemeny)
+                {
+                    var pSettingsCimirat = App.Current.GetPrinterSettings(CimiratNyomtatasBeallitas.NyomtatvanyTipusok.CimiratA5, cimiratManager.NyomtatasiBeallitasok);
+                    if (pSettingsCimirat == null)
+                    {
+                        throw new Exception("Nincsen kiválasztott nyomtató! (Cimirat A5)");
+                    }
+                    cimiratManager.Nyomtatas(pSettingsCimirat, Logic.Cimirat.CimiratManager.NyomtatandoCimiratTipus.Inverz, Logic.Cimirat.CimiratManager.NyomtatandoCimiratTipus.Netcsomag);
+                }
+                foreach (var kuldi in nyomtatandok)
+                {
+                    kuldi.CimiratStatusz = Kuldemeny.CimiratNyomtatasiStatus.Nyomtatva;
+                }
+                this._feladojegyzek.Save();
+            }
+            catch (Exception e)
+            {
+                Logolas.Instance.Error("Küldemény import, nyomtatási hiba!", e);
+            }
+            finally
+            {
+                App.Current.Dispatcher.Invoke(new System.Action(() => { this.OnNyomtatasCompleted(); }));
+            }
+        }
         #endregion [ Automatikus import ]
 
 
@@ -464,7 +513,7 @@ namespace Cimiratkitolto.Gui.ViewModel
 
             // The saved structure also supplies the column order used by OszlopListaFeltolt, so it
             // has to exist before that call.
-            _mKuldImpSzerkUl = new ImpSzerkezet(ImportTipus.KULDEMENY, importSzerkezetOszlopLista, false);
+            _mKuldImpSzerkUl = new ImpSzerkezet(ImportTipus.Kuldemeny, importSzerkezetOszlopLista, false);
             IsSzerkezet = _mKuldImpSzerkUl.IsMentettSzerkezet;
             _exportFileNev = _mKuldImpSzerkUl.MentettEXPFileName;
             _importFileNev = _mKuldImpSzerkUl.MentettIMPFileName;
@@ -796,7 +845,7 @@ namespace Cimiratkitolto.Gui.ViewModel
                        IsOszlopSorrend = false;
                        if (_mKuldImpSzerkUl != null)
                        {
-                           ImpSzerkezet.ExpOszlopSorrendMent(ImportTipus.KULDEMENY, oszlopLista);
+                           ImpSzerkezet.ExpOszlopSorrendMent(ImportTipus.Kuldemeny, oszlopLista);
                            _mKuldImpSzerkUl.KuldemenyExpFileNevMent(mFileNev);
                        }
                    },
@@ -1201,19 +1250,19 @@ namespace Cimiratkitolto.Gui.ViewModel
             {
                 case GlobalStatic.KivalaszthatoTipus.XML:
                     // Xml fájl felolvasása
-                    voltHiba = importHelper.LoadfromXML(FileNev, ImportExcelOszlopok(), out mdtAdatokBg, ImportTetelekTipusa.KULDEMENY);
+                    voltHiba = importHelper.LoadfromXML(FileNev, ImportExcelOszlopok(), out mdtAdatokBg, ImportTetelekTipusa.Kuldemeny);
                     break;
                 case GlobalStatic.KivalaszthatoTipus.CSV:
                     // CSV fájl felolvasása
-                    voltHiba = importHelper.LoadfromCSV(FileNev, ExcelOszlopok(), out mdtAdatokBg, ImportTetelekTipusa.KULDEMENY);
+                    voltHiba = importHelper.LoadfromCSV(FileNev, ExcelOszlopok(), out mdtAdatokBg, ImportTetelekTipusa.Kuldemeny);
                     break;
                 case GlobalStatic.KivalaszthatoTipus.XLS:
                     // Excel 97-2003 fájl felolvasása
-                    voltHiba = importHelper.LoadfromXLS(FileNev, ExcelOszlopok(), out mdtAdatokBg, ImportTetelekTipusa.KULDEMENY);
+                    voltHiba = importHelper.LoadfromXLS(FileNev, ExcelOszlopok(), out mdtAdatokBg, ImportTetelekTipusa.Kuldemeny);
                     break;
                 case GlobalStatic.KivalaszthatoTipus.XLSX:
                     // Excel 2007 fájl felolvasása
-                    voltHiba = importHelper.LoadfromXLSX(FileNev, ExcelOszlopok(), out mdtAdatokBg, ImportTetelekTipusa.KULDEMENY);
+                    voltHiba = importHelper.LoadfromXLSX(FileNev, ExcelOszlopok(), out mdtAdatokBg, ImportTetelekTipusa.Kuldemeny);
                     break;
                 default:
                     voltHiba = new IOException(Lokalizacio.Instance.GetUIString("ERVENYTELEN_FAJL_FORMATUM"));
@@ -1222,7 +1271,7 @@ namespace Cimiratkitolto.Gui.ViewModel
 
             if (mdtAdatokBg != null)
             {
-                ImpSzerkezet oKuldImpSzerkUl = new ImpSzerkezet(ImportTipus.KULDEMENY, importSzerkezetOszlopLista, false);
+                ImpSzerkezet oKuldImpSzerkUl = new ImpSzerkezet(ImportTipus.Kuldemeny, importSzerkezetOszlopLista, false);
                 // Finds the first row whose copy count is above maxValue and returns its
                 // zero-based index, or -1. If the named column is missing, the column mapped to
                 // masolatok_szama in the saved structure is used. Values that are not numbers are
@@ -1290,15 +1339,15 @@ namespace Cimiratkitolto.Gui.ViewModel
                     break;
                 case GlobalStatic.KivalaszthatoTipus.CSV:
                     // CSV fájl felolvasása
-                    fejlecOk = importHelper.HeaderCheckfromCSV(FileNev, ImportTetelekTipusa.KULDEMENY);
+                    fejlecOk = importHelper.HeaderCheckfromCSV(FileNev, ImportTetelekTipusa.Kuldemeny);
                     break;
                 case GlobalStatic.KivalaszthatoTipus.XLS:
                     // Excel 97-2003 fájl felolvasása
-                    fejlecOk = importHelper.HeaderCheckfromXLS(FileNev, ImportTetelekTipusa.KULDEMENY);
+                    fejlecOk = importHelper.HeaderCheckfromXLS(FileNev, ImportTetelekTipusa.Kuldemeny);
                     break;
                 case GlobalStatic.KivalaszthatoTipus.XLSX:
                     // Excel 2007 fájl felolvasása
-                    fejlecOk = importHelper.HeaderCheckfromXLSX(FileNev, ImportTetelekTipusa.KULDEMENY);
+                    fejlecOk = importHelper.HeaderCheckfromXLSX(FileNev, ImportTetelekTipusa.Kuldemeny);
                     break;
             }
             importHelper.ProgressRefresh -= new ImportHelper.ProgressFrissitEventHandler(importHelper_ProgressRefresh1);

@@ -184,7 +184,7 @@ namespace Cimiratkitolto.Gui.ViewModel
             // This must run before the ImpSzerkezet is created, because the constructor below
             // reads mOszlopLista.
             OszlopListaFeltolt();
-            oUL = new ImpSzerkezet(ImpSzerkezet.ImportTipus.KULDEMENY, mOszlopLista, false);
+            oUL = new ImpSzerkezet(ImpSzerkezet.ImportTipus.Kuldemeny, mOszlopLista, false);
             KuldemenyImpSzerkezetInitialize();
         }
 

@@ -803,7 +803,7 @@ namespace Cimiratkitolto.Gui.ViewModel
         void ImportExecute()
         {
             new UnitOfWorkLocalDb();
-            if (!App.Current.RagszamEllenorzes(false, true, ImportKuldemenyek.Count())) {
+            if (!App.Current.RagszamEllenorzes(false, true, ImportKuldemenyek.Count(), 1)) {
                 MainWindow.Alert(Gui.Services.DialogService.HyperlinkDialogs.TrackingNumber(Lokalizacio.Instance.GetUIString("RAGSZAM_ELFOGYOTT")));
                 return; }
 

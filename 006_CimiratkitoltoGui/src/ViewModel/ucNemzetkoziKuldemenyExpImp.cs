@@ -17,6 +17,7 @@ using Cimiratkitolto.Logic.Common;
 using Cimiratkitolto.Gui.ViewModel.Kereses;
 using Cimiratkitolto.Logic.Cimirat.Nemzetkozi;
 using Cimiratkitolto.Model;
+using MvvmValidation;
 
 namespace Cimiratkitolto.Gui.ViewModel
 {
@@ -803,7 +804,7 @@ namespace Cimiratkitolto.Gui.ViewModel
             {
                 QrKodManager _mQrKodManager = new QrKodManager(App.Current.QrCodeGenerateFunc);
                 NemzetkoziCimiratManager cimiratManager = new NemzetkoziCimiratManager(_mQrKodManager, mNyomtatasiBeallitasok);
-                PrinterSettings pSettingsCimirat = App.Current.GetPrinterSettings(CimiratNyomtatasBeallitas.NyomtatvanyTipusok.Cimirat, cimiratManager.NyomtatasiBeallitasok);
+                PrinterSettings pSettingsCimirat = App.Current.GetPrinterSettings(CimiratNyomtatasBeallitas.NyomtatvanyTipusok.CimiratA4, cimiratManager.NyomtatasiBeallitasok);
                 // A missing printer becomes an exception, so the catch below logs it. Nothing is
                 // marked as printed in that case.
                 if (pSettingsCimirat == null)
@@ -820,7 +821,7 @@ namespace Cimiratkitolto.Gui.ViewModel
                     .Where(fk => pKuldemenyek.Any(pk => pk.Azonosito == fk.Azonosito))
                     .ToList())
                 {
-                    kuldi.CimiratStatusz = NemzetkoziKuldemeny.CimiratNyomtatasiStatus.Kinyomtatva;
+                    kuldi.CimiratStatusz = NemzetkoziKuldemeny.CimiratNyomtatasiStatus.Nyomtatva;
                 }
                 this._feladojegyzek.Save();
             }
@@ -1232,7 +1233,7 @@ namespace Cimiratkitolto.Gui.ViewModel
                 }
                 else
                 {
-                    oKuldImpSzerkUl = new ImpSzerkezet(ImpSzerkezet.ImportTipus.NemzetkoziKuldemeny, this.importSzerkezetOszlopLista);
+                    oKuldImpSzerkUl = new ImpSzerkezet(ImpSzerkezet.ImportTipus.NemzetkoziKuldemeny, this.importSzerkezetOszlopLista, false);
                 }
 
 

@@ -324,7 +324,7 @@ namespace Cimiratkitolto.Gui.ViewModel
             Boolean OnlyPartnerModified = false;
             Boolean OnlyCimadatModified = false;
             bool CsakCimadatMegjegyzesModositottak = false;
-            pManager.ModositottPartnerVagyCimadat(savePartner, saveCimadat, ref OnlyPartnerModified, ref OnlyCimadatModified, Ugyfeladat1Update, Ugyfeladat2Update, CimadatMegjegyzesUpdate, ref CsakCimadatMegjegyzesModositottak);
+            pManager.ModositottPartnerVagyCimadat(savePartner, saveCimadat, out OnlyPartnerModified, out OnlyCimadatModified, Ugyfeladat1Update, Ugyfeladat2Update, CimadatMegjegyzesUpdate, out CsakCimadatMegjegyzesModositottak);
             if (OnlyPartnerModified || OnlyCimadatModified)
             {
                 DialogParameters parameters;
@@ -2524,13 +2524,13 @@ namespace Cimiratkitolto.Gui.ViewModel
                             switch (AktualisUzemmod)
                             {
                                 case Uzemmod.ImportPartnerModositas:
-                                    return Logic.PartnerEllenorzes.EllenorzesTipus.Import;
+                                    return Logic.PartnerEllenorzes.EllenorzesTipus.PartnerImportalas;
                                 case Uzemmod.UjPartnerRogzites:
-                                    return Logic.PartnerEllenorzes.EllenorzesTipus.UjPartnerRogzites;
+                                    return Logic.PartnerEllenorzes.EllenorzesTipus.UjPartner;
                                 case Uzemmod.Modositas:
-                                    return Logic.PartnerEllenorzes.EllenorzesTipus.Modositas;
+                                    return Logic.PartnerEllenorzes.EllenorzesTipus.PartnerModositas;
                                 default:
-                                    return Logic.PartnerEllenorzes.EllenorzesTipus.Undefined;
+                                    return Logic.PartnerEllenorzes.EllenorzesTipus.PartnerRogzites;
                             }
                         };
                         // Name length limit is 120 characters for an international sender and 150
@@ -2635,13 +2635,13 @@ namespace Cimiratkitolto.Gui.ViewModel
                                     switch (uz)
                                     {
                                         case Uzemmod.UjPartnerRogzites:
-                                            return Logic.PartnerEllenorzes.EllenorzesTipus.UjPartnerRogzites;
+                                            return Logic.PartnerEllenorzes.EllenorzesTipus.UjPartner;
                                         case Uzemmod.Modositas:
-                                            return Logic.PartnerEllenorzes.EllenorzesTipus.Modositas;
+                                            return Logic.PartnerEllenorzes.EllenorzesTipus.PartnerModositas;
                                         case Uzemmod.ImportPartnerModositas:
-                                            return Logic.PartnerEllenorzes.EllenorzesTipus.ImportPartnerModositas;
+                                            return Logic.PartnerEllenorzes.EllenorzesTipus.PartnerImportModositas;
                                         default:
-                                            return Logic.PartnerEllenorzes.EllenorzesTipus.Undefined;
+                                            return Logic.PartnerEllenorzes.EllenorzesTipus.PartnerRogzites;
                                     }
                                 };
 
@@ -2724,13 +2724,13 @@ namespace Cimiratkitolto.Gui.ViewModel
                             switch (uz)
                             {
                                 case Uzemmod.Modositas:
-                                    return Logic.PartnerEllenorzes.EllenorzesTipus.Modositas;
+                                    return Logic.PartnerEllenorzes.EllenorzesTipus.PartnerModositas;
                                 case Uzemmod.UjPartnerRogzites:
-                                    return Logic.PartnerEllenorzes.EllenorzesTipus.UjPartnerRogzites;
+                                    return Logic.PartnerEllenorzes.EllenorzesTipus.UjPartner;
                                 case Uzemmod.ImportPartnerModositas:
-                                    return Logic.PartnerEllenorzes.EllenorzesTipus.ImportPartnerModositas;
+                                    return Logic.PartnerEllenorzes.EllenorzesTipus.PartnerImportModositas;
                                 default:
-                                    return Logic.PartnerEllenorzes.EllenorzesTipus.Undefined;
+                                    return Logic.PartnerEllenorzes.EllenorzesTipus.PartnerRogzites;
                             }
                         };
                         partnerKodErrorMessage = PartnerEllenorzes.EgyediPartnerKodErrorMessage(this.PartnerKod, this.PartnerId, this.PartnerNev, this.Email, this.Telefonszam, egyediPartnerKodErrorMessageEllenorzesTipus(AktualisUzemmod), ImportSorszam);

@@ -25,7 +25,7 @@ namespace Cimiratkitolto.Gui.ViewModel
         {
             OszlopListaFeltolt();
             // The third argument is false; its meaning lies in ImpSzerkezet.
-            this.oUL = new ImpSzerkezet(ImpSzerkezet.ImportTipus.PARTNER, mOszlopLista, false);
+            this.oUL = new ImpSzerkezet(ImpSzerkezet.ImportTipus.Partner, mOszlopLista, false);
             PartnerImpSzerkezetInitialize();
         }
         /// <summary>

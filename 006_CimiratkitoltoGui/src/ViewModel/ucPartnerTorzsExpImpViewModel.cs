@@ -484,7 +484,7 @@ namespace Cimiratkitolto.Gui.ViewModel
             i = 0;
             foreach (CimekEntity cim in lista)
             {
-                Logic.PartnerEllenorzes.FormazottTelefonszam frmTelefonszam = PartnerEllenorzes.TelefonszamFormazas(cim.Partner.Telefonszam);
+                Logic.PartnerEllenorzes.FormazottTelefonszam frmTelefonszam = Logic.PartnerEllenorzes.TelefonszamFormazas(cim.Partner.Telefonszam);
                 dr = dt.NewRow();
                 i++;
                 // sorszam is a running number that starts at 1 for the first address row.

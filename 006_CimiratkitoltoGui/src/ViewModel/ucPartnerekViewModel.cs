@@ -1466,7 +1466,7 @@ namespace Cimiratkitolto.Gui.ViewModel
             // The address is validated only when the partner data is valid, so an item carries at
             // most one of the two error keys. The limit of 150 is passed to the partner check as
             // is.
-            if (!PartnerEllenorzes.ErvenyesPartnerAdat(newPartner, Logic.PartnerEllenorzes.EllenorzesTipus.Modositas, 150))
+            if (!PartnerEllenorzes.ErvenyesPartnerAdat(newPartner, Logic.PartnerEllenorzes.EllenorzesTipus.PartnerModositas, 150))
             {
                 importItem.ImportErrorKeys.Add("ErvenytelenPartnerAdat");
             }
@@ -1647,7 +1647,7 @@ namespace Cimiratkitolto.Gui.ViewModel
                 #region Telefonszám formázás
                 if (!string.IsNullOrEmpty(pit.Telefonszam))
                 {
-                    Logic.PartnerEllenorzes.FormazottTelefonszam tsz = PartnerEllenorzes.TelefonszamFormazas(pit.Telefonszam);
+                    Logic.PartnerEllenorzes.FormazottTelefonszam tsz = Logic.PartnerEllenorzes.TelefonszamFormazas(pit.Telefonszam);
                     // Phone numbers that cannot be formatted keep their original text.
                     pit.Telefonszam = tsz.isValid ? tsz.FormazottErtek : tsz.EredetiErtek;
                 }
@@ -1973,7 +1973,7 @@ namespace Cimiratkitolto.Gui.ViewModel
         private void LoadPartnerImportFile_XLSX(string FilePath, bool VanFejlec)
         {
             System.Data.DataTable data;
-            new ImportHelper(Lokalizacio.Instance.GetUIString("DOCREAD_ERROR"), Lokalizacio.Instance.GetUIString("ERROR"), false).LoadfromXLSX(FilePath, null, out data);
+            new ImportHelper(Lokalizacio.Instance.GetUIString("DOCREAD_ERROR"), Lokalizacio.Instance.GetUIString("ERROR"), false).LoadfromXLSX(FilePath, null, out data, ImportHelper.ImportTetelekTipusa.Partner);
             LoadPartnerImportDataTable(data, VanFejlec);
         }
 
@@ -2037,14 +2037,14 @@ namespace Cimiratkitolto.Gui.ViewModel
                 if (_modosultPartnerek.ContainsKey(eredetiPartner.Sorszam))
                 {
                     Atvezet(_modosultPartnerek[eredetiPartner.Sorszam], eredetiPartner);
-                    return ImportalandoTetelModositasValtozas.Modosult;
+                    return ImportalandoTetelModositasValtozas.MODOSULT;
                 }
                 else if (_toroltPartnerek.ContainsKey(eredetiPartner.Sorszam))
                 {
-                    return ImportalandoTetelModositasValtozas.Torolt;
+                    return ImportalandoTetelModositasValtozas.TOROLVE;
                 }
 
-                return ImportalandoTetelModositasValtozas.Valtozatlan;
+                return ImportalandoTetelModositasValtozas.NEM_MODOSULT;
             }
 
             /// <summary>

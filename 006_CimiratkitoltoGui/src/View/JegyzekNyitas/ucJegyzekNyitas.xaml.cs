@@ -32,7 +32,7 @@ namespace Cimiratkitolto.Gui.View.JegyzekNyitas
 
                     // A new partner-data control replaces the old one, so no earlier partner state
                     // remains.
-                    var ctr = new Controls.ucPartnerAdatokControl();
+                    var ctr = new View.ucPartnerAdatokControl();
                     // DataContext is taken on Loaded, after ResetModel, so it picks up the fresh
                     // PartnerAdatokView.
                     ctr.Loaded += (o, a) =>

@@ -31,7 +31,7 @@ namespace Cimiratkitolto.Gui.View.JegyzekNyitas
 
                     // A fresh partner-data control replaces the old one, so nothing from the
                     // previous partner survives.
-                    var ctr = new Controls.ucPartnerAdatokControl();
+                    var ctr = new View.ucPartnerAdatokControl();
                     // DataContext is read at load time, after ResetModel has run, so it gets the
                     // reset PartnerAdatokView.
                     ctr.Loaded += (o, a) =>

@@ -71,13 +71,13 @@ namespace Cimiratkitolto.Gui.ViewModel.Beallitasok
                 // empty string for any other type.
                 switch (Tipus)
                 {
-                    case QrKodTartalomTipus.CSOMAGAZONOSITO:
+                    case QrKodTartalomTipus.Csomagazonosito:
                         return "CSOMAGAZONOSITO";
-                    case QrKodTartalomTipus.SZABAD_SZOVEG:
+                    case QrKodTartalomTipus.SzabadSzoveg:
                         return "SZABAD_SZOVEG";
-                    case QrKodTartalomTipus.UGYFELADAT1:
+                    case QrKodTartalomTipus.Ugyfeladat1:
                         return "Ugyfeladat1";
-                    case QrKodTartalomTipus.UGYFELADAT2:
+                    case QrKodTartalomTipus.Ugyfeladat2:
                         return "Ugyfeladat2";
                     default: return string.Empty;
                 }
@@ -109,10 +109,10 @@ namespace Cimiratkitolto.Gui.ViewModel.Beallitasok
                 // ignore the setter.
                 switch (Tipus)
                 {
-                    case QrKodTartalomTipus.CSOMAGAZONOSITO: return 26;
-                    case QrKodTartalomTipus.SZABAD_SZOVEG: return _length;
-                    case QrKodTartalomTipus.UGYFELADAT1: return 40;
-                    case QrKodTartalomTipus.UGYFELADAT2: return 40;
+                    case QrKodTartalomTipus.Csomagazonosito: return 26;
+                    case QrKodTartalomTipus.SzabadSzoveg: return _length;
+                    case QrKodTartalomTipus.Ugyfeladat1: return 40;
+                    case QrKodTartalomTipus.Ugyfeladat2: return 40;
                     default: return 0;
                 }
             }

@@ -752,11 +752,11 @@ namespace Cimiratkitolto.Gui.ViewModel.Beallitasok
                 if (this._EtikettBeallitasokLista == null)
                 {
                     this._EtikettBeallitasokLista = new Dictionary<EtikettTipus, string>();
-                    this._EtikettBeallitasokLista.Add(EtikettTipus.URES, Lokalizacio.Instance.GetUIString("URES"));
-                    this._EtikettBeallitasokLista.Add(EtikettTipus.KULDEMENYAZONOSITO, Lokalizacio.Instance.GetUIString("KULDEMENYAZONOSITO"));
-                    this._EtikettBeallitasokLista.Add(EtikettTipus.SZABADSZOVEG, Lokalizacio.Instance.GetUIString("SZABAD_SZOVEG"));
-                    this._EtikettBeallitasokLista.Add(EtikettTipus.KISERO_DOKUMENTUM_AZONOSITO, Lokalizacio.Instance.GetUIString("KISERO_DOKUMENTUM_AZONOSITO"));
-                    this._EtikettBeallitasokLista.Add(EtikettTipus.QRKOD, Lokalizacio.Instance.GetUIString("QR_KOD"));
+                    this._EtikettBeallitasokLista.Add(EtikettTipus.Ures, Lokalizacio.Instance.GetUIString("URES"));
+                    this._EtikettBeallitasokLista.Add(EtikettTipus.Kuldemenyazonosito, Lokalizacio.Instance.GetUIString("KULDEMENYAZONOSITO"));
+                    this._EtikettBeallitasokLista.Add(EtikettTipus.SzabadSzoveg, Lokalizacio.Instance.GetUIString("SZABAD_SZOVEG"));
+                    this._EtikettBeallitasokLista.Add(EtikettTipus.KiseroDokumentumAzonosito, Lokalizacio.Instance.GetUIString("KISERO_DOKUMENTUM_AZONOSITO"));
+                    this._EtikettBeallitasokLista.Add(EtikettTipus.QrKod, Lokalizacio.Instance.GetUIString("QR_KOD"));
                 }
                 return this._EtikettBeallitasokLista;
             }
@@ -1091,9 +1091,9 @@ namespace Cimiratkitolto.Gui.ViewModel.Beallitasok
                 if (this._EtikettElhelyezkedeseLista == null)
                 {
                     this._EtikettElhelyezkedeseLista = new Dictionary<NyomtatvanyFormatuma, string>();
-                    this._EtikettElhelyezkedeseLista.Add(NyomtatvanyFormatuma.NORMAL, Lokalizacio.Instance.GetUIString("NORMAL_PAPIR"));
-                    this._EtikettElhelyezkedeseLista.Add(NyomtatvanyFormatuma.TEKERCSEGYMASALATT, Lokalizacio.Instance.GetUIString("TEKERCS_EGYMAS_ALATT"));
-                    this._EtikettElhelyezkedeseLista.Add(NyomtatvanyFormatuma.TEKERCSEGYMASMELLETT, Lokalizacio.Instance.GetUIString("TEKERCS_EGYMAS_MELLETT"));
+                    this._EtikettElhelyezkedeseLista.Add(NyomtatvanyFormatuma.Normal, Lokalizacio.Instance.GetUIString("NORMAL_PAPIR"));
+                    this._EtikettElhelyezkedeseLista.Add(NyomtatvanyFormatuma.TekercsEgymasAlatt, Lokalizacio.Instance.GetUIString("TEKERCS_EGYMAS_ALATT"));
+                    this._EtikettElhelyezkedeseLista.Add(NyomtatvanyFormatuma.TekercsEgymasMellett, Lokalizacio.Instance.GetUIString("TEKERCS_EGYMAS_MELLETT"));
                 }
                 return this._EtikettElhelyezkedeseLista;
             }
@@ -1158,8 +1158,8 @@ namespace Cimiratkitolto.Gui.ViewModel.Beallitasok
         public bool IsQrKodPanelEnabled {
             get {
                 return this.isQrKodAktiv
-                        || selectedEtikettBeallitasBal.Key == EtikettTipus.QRKOD
-                        || selectedEtikettBeallitasJobb.Key == EtikettTipus.QRKOD;
+                        || selectedEtikettBeallitasBal.Key == EtikettTipus.QrKod
+                        || selectedEtikettBeallitasJobb.Key == EtikettTipus.QrKod;
             }
         }
 
@@ -1482,13 +1482,13 @@ namespace Cimiratkitolto.Gui.ViewModel.Beallitasok
 
                     switch (SelectedEtikettBeallitasJobb.Key)
                     {
-                        case EtikettTipus.KULDEMENYAZONOSITO:
+                        case EtikettTipus.Kuldemenyazonosito:
                             this.IsSzabadSzovegVisibleJobb = false;
                             break;
-                        case EtikettTipus.SZABADSZOVEG:
+                        case EtikettTipus.SzabadSzoveg:
                             this.IsSzabadSzovegVisibleJobb = true;
                             break;
-                        case EtikettTipus.KISERO_DOKUMENTUM_AZONOSITO:
+                        case EtikettTipus.KiseroDokumentumAzonosito:
                             this.IsSzabadSzovegVisibleJobb = false;
                             break;
                         default:
@@ -1499,13 +1499,13 @@ namespace Cimiratkitolto.Gui.ViewModel.Beallitasok
                 case EtikettOldal.Bal:
                     switch (SelectedEtikettBeallitasBal.Key)
                     {
-                        case EtikettTipus.KULDEMENYAZONOSITO:
+                        case EtikettTipus.Kuldemenyazonosito:
                             this.IsSzabadSzovegVisibleBal = false;
                             break;
-                        case EtikettTipus.SZABADSZOVEG:
+                        case EtikettTipus.SzabadSzoveg:
                             this.IsSzabadSzovegVisibleBal = true;
                             break;
-                        case EtikettTipus.KISERO_DOKUMENTUM_AZONOSITO:
+                        case EtikettTipus.KiseroDokumentumAzonosito:
                             this.IsSzabadSzovegVisibleBal = false;
                             break;
                         default:
@@ -1586,10 +1586,10 @@ namespace Cimiratkitolto.Gui.ViewModel.Beallitasok
         /// </summary>
         public void FormatumValtozott()
         {
-            if (this.selectedEtikettElhelyezkedese.Key == NyomtatvanyFormatuma.TEKERCSEGYMASALATT)
+            if (this.selectedEtikettElhelyezkedese.Key == NyomtatvanyFormatuma.TekercsEgymasAlatt)
             {
-                this.SelectedEtikettBeallitasBal = this.EtikettBeallitasokLista.Where(e => e.Key == EtikettTipus.URES).FirstOrDefault();
-                this.SelectedEtikettBeallitasJobb = this.EtikettBeallitasokLista.Where(e => e.Key == EtikettTipus.URES).FirstOrDefault();
+                this.SelectedEtikettBeallitasBal = this.EtikettBeallitasokLista.Where(e => e.Key == EtikettTipus.Ures).FirstOrDefault();
+                this.SelectedEtikettBeallitasJobb = this.EtikettBeallitasokLista.Where(e => e.Key == EtikettTipus.Ures).FirstOrDefault();
 
                 this.IsJobbBalEnabled = false;
             }

@@ -438,7 +438,7 @@ namespace Cimiratkitolto.Gui.ViewModel.JegyzekNyitas
                 {
                     cim = new CimekEntity();
                 }
-                _partnerAdatokView = new ucPartnerAdatokViewModel(ucPartnerAdatokViewModel.Partner.CimadatTipus.Felado, ucPartnerAdatokViewModel.Uzemmod.Altalanos, partner, cim, pIsViewOnly: false, pIsFromUkt: false, pIsLehivas: false, pIsNemzetkozi: true);
+                _partnerAdatokView = new ucPartnerAdatokViewModel(ucPartnerAdatokViewModel.Partner.CimadatTipus.Felado, ucPartnerAdatokViewModel.Uzemmod.Altalanos, partner, cim, false, false, false, true);
                 // International senders may only use home delivery.
                 this._partnerAdatokView.SzukitValaszthatoSzallitasiModok(new ucPartnerAdatokViewModel.Partner.SzallitasiModok[] { ucPartnerAdatokViewModel.Partner.SzallitasiModok.Hazhozkezbesites });
                 if (this._partnerAdatokView.GetPartner() != null)
@@ -449,7 +449,7 @@ namespace Cimiratkitolto.Gui.ViewModel.JegyzekNyitas
             }
             else
             {
-                _partnerAdatokView = new ucPartnerAdatokViewModel(ucPartnerAdatokViewModel.Partner.CimadatTipus.Felado, ucPartnerAdatokViewModel.Uzemmod.Altalanos, null, null, pIsViewOnly: false, pIsFromUkt: false, pIsLehivas: false, pIsNemzetkozi: true);
+                _partnerAdatokView = new ucPartnerAdatokViewModel(ucPartnerAdatokViewModel.Partner.CimadatTipus.Felado, ucPartnerAdatokViewModel.Uzemmod.Altalanos, null, null, false, false, false, true);
             }
             // Each call builds a fresh sender view model and subscribes to it, so the handler
             // follows the current form.

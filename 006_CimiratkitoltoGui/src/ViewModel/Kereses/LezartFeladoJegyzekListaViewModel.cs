@@ -206,7 +206,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Kereses
         {
             var generator = new Generator(kivalasztottJegyzek);
             generator.WizardRequested += efjGenerator_WizardRequested;
-            generator.Start(EfjCsatorna.WebServiceAPI);
+            generator.Start(EfjCsatorna.Kozvetlen);
         }
 
         private void efjGenerator_WizardRequested(object sender, WizardRequestedEventArgs e)
@@ -425,7 +425,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Kereses
             {
                 // All three forms use the printer settings of the Jegyzek form type; when none are
                 // configured nothing is printed and nothing is reported.
-                var printerSettings = App.Current.GetPrinterSettings(Model.CimiratNyomtatasBeallitas.NyomtatvanyTipusok.Jegyzek);
+                var printerSettings = App.Current.GetPrinterSettings(Model.CimiratNyomtatasBeallitas.NyomtatvanyTipusok.Feladojegyzek);
                 if (printerSettings != null)
                 {
                     // The form takes its orientation from the configured printer's default page
@@ -461,7 +461,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Kereses
             }
             else
             {
-                var printerSettings = App.Current.GetPrinterSettings(Model.CimiratNyomtatasBeallitas.NyomtatvanyTipusok.Jegyzek);
+                var printerSettings = App.Current.GetPrinterSettings(Model.CimiratNyomtatasBeallitas.NyomtatvanyTipusok.Feladojegyzek);
                 if (printerSettings != null)
                 {
                     nyomtatvany.Landscape = printerSettings.DefaultPageSettings.Landscape;
@@ -495,7 +495,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Kereses
             }
             else
             {
-                var printerSettings = App.Current.GetPrinterSettings(Model.CimiratNyomtatasBeallitas.NyomtatvanyTipusok.Jegyzek);
+                var printerSettings = App.Current.GetPrinterSettings(Model.CimiratNyomtatasBeallitas.NyomtatvanyTipusok.Feladojegyzek);
                 if (printerSettings != null)
                 {
                     nyomtatvany.Landscape = printerSettings.DefaultPageSettings.Landscape;

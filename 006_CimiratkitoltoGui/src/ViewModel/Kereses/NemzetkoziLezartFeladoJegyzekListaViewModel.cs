@@ -143,7 +143,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Kereses
         {
             var generator = new NemzetkoziGenerator(kivalasztottJegyzek);
             generator.WizardRequested += efjGenerator_WizardRequested;
-            generator.Start(EfjCsatorna.WebService);
+            generator.Start(EfjCsatorna.Kozvetlen);
         }
 
         private void efjGenerator_WizardRequested(object sender, WizardRequestedEventArgs e)
@@ -244,7 +244,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Kereses
             // from an empty folder.
             string selectedPath = string.Empty;
 
-            using (UnitOfWorkLocalDb uow = new UnitOfWorkLocalDb(null))
+            using (UnitOfWorkLocalDb uow = new UnitOfWorkLocalDb())
             {
                 var repository = uow.Beallitasok;
                 var pdfPath = repository.GetErtek<string>("LEZARAS_PDF_MENTESIUTVONAL", string.Empty);
@@ -314,7 +314,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Kereses
             }
             else
             {
-                var printerSettings = App.Current.GetPrinterSettings(Model.CimiratNyomtatasBeallitas.NyomtatvanyTipusok.ZarolasJegyzek, null, true, 1);
+                var printerSettings = App.Current.GetPrinterSettings(Model.CimiratNyomtatasBeallitas.NyomtatvanyTipusok.Feladojegyzek, null, true, 1);
 
                 // Null settings mean no printer was chosen, and then nothing is printed.
                 if (printerSettings != null)

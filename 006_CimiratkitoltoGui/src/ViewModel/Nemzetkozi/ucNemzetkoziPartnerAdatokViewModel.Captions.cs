@@ -19,7 +19,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
    /// Default type is used by SzallitasiMod.CreateSzallitasiMod, which only needs the delivery mode
    /// captions.
    /// </summary>
-   public Captions(Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus cimadatTipusa = Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.Alapertelmezett)
+   public Captions(Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus cimadatTipusa = Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.NemMeghatarozott)
    {
     this.cimadatTipusa = cimadatTipusa;
    }
@@ -42,9 +42,9 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
      // caption.
      switch (cimadatTipusa)
      {
-      case Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.Cimzetti:
+      case Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.Cimzett:
        return Lokalizacio.Instance.GetUIString("CimzettKeresesCaption");
-      case Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.Feladoi:
+      case Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.Felado:
        return Lokalizacio.Instance.GetUIString("FeladoKeresesCaption");
       default:
        return Lokalizacio.Instance.GetUIString("PartnerKeresesCaption");
@@ -66,9 +66,9 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
     {
      switch (cimadatTipusa)
      {
-      case Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.Cimzetti:
+      case Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.Cimzett:
        return Lokalizacio.Instance.GetUIString("CimzettKodCaption");
-      case Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.Feladoi:
+      case Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.Felado:
        return Lokalizacio.Instance.GetUIString("FeladoKodCaption");
       default:
        return Lokalizacio.Instance.GetUIString("PartnerKodCaption");
@@ -90,9 +90,9 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
     {
      switch (cimadatTipusa)
      {
-      case Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.Cimzetti:
+      case Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.Cimzett:
        return Lokalizacio.Instance.GetUIString("CimzettNevCaption");
-      case Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.Feladoi:
+      case Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.Felado:
        return Lokalizacio.Instance.GetUIString("FeladoNevCaption");
       default:
        return Lokalizacio.Instance.GetUIString("PartnerNevCaption");

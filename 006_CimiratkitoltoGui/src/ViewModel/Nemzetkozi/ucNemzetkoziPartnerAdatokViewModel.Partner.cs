@@ -131,8 +131,8 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
      if (string.IsNullOrEmpty(partnerKodHosszHiba))
      {
       Func<Uzemmod, Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus> ellenorzesTipusFactory = (uz) => { return uz == Uzemmod.Modositas ?
-             Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.Modositas : (uz == Uzemmod.UjPartnerRogzites ? Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.UjPartner :
-             (uz == Uzemmod.ImportPartnerModositas ? Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.ImportPartnerModositas : Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.Alapertelmezett)); };
+             Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.PartnerModositas : (uz == Uzemmod.UjPartnerRogzites ? Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.UjPartner :
+             (uz == Uzemmod.ImportPartnerModositas ? Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.PartnerImportModositas : Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.PartnerRogzites)); };
       partnerKodHosszHiba = NemzetkoziPartnerEllenorzes.EgyediPartnerKodErrorMessage(this.PartnerKod, this.PartnerId, this.PartnerNev, this.Email, this.Telefonszam, ellenorzesTipusFactory(this.AktualisUzemmod), _importSorszam);
      }
      if (string.IsNullOrEmpty(partnerKodHosszHiba)) { return new RuleResult(); } else { return RuleResult.Assert(false, partnerKodHosszHiba); }
@@ -378,8 +378,8 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
        if (String.IsNullOrEmpty(result))
        {
         Func<Uzemmod, Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus> ellenorzesTipusFactory = (uz) => { return uz == Uzemmod.Modositas ?
-              Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.Modositas : (uz == Uzemmod.UjPartnerRogzites ? Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.UjPartner :
-              (uz == Uzemmod.ImportPartnerModositas ? Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.ImportPartnerModositas : Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.Alapertelmezett)); };
+              Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.PartnerModositas : (uz == Uzemmod.UjPartnerRogzites ? Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.UjPartner :
+              (uz == Uzemmod.ImportPartnerModositas ? Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.PartnerImportModositas : Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.PartnerRogzites)); };
         result = NemzetkoziPartnerEllenorzes.EgyediPartnerKodErrorMessage(this.PartnerKod, this.PartnerId, this.PartnerNev, this.Email, this.Telefonszam, ellenorzesTipusFactory(AktualisUzemmod), _importSorszam);
        }
       }
@@ -757,11 +757,11 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
          // other types accept none.
          switch (cimTipus)
          {
-          case Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.Cimzetti:
+          case Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.Cimzett:
            BelekerulhetEBetuvelKezdodoEntityViaTipus = true;
            break;
 
-          case Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.Feladoi:
+          case Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.Felado:
            switch (CimekEntity.KezbesitesiMod)
            {
             case "HA":
@@ -1003,7 +1003,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
      SetValue(PartnerIdProperty, nemzetkoziPartnerEntity.Id);
      SetValue(PartnerNevProperty, nemzetkoziPartnerEntity.Nev);
      // feladói környezetben a feladó szervezet neve mindig a bejelentkezett felhasználó neve
-     if (this.CimadatTipus == Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.Feladoi)
+     if (this.CimadatTipus == Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.Felado)
      {
       SetValue(SzervezetNevProperty, App.Current.AktualisFelhasznalo.FelhasznaloNev);
      }
@@ -1087,15 +1087,15 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
       switch (this.AktualisUzemmod)
       {
        case Uzemmod.ImportPartnerModositas:
-        // Uses EllenorzesTipus.Import here, while the PartnerKod rule maps the same mode to
-        // ImportPartnerModositas.
-        return Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.Import;
+        // Uses EllenorzesTipus.PartnerImportalas here, while the PartnerKod rule maps the same mode to
+        // PartnerImportModositas.
+        return Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.PartnerImportalas;
        case Uzemmod.UjPartnerRogzites:
         return Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.UjPartner;
        case Uzemmod.Modositas:
-        return Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.Modositas;
+        return Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.PartnerModositas;
        default:
-        return Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.Alapertelmezett;
+        return Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.EllenorzesTipus.PartnerRogzites;
       }
      };
 

@@ -170,7 +170,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
      }
 
      // feladói környezetben a feladó szervezet neve mindig a bejelentkezett felhasználó neve
-     if (cimadatTipusa == Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.Feladoi && Partner != null)
+     if (cimadatTipusa == Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.Felado && Partner != null)
      {
       Partner.SzervezetNev = App.Current.AktualisFelhasznalo.FelhasznaloNev;
       SzervezetNevIsEnabled = false;

@@ -84,7 +84,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
 
             ImportSzerkezetOszlopListaFeltolt();
 
-            PartnerImportSzerkezet = new ImpSzerkezet(ImpSzerkezet.ImportTipus.NemzetkoziPartner, mImportSzerkezetOszlopLista);
+            PartnerImportSzerkezet = new ImpSzerkezet(ImpSzerkezet.ImportTipus.NemzetkoziPartner, mImportSzerkezetOszlopLista, false);
 
             // A saved structure lets an import go ahead even when the header check fails.
             IsSzerkezet = PartnerImportSzerkezet.IsMentettSzerkezet;
@@ -513,7 +513,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
             // Loads the import column list once; later calls reuse it.
             ImportOszlopListaFeltolt();
 
-            ImportHelper importHelper = new ImportHelper(Lokalizacio.Instance.GetUIString("DOCREAD_ERROR"), Lokalizacio.Instance.GetUIString("ERROR"));
+            ImportHelper importHelper = new ImportHelper(Lokalizacio.Instance.GetUIString("DOCREAD_ERROR"), Lokalizacio.Instance.GetUIString("ERROR"), false);
             importHelper.ProgressRefresh += importHelper_ProgressRefresh;
 
             switch (mAllomanyTipus)
@@ -522,13 +522,13 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
                     bEredmeny = true;
                     break;
                 case GlobalStatic.KivalaszthatoTipus.CSV:
-                    bEredmeny = importHelper.HeaderCheckfromCSV(FileNev, ImportHelper.ImportTetelekTipusa.Nemzetkoziapartner);
+                    bEredmeny = importHelper.HeaderCheckfromCSV(FileNev, ImportHelper.ImportTetelekTipusa.NemzetkoziPartner);
                     break;
                 case GlobalStatic.KivalaszthatoTipus.XLS:
-                    bEredmeny = importHelper.HeaderCheckfromXLS(FileNev, ImportHelper.ImportTetelekTipusa.Nemzetkoziapartner);
+                    bEredmeny = importHelper.HeaderCheckfromXLS(FileNev, ImportHelper.ImportTetelekTipusa.NemzetkoziPartner);
                     break;
                 case GlobalStatic.KivalaszthatoTipus.XLSX:
-                    bEredmeny = importHelper.HeaderCheckfromXLSX(FileNev, ImportHelper.ImportTetelekTipusa.Nemzetkoziapartner);
+                    bEredmeny = importHelper.HeaderCheckfromXLSX(FileNev, ImportHelper.ImportTetelekTipusa.NemzetkoziPartner);
                     break;
                 default:
                     break;

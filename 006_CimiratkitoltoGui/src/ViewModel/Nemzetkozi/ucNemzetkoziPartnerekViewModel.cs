@@ -637,7 +637,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
             // When another editing action holds the lock, nothing opens.
             if (!App.Current.TryAquireLock(_partnerLock)) return;
 
-            ucNemzetkoziPartnerAdatokViewModel dc = new ucNemzetkoziPartnerAdatokViewModel(CimadatTipus.EgyebCim, ucNemzetkoziPartnerAdatokViewModel.Uzemmod.UjPartnerRogzites, null, null, true, true, false);
+            ucNemzetkoziPartnerAdatokViewModel dc = new ucNemzetkoziPartnerAdatokViewModel(CimadatTipus.NemMeghatarozott, ucNemzetkoziPartnerAdatokViewModel.Uzemmod.UjPartnerRogzites, null, null, true, true, false);
             if (ReloadPartnerAdatokControl != null)
             {
                 ReloadPartnerAdatokControl(dc);
@@ -684,7 +684,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
 
             // The new address goes to the partner of the first selected row. Any other selected
             // rows are ignored.
-            ucNemzetkoziPartnerAdatokViewModel dc = new ucNemzetkoziPartnerAdatokViewModel(CimadatTipus.EgyebCim, ucNemzetkoziPartnerAdatokViewModel.Uzemmod.UjCimRogzites, KivalasztottCimadatok[0].Partner, null, true, true, false);
+            ucNemzetkoziPartnerAdatokViewModel dc = new ucNemzetkoziPartnerAdatokViewModel(CimadatTipus.NemMeghatarozott, ucNemzetkoziPartnerAdatokViewModel.Uzemmod.UjCimRogzites, KivalasztottCimadatok[0].Partner, null, true, true, false);
             if (ReloadPartnerAdatokControl != null)
             {
                 ReloadPartnerAdatokControl(dc);
@@ -701,7 +701,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
             if (!App.Current.TryAquireLock(_partnerLock)) return;
 
             // Only the first selected row is opened for editing.
-            ucNemzetkoziPartnerAdatokViewModel dc = new ucNemzetkoziPartnerAdatokViewModel(CimadatTipus.EgyebCim, ucNemzetkoziPartnerAdatokViewModel.Uzemmod.Modositas, KivalasztottCimadatok[0].Partner, KivalasztottCimadatok[0], true, true, false);
+            ucNemzetkoziPartnerAdatokViewModel dc = new ucNemzetkoziPartnerAdatokViewModel(CimadatTipus.NemMeghatarozott, ucNemzetkoziPartnerAdatokViewModel.Uzemmod.Modositas, KivalasztottCimadatok[0].Partner, KivalasztottCimadatok[0], true, true, false);
             if (ReloadPartnerAdatokControl != null)
             {
                 ReloadPartnerAdatokControl(dc);
@@ -991,18 +991,18 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
             /// If a row is in both sets, the edit wins and the row is reported as modified. Rows in
             /// neither set stay unchanged.
             /// </summary>
-            public ImportalandoTetelModositasValtozas ValtozasokAtvezetese(NemzetkoziPartnerEntity eredetiNemzetkoziPartner)
+            public Logic.Nemzetkozi.ImportalandoTetelModositasValtozas ValtozasokAtvezetese(NemzetkoziPartnerEntity eredetiNemzetkoziPartner)
             {
                 if (_modosultPartnerek.ContainsKey(eredetiNemzetkoziPartner.Sorszam))
                 {
                     Atvezet(_modosultPartnerek[eredetiNemzetkoziPartner.Sorszam], eredetiNemzetkoziPartner);
-                    return ImportalandoTetelModositasValtozas.Modositva;
+                    return Logic.Nemzetkozi.ImportalandoTetelModositasValtozas.MODOSULT;
                 }
                 else if (_toroltPartnerek.ContainsKey(eredetiNemzetkoziPartner.Sorszam))
                 {
-                    return ImportalandoTetelModositasValtozas.Torolve;
+                    return Logic.Nemzetkozi.ImportalandoTetelModositasValtozas.TOROLVE;
                 }
-                return ImportalandoTetelModositasValtozas.Valtozatlan;
+                return Logic.Nemzetkozi.ImportalandoTetelModositasValtozas.NEM_MODOSULT;
             }
 
             /// <summary>
@@ -1026,7 +1026,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
         {
             // The editor is opened on partner and address objects built from the first selected
             // import row, in import edit mode.
-            ucNemzetkoziPartnerAdatokViewModel dc = new ucNemzetkoziPartnerAdatokViewModel(CimadatTipus.EgyebCim,
+            ucNemzetkoziPartnerAdatokViewModel dc = new ucNemzetkoziPartnerAdatokViewModel(CimadatTipus.NemMeghatarozott,
                 ucNemzetkoziPartnerAdatokViewModel.Uzemmod.ImportPartnerModositas, KivalasztottImportTetelek[0].Partner(), KivalasztottImportTetelek[0].Cimadat(), true, true, false);
             if (ReloadPartnerAdatokControl != null)
             {
@@ -1210,7 +1210,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
             foreach (NemzetkoziPartnerImportItem importItem in tetelek)
             {
                 NemzetkoziPartnerImportItemPOCO importItemPoco = importItem.GetPOCO();
-                PartnerImportItemPOCOEllenorzes(importItemPoco, CimadatTipus.EgyebCim);
+                PartnerImportItemPOCOEllenorzes(importItemPoco, CimadatTipus.NemMeghatarozott);
                 importItem.CopyErrorsFromPoco(importItemPoco);
             }
         }
@@ -1270,7 +1270,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
                     AktualisAllapot = Allapot.Bongeszes;
                     break;
                 case Allapot.UjPartnerRogzites:
-                    PartnerAdatokManager.SavePartnerEsCimadat(PartnerEntity, CimekEntity);
+                    PartnerAdatokManager.SavePartnerEsCimadat(PartnerEntity, CimekEntity, false, true, true, true);
                     AktualisAllapot = Allapot.Bongeszes;
                     break;
             }
@@ -1289,7 +1289,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
             // on the UI thread.
             Task
                 .Factory
-                .StartNew<IList<NemzetkoziCimekEntity>>(() => new UnitOfWorkLocalDb(null).NemzetkoziPartnerRepo.Cimadatok())
+                .StartNew<IList<NemzetkoziCimekEntity>>(() => new UnitOfWorkLocalDb().NemzetkoziPartnerRepo.Cimadatok())
                 .ContinueWith((res) =>
                 {
                     App.Current.IsBusy = false;
@@ -1368,7 +1368,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
             importItem.AdjustPartner(partner);
             importItem.AdjustCimadat(cim);
 
-            if (!NemzetkoziPartnerEllenorzes.ErvenyesPartnerAdat(partner, EllenorzesTipus.Import))
+            if (!NemzetkoziPartnerEllenorzes.ErvenyesPartnerAdat(partner, EllenorzesTipus.PartnerImportalas))
             {
                 importItem.ImportErrorKeys.Add("ErvenytelenPartnerAdat");
             }
@@ -1400,7 +1400,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
         /// </summary>
         public void ImportalandoPartnerEllenorzes(NemzetkoziPartnerImportItemPOCO importItem)
         {
-            PartnerImportItemPOCOEllenorzes(importItem, CimadatTipus.EgyebCim);
+            PartnerImportItemPOCOEllenorzes(importItem, CimadatTipus.NemMeghatarozott);
 
             System.Threading.Interlocked.Increment(ref _importBgEllenorzottDarab);
             // The bar is updated only on every third row, to limit calls across threads. Example:
@@ -1854,7 +1854,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
             DataTable results;
 
             ImportHelper IH = new ImportHelper(Lokalizacio.Instance.GetUIString("DOCREAD_ERROR"), Lokalizacio.Instance.GetUIString("ERROR"), false);
-            IH.LoadfromXLSX(FilePath, null, out results, ImportHelper.ImportTetelekTipusa.NemzetkoziPartnerImport);
+            IH.LoadfromXLSX(FilePath, null, out results, ImportHelper.ImportTetelekTipusa.NemzetkoziPartner);
             LoadPartnerImportDataTable(results, VanFejlec);
         }
 

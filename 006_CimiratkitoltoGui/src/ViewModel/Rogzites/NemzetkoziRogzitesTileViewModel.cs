@@ -146,7 +146,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Rogzites
 				{
 					// Returning to the opening screen resets it, forcing the form contents to be
 					// refreshed.
-					ucJegyzekNyitasViewModel.Reset(ucJegyzekNyitasViewModel, pForceUrlaptartalom: true);
+					ucJegyzekNyitasViewModel.Reset(ucJegyzekNyitasViewModel, true);
 				}
 			}
 			base.BeforeShow();
@@ -182,7 +182,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Rogzites
 			_kuldExpImpView.Visszalepes += _kuldExpImpView_Visszalepes;
 			_kuldExpImpView.NyomtatasKesz += delegate
 			{
-				_kuldListaView.LoadKuldemenyek(pReload: true);
+				_kuldListaView.LoadKuldemenyek(true);
 			};
 			CurrentView = _kuldExpImpView;
 		}
@@ -190,7 +190,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Rogzites
 		private void _kuldExpImpView_Visszalepes(object sender, EventArgs e)
 		{
 			_kuldExpImpView.Visszalepes -= _kuldExpImpView_Visszalepes;
-			_kuldListaView.LoadKuldemenyek(pReload: true);
+			_kuldListaView.LoadKuldemenyek(true);
 			// The lock is released before switching back, so the list is editable again as soon as
 			// it is shown.
 			_kuldemenyImportLock.release();
@@ -268,7 +268,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Rogzites
 			}
 			try
 			{
-				_kuldListaView.LoadKuldemenyek(pReload: true);
+				_kuldListaView.LoadKuldemenyek(true);
 				// For new, additional-parcel and inverse actions the saved shipment is printed and
 				// the wizard restarts in the matching mode; any other action returns to the list.
 				if (_kuldWizView.KuldWizViewModel.BusinessObject.ValasztottAkcio == Akcio.UjRogzites)
@@ -318,7 +318,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Rogzites
 					return;
 				}
 				// The list is reloaded so the checks below see changes made by other users.
-				_kuldListaView.LoadKuldemenyek(pReload: true);
+				_kuldListaView.LoadKuldemenyek(true);
 				if (pEntity != null)
 				{
 					// The entity is looked up again in the reloaded list rather than trusting the
@@ -391,7 +391,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Rogzites
 				_kuldListaView.KivalasztottKuldemeny = nemzetkoziKuldemenyWizardVM.BusinessObject.Kuldemeny;
 			}
 			_rogzitesLock.release();
-			_kuldListaView.LoadKuldemenyek(pReload: true);
+			_kuldListaView.LoadKuldemenyek(true);
 			_kuldWizView.Dispose();
 			_kuldWizView = null;
 		}

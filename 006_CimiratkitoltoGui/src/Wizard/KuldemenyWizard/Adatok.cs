@@ -214,7 +214,7 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard
                 if (_IsPreferaltSzolgaltatasIgenybevetel)
                 {
                     if (VarazsloMod == KuldemenyWizardMode.TovabbiCsomag ||
-                        VarazsloMod == KuldemenyWizardMode.NewDrawn ||
+                        VarazsloMod == KuldemenyWizardMode.Uj ||
                         VarazsloMod == KuldemenyWizardMode.PlusInverz ||
                         ( VarazsloMod == KuldemenyWizardMode.Javitas && this.Alapbeallitasok.AlapertelmezettKulonszolgaltatasokImport))
                     {

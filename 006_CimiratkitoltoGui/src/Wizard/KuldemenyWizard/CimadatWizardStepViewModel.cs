@@ -305,7 +305,7 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard
             var ugyeladatkotelezo2 = BusinessObject.Alapbeallitasok.Ugyfeladat2;
             var showokmany = (BusinessObject.VarazsloMod == KuldemenyWizardMode.Modositas);
 
-            var cimadatTipus = BusinessObject.Kuldemeny.IsInverz ? ucPartnerAdatokViewModel.Partner.CimadatTipus.Inverz : ucPartnerAdatokViewModel.Partner.CimadatTipus.Normal;
+            var cimadatTipus = BusinessObject.Kuldemeny.IsInverz ? ucPartnerAdatokViewModel.Partner.CimadatTipus.Felado : ucPartnerAdatokViewModel.Partner.CimadatTipus.Cimzett;
 
             BusinessObject.PartnerViewModel = new ucPartnerAdatokViewModel(cimadatTipus, getUzemmod(), currentPartnerEntity, cimekEntity, ugyeladatkotelezo1, ugyeladatkotelezo2, showokmany, false);
 
@@ -476,7 +476,7 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard
 
             // E-mail sending is queued only if it is enabled both in the settings and for this
             // wizard. Otherwise it is marked Skip.
-            BusinessObject.Kuldemeny.EmailStatusz = (BusinessObject.CimiratBeallitasok.bEmailKuldes && BusinessObject.CimiratEmailKuldesEngedlyezett) ? Kuldemeny.CimiratEmailStatus.Queued : Kuldemeny.CimiratEmailStatus.Skip;
+            BusinessObject.Kuldemeny.EmailStatusz = (BusinessObject.CimiratBeallitasok.bEmailKuldes && BusinessObject.CimiratEmailKuldesEngedlyezett) ? Kuldemeny.CimiratEmailStatus.Jelolve : Kuldemeny.CimiratEmailStatus.Nincs;
 
             if (BusinessObject.VarazsloMod == KuldemenyWizardMode.Modositas)
             {
@@ -494,7 +494,7 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard
                 var masolandoIsmetekSzama = 0;
 
                 var currentPartnerKod = BusinessObject.PartnerViewModel.SavePartnerEsCimadat(
-                    BusinessObject.Alapbeallitasok.Ugyfeladat1, BusinessObject.Alapbeallitasok.Ugyfeladat2).PartnerKod;
+                    BusinessObject.Alapbeallitasok.Ugyfeladat1, BusinessObject.Alapbeallitasok.Ugyfeladat2, false).PartnerKod;
 
                 // The price depends on the partner code, so a new code from saving the partner
                 // forces another Dijszamitas before Mentes.

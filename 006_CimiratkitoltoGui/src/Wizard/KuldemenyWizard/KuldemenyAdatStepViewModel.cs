@@ -1709,8 +1709,8 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard
             }
 
             BusinessObject.Kuldemeny.EmailStatusz = (BusinessObject.CimiratBeallitasok.bEmailKuldes && BusinessObject.CimiratEmailKuldesEngedlyezett)
-                ? Logic.Kuldemeny.CimiratEmailStatus.Ki
-                : Logic.Kuldemeny.CimiratEmailStatus.Nem;
+                ? Logic.Kuldemeny.CimiratEmailStatus.Jelolve
+                : Logic.Kuldemeny.CimiratEmailStatus.Nincs;
 
             BusinessObject.Dijszamitas();
             var briteviaHiba = string.Empty;
@@ -1917,7 +1917,7 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard
 
             // The icon is taken from the install folder by service code. A missing file gives
             // null.
-            string ikonPath = $"{Model.Infrastructure.ApplicationInstallPath}/Ikonok/{kod}.jpg";
+            string ikonPath = $"{Cimiratkitolto.Model.Infrastructure.ApplicationInstallPath}/Ikonok/{kod}.jpg";
             if (System.IO.File.Exists(ikonPath))
             {
                 ikon = new System.Windows.Media.Imaging.BitmapImage();
@@ -2011,7 +2011,7 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard
         private void KulonszolgaltatasPanelValtozott_Ido1(object sender, ucKulonszolgaltatasPanelModel.KulonszolgaltatasValtozottEventArgs e)
         {
             //Ido garancia panel
-            if (e.Akcio == ucKulonszolgaltatasPanelModel.KulonszolgaltatasValtozottEventType.Bejelolve)
+            if (e.Akcio == ucKulonszolgaltatasPanelModel.KulonszolgaltatasValtozottEventArgs.KulonszolgaltatasAkcio.Felvesz)
             {
                 BusinessObject.Kuldemeny.Kulonszolgaltatasok.Remove("K_IDO");
             }
@@ -2033,7 +2033,7 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard
         {
             if (!string.IsNullOrEmpty(e.KulonszolgaltasKod))
             {
-                if (e.Akcio == ucKulonszolgaltatasPanelModel.KulonszolgaltatasValtozottEventType.Bejelolve)
+                if (e.Akcio == ucKulonszolgaltatasPanelModel.KulonszolgaltatasValtozottEventArgs.KulonszolgaltatasAkcio.Felvesz)
                 {
                     KulonszolgModositas(e.KulonszolgaltasKod, true);
                 }
@@ -2050,7 +2050,7 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard
                 {
                     MainWindow.Alert(briteviaRes);
 
-                    if (e.Akcio == ucKulonszolgaltatasPanelModel.KulonszolgaltatasValtozottEventType.Bejelolve)
+                    if (e.Akcio == ucKulonszolgaltatasPanelModel.KulonszolgaltatasValtozottEventArgs.KulonszolgaltatasAkcio.Felvesz)
                     {
                         KulonszolgModositas(e.KulonszolgaltasKod, false);
                     }

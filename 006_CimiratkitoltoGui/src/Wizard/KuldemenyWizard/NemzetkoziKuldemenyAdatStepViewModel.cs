@@ -1113,8 +1113,8 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard
             // E-mail is queued only when it is switched on in the settings and also allowed for
             // this wizard.
             BusinessObject.Kuldemeny.EmailStatusz = BusinessObject.CimiratBeallitasok.bEmailKuldes && BusinessObject.CimiratEmailKuldesEngedlyezett
-                ? NemzetkoziKuldemeny.CimiratEmailStatus.Kuldendo
-                : NemzetkoziKuldemeny.CimiratEmailStatus.NemKuldendo;
+                ? NemzetkoziKuldemeny.CimiratEmailStatus.Jelolve
+                : NemzetkoziKuldemeny.CimiratEmailStatus.Nincs;
 
             BusinessObject.Dijszamitas(false);
 
@@ -1217,7 +1217,7 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard
                 SetPreferaltSzolgaltatasok();
 
             // Új rögzítés vagy további csomag esetén díjszámítás, ha nincs automatikus tömeg
-            if (BusinessObject.VarazsloMod == KuldemenyWizardMode.Rogzites || BusinessObject.VarazsloMod == KuldemenyWizardMode.TovabbiCsomag)
+            if (BusinessObject.VarazsloMod == KuldemenyWizardMode.Uj || BusinessObject.VarazsloMod == KuldemenyWizardMode.TovabbiCsomag)
             {
                 if (!BusinessObject.Alapbeallitasok.AutomatikusTomeg)
                 {
@@ -1309,7 +1309,7 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard
                 if (!string.IsNullOrEmpty(e.KulonszolgaltasKod))
                 {
                     // Any other action counts as removal.
-                    bool bFelvesz = e.Akcio == ucKulonszolgaltatasPanelModel.KulonszolgaltatasAkcio.Felvetel;
+                    bool bFelvesz = e.Akcio == ucKulonszolgaltatasPanelModel.KulonszolgaltatasValtozottEventArgs.KulonszolgaltatasAkcio.Felvesz;
 
                     KulonszolgModositas(e.KulonszolgaltasKod, bFelvesz);
 
@@ -1698,7 +1698,7 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard
                         // ha először enabled-re váltunk, a küldemény alapbeálításokban be van kapcsolva a négyzet
                         // azt betesszük
                         _isElozoEnabledDijPlusUtanvetel = true;
-                        if (BusinessObject.VarazsloMod == KuldemenyWizardMode.Rogzites)
+                        if (BusinessObject.VarazsloMod == KuldemenyWizardMode.Uj)
                         {
                             IsFizDijalNoveltUv = BusinessObject.Alapbeallitasok.SzallitasiDij;
                         }

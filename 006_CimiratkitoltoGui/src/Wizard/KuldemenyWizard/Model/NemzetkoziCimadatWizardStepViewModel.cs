@@ -333,7 +333,7 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard.Model
             bool Ugyfeladat1 = BusinessObject.Alapbeallitasok.Ugyfeladat1;
             bool Ugyfeladat2 = BusinessObject.Alapbeallitasok.Ugyfeladat2;
             bool isserializeable = BusinessObject.VarazsloMod==KuldemenyWizardMode.Modositas;
-            BusinessObject.PartnerViewModel = new ucNemzetkoziPartnerAdatokViewModel(Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.CimzettCim,
+            BusinessObject.PartnerViewModel = new ucNemzetkoziPartnerAdatokViewModel(Logic.Nemzetkozi.NemzetkoziPartnerEllenorzes.CimadatTipus.Cimzett,
                 getUzemMod(), selectedPartner, selectedCim, Ugyfeladat1, Ugyfeladat2, isserializeable);
 
             // The country is set before the event is hooked, so the initial service list is built
@@ -478,14 +478,14 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard.Model
             _partnerValtozott = false;
 
             // The email status depends on both the global setting and the per-dispatch permission.
-            BusinessObject.Kuldemeny.EmailStatusz = BusinessObject.CimiratBeallitasok.bEmailKuldes && BusinessObject.CimiratEmailKuldesEngedlyezett ? NemzetkoziKuldemeny.CimiratEmailStatus.Nincs_semmilyen_email : NemzetkoziKuldemeny.CimiratEmailStatus.Email_kuldes_nem_engedelyezett;
+            BusinessObject.Kuldemeny.EmailStatusz = BusinessObject.CimiratBeallitasok.bEmailKuldes && BusinessObject.CimiratEmailKuldesEngedlyezett ? NemzetkoziKuldemeny.CimiratEmailStatus.Nincs : NemzetkoziKuldemeny.CimiratEmailStatus.Nincs;
 
             int DarabSzam = 0;
             string Hiba = string.Empty;
 
             // The partner and address are saved before the shipment, so a newly created partner
             // code can be stored on it. A changed code triggers a fee recalculation.
-            string partnerkod = this.BusinessObject.PartnerViewModel.SavePartnerEsCimadat(BusinessObject.Alapbeallitasok.Ugyfeladat1, BusinessObject.Alapbeallitasok.Ugyfeladat2).PartnerKod;
+            string partnerkod = this.BusinessObject.PartnerViewModel.SavePartnerEsCimadat(BusinessObject.Alapbeallitasok.Ugyfeladat1, BusinessObject.Alapbeallitasok.Ugyfeladat2, false).PartnerKod;
 
             if (partnerkod != this.BusinessObject.Kuldemeny.Partnerkod)
             {

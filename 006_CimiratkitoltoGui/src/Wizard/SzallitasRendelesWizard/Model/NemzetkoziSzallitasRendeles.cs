@@ -262,7 +262,7 @@ namespace Cimiratkitolto.Gui.Wizard.SzallitasRendelesWizard.Model
                     }
                 }
 
-                email.Tipus = _elorejelzes ? EmailTipus.ElorejelzesMegrendeles : EmailTipus.ExportMegrendeles;
+                email.Tipus = _elorejelzes ? EmailTipus.Szallitas_elorejelzes : EmailTipus.Szallitas_megrendeles;
 
                 string targy = EMail.Targy;
 

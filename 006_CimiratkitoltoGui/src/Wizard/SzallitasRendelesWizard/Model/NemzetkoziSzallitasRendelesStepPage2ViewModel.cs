@@ -116,7 +116,7 @@ namespace Cimiratkitolto.Gui.Wizard.SzallitasRendelesWizard.Model
                         result.AddError(Lokalizacio.Instance.GetUIString("FIELDREQUIRED"));
                     else
                     {
-                        if (PartnerEllenorzes.Telefonszam(KapcsolattartoTelefon,
+                        if (Logic.PartnerEllenorzes.Telefonszam(KapcsolattartoTelefon,
                             Lokalizacio.Instance.GetUIString("VALIDPHONEREQ")) != "")
                             result.AddError(Lokalizacio.Instance.GetUIString("VALIDPHONEREQ"));
                     }

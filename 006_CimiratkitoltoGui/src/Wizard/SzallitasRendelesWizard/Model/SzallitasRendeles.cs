@@ -241,7 +241,7 @@ namespace Cimiratkitolto.Gui.Wizard.SzallitasRendelesWizard.Model
                     }
                 }
 
-                email.Tipus = this._elorejelzes ? EmailTipus.ELOREJELZES : EmailTipus.MEGRENDELES;
+                email.Tipus = this._elorejelzes ? EmailTipus.Szallitas_elorejelzes : EmailTipus.Szallitas_megrendeles;
 
                 var temaSzoveg = EMail.Targy;
                 // The subject gets a "RAK " prefix when any pallet, over-40 kg,

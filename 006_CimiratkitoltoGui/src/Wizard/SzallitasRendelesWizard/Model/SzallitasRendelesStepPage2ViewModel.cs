@@ -159,7 +159,7 @@ namespace Cimiratkitolto.Gui.Wizard.SzallitasRendelesWizard.Model
                         // Telefonszam returns an empty string when the number is accepted. Any
                         // other value is treated as an error, and the page's own message is shown
                         // instead of the returned text.
-                        if (PartnerEllenorzes.Telefonszam(KapcsolattartoTelefon, Lokalizacio.Instance.GetUIString("VALIDPHONEREQ")) != "")
+                        if (Logic.PartnerEllenorzes.Telefonszam(KapcsolattartoTelefon, Lokalizacio.Instance.GetUIString("VALIDPHONEREQ")) != "")
                             result.AddError(Lokalizacio.Instance.GetUIString("VALIDPHONEREQ"));
                     }
                     return result;
