@@ -35,5 +35,16 @@ namespace Cimiratkitolto.Gui
             // password at once.
             pwdText.Focus();
         }
+
+        // PasswordBox.Password can't be bound, so both boxes hand their text to the view model here.
+        private void pwdText_PasswordChanged(object sender, RoutedEventArgs e)
+        {
+            _model.Password = pwdText.Password;
+        }
+
+        private void pwdConfirm_PasswordChanged(object sender, RoutedEventArgs e)
+        {
+            _model.PasswordConfirm = pwdConfirm.Password;
+        }
     }
 }

@@ -363,6 +363,7 @@ namespace Cimiratkitolto.Tests.DataRepository
                 uow.Commit();
             }
             LockManager.Session = session;
+            LockManager.IsMultiUserEnabled = true; // other tests' settings may have switched it off for the process
             try
             {
                 var zar = LockManager.createjegyzekZarasLock(false);
