@@ -35,7 +35,7 @@ namespace Cimiratkitolto.Logic.Efj
 
         public override string ToString()
         {
-            return this.XmlSerializeToString(new System.Text.UTF8Encoding(false));
+            return this.XmlSerializeToString();
         }
     }
 }

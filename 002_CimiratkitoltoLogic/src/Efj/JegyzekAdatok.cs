@@ -21,7 +21,7 @@ namespace Cimiratkitolto.Logic.Efj
 
         public override string ToString()
         {
-            return this.XmlSerializeToString(new UTF8Encoding(false));
+            return this.XmlSerializeToString();
         }
     }
 }

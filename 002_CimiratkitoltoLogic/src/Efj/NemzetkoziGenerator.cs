@@ -110,8 +110,8 @@ namespace Cimiratkitolto.Logic.Efj
     }
 
     /// <summary>
-    /// Same folder layout and encoding as Generator: CelMappa\&lt;user&gt;\&lt;timestamp&gt; and the
-    /// list's own e-FJ folder, files written in Windows-1250.
+    /// Same folder layout as Generator: CelMappa\&lt;user&gt;\&lt;timestamp&gt; and the list's own e-FJ
+    /// folder. The files are written in UTF-8, the encoding the international list data declares.
     /// </summary>
     private void SaveEfjs(IList<IJegyzekXml> efjk)
     {
@@ -129,7 +129,7 @@ namespace Cimiratkitolto.Logic.Efj
             Directory.CreateDirectory(_jegyzek.GetEfjFolder());
 
           var efjFile = Path.Combine(_jegyzek.GetEfjFolder(), efj.FajlNev);
-          using (var stream = new StreamWriter(efjFile, false, Encoding.GetEncoding("WINDOWS-1250")))
+          using (var stream = new StreamWriter(efjFile, false, new UTF8Encoding(false)))
           {
             stream.Write(efj.ToString());
           }

@@ -24,7 +24,7 @@ namespace Cimiratkitolto.Tests.Jobs9b
         public void Dispose() => _ceg.Dispose();
 
         /// <summary>The EFJ settings as the settings dialog saves them, the close, then Generator.Start as the list view model runs it.</summary>
-        private static string[] EfjGeneralas(string celMappa, Func<EfjGenerator> generator, Action lezar)
+        internal static string[] EfjGeneralas(string celMappa, Func<EfjGenerator> generator, Action lezar)
         {
             new BeallitasokManager().SaveEfjKuldesBeallitas(new EfjKuldesBeallitas { Csatorna = EfjCsatorna.Adathordozo, CelMappa = celMappa, EFJAutoKuldes = true });
             lezar();
@@ -37,7 +37,7 @@ namespace Cimiratkitolto.Tests.Jobs9b
             return Directory.GetFiles(celMappa, "*.xml", SearchOption.AllDirectories);
         }
 
-        private static XDocument Beolvas(string fajl) => XDocument.Parse(File.ReadAllText(fajl, Encoding.GetEncoding("Windows-1250")));
+        internal static XDocument Beolvas(string fajl) => XDocument.Load(fajl); // in the encoding the file declares
 
         [Fact]
         public void C9_BelfoldiEfj_AdathordozoraMentve()

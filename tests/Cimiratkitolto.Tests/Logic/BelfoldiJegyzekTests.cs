@@ -116,6 +116,8 @@ namespace Cimiratkitolto.Tests.Logic
             kuldemeny.Tomeg = tomeg;
             foreach (var k in kulonszolgaltatasok)
                 kuldemeny.Kulonszolgaltatasok.Add(k);
+            if (kulonszolgaltatasok.Contains("K_EKE"))
+                kuldemeny.OrzesiIdo = "0"; // individual handling only without storage: the wizard's storage list, "0"
             kuldemeny.EmailStatusz = Kuldemeny.CimiratEmailStatus.Nincs;
             Assert.Equal("", kuldemeny.Dijszamitas(ref import, false));
             var legolcsobb = kuldemeny.GetValasztahatoAlapszolgaltatasok().OrderBy(s => s.FizDij).First();

@@ -116,7 +116,7 @@ namespace Cimiratkitolto.Tests.Logic
             kuldemeny.Tomeg = tomeg;
             if (modositando == null)
             {
-                kuldemeny.KuldemenyKategoria = 1;
+                kuldemeny.KuldemenyKategoria = 31;
                 kuldemeny.Valutanem = "EUR";
                 kuldemeny.NemzetkoziKuldemenyVamadatok.Add(new NemzetkoziKuldemenyVamadat(new NemzetkoziKuldemenyVamadatEntity { AruMegnevezes = "Könyv", AruMennyiseg = 2, AruMennyisegEgysege = "db", AruErtek = 40, VamTarifakod = "490199", SzarmazasiOrszag = "HU", NettoTomegMennyisegiEgyseg = 1.5m }));
                 kuldemeny.NemzetkoziKuldemenyDokumentumok.Add(new NemzetkoziKuldemenyDokumentum(new NemzetkoziKuldemenyDokumentumEntity { DokumentumTipus = 380, DokumentumAzonositoSzam = "SZ-2024/1", NyomtatvanySzam = "" }));

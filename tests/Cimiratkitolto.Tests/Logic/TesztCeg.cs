@@ -6,10 +6,10 @@
 // locks (the repository calls SessionManager.StartSession makes). What the activation (customer
 // file) would load is written here through the repositories:
 //  - master data (Global.dat): postcodes 1011 and 1051 Budapest; the business parcel A_175_UZL with its variants and the return
-//    receipt K_TEV, the bulky-item extra K_TER; the international services the engine builds, A_121_CSG (parcel) priced;
+//    receipt K_TEV, the bulky-item extra K_TER and K_EKE; the international services the engine builds, A_121_CSG (parcel) priced;
 //  - agreement "M1" (domestic, pick-up point "Posta 1") and "N1" (international, anywhere), each
 //    with its fee tables: base fee 1500 up to 1000 g, 2500 up to 5000 g (N1: 9000, 12000);
-//    K_TER 12 % of the base fee; K_ORZ (storage, every parcel has it) 0; K_LEH (makes M1 usable for call-off lists); K_UVT paid in cash (UV_KP);
+//    K_TER 12 % of the base fee; K_EKE (individual handling, puts the item on the pallet list) 20 %; K_ORZ (storage, every parcel has it) 0; K_LEH (makes M1 usable for call-off lists); K_UVT paid in cash (UV_KP);
 //    K_TEV (return receipt) 0;
 //  - tracking-number ranges: category 1 (domestic) 1000..1099, category 2 (international)
 //    5000..5009, valid from yesterday for a year.
@@ -64,13 +64,15 @@ namespace Cimiratkitolto.Tests.Logic
             {
                 Sql(Global, "INSERT INTO sclsSzolgaltatas (sSzolgId, sNev, sRovNev, iKezelesiMod, sErtRelacio) VALUES (@p0, @p0, @p1, 2, @p2)", szolg, szolg.Substring(szolg.Length - 3), szolg == "A_175_UZL" ? "B" : "N");
                 foreach (var valtozat in valtozatok.Split(','))
-                    Sql(Global, "INSERT INTO sclsSzolgValtozat (sValtozatId, sNev, sSzolg, sAlapKSzolg, sValKSzolgok) VALUES (@p0, @p0, @p1, '', @p2)", valtozat, szolg, szolg == "A_175_UZL" ? "K_TER,K_ORZ,K_LEH,K_UVT,K_TEV" : "");
+                    Sql(Global, "INSERT INTO sclsSzolgValtozat (sValtozatId, sNev, sSzolg, sAlapKSzolg, sValKSzolgok) VALUES (@p0, @p0, @p1, '', @p2)", valtozat, szolg, szolg == "A_175_UZL" ? "K_TER,K_ORZ,K_LEH,K_UVT,K_TEV,K_EKE" : "");
             }
-            foreach (var kulonszolg in new[] { "K_TER", "K_ORZ", "K_LEH", "K_UVT", "K_TEV" })
+            foreach (var kulonszolg in new[] { "K_TER", "K_ORZ", "K_LEH", "K_UVT", "K_TEV", "K_EKE" })
                 Sql(Global, "INSERT INTO sclsKulonSzolg (sKSzolgId, sSzolgCsopKod, sNev, sKSzolgKod, sAlapKSzolg, sKizartKSzolgok, sErtRelacio, sCsereKSzolgok, sTartKSzolgok, sCimDijKisero) VALUES (@p0, 'A_175', @p0, @p1, '', '', 'B', '', '', '1')", kulonszolg, kulonszolg.Substring(2));
             Sql(Global, "INSERT INTO sclsTipusXSzolg (sKuldTipus, iHossz, sOrszKod, sSzolg, sEgysRakTip, sErtRelacio) VALUES ('PN', 13, '', 'A_175_UZL', 'CS', 'B'), ('CC', 13, 'HU', 'A_121_CSG', 'CS', 'N')");
             Sql(Global, "INSERT INTO irszam (telepules, irsz, szolg) VALUES ('Budapest', '1011', ''), ('Budapest', '1051', '')");
-            Sql(Global, "INSERT INTO Orszagok (objectname, sOrszId, sNev, sCsomVszlt, bShengeni, sNevA) VALUES ('AT', 'AT', 'Ausztria', '1', 1, 'Austria'), ('RS', 'RS', 'Szerbia', '1', 0, 'Serbia')");
+            Sql(Global, "INSERT INTO Orszagok (objectname, sOrszId, sNev, sCsomVszlt, bShengeni, sNevA) VALUES ('AT', 'AT', 'Ausztria', '1', 1, 'Austria'), ('RS', 'RS', 'Szerbia', '1', 0, 'Serbia'), ('HU', 'HU', 'Magyarország', '1', 1, 'Hungary')");
+            // The customs document types (VamDokTipus) an item's documents are checked against: 380 invoice.
+            Sql(Global, "INSERT INTO Valasztasok (sLista, sKod, sNev, sRovNev, sParam) VALUES ('VamDokTipus', '380', 'Számla', '', '')");
             Sql(Global, "INSERT INTO Valutak (objectname, sValutanemId, sNev, sTipus, sJel) VALUES ('EUR', 'EUR', 'Euró', 'V', '€')");
             // Address master data for the address checks (CimAdatokManager, a process-wide cache): 1011 Budapest, street type "utca".
             Sql(Global, "INSERT INTO irszam (irsz, telepules, szolg) VALUES ('1011', 'Budapest', ''); INSERT INTO Jellegek (Nev) VALUES ('utca')");
@@ -97,17 +99,20 @@ namespace Cimiratkitolto.Tests.Logic
                         new sclsKulonszolgDij { sSzolg = "K_LEH", sDijak = "0", sMegallFuggo = "1" },
                         new sclsKulonszolgDij { sSzolg = "K_UVT", sBizTipus = "UV_KP", sDijak = "0", sMegallFuggo = "0" },
                         new sclsKulonszolgDij { sSzolg = "K_TEV", sDijak = "0", sMegallFuggo = "0" },
+                        new sclsKulonszolgDij { sSzolg = "K_EKE", sDijak = "0", sMegallFuggo = "0" },
                     };
                     // K_TER of a business parcel is a share of its base fee: 12 %.
-                    Verzio(adat, TorzsadatVerzioTipus.SzorzosDij, azon).SzorzosDijak = new List<sclsSzorzosDij> { new sclsSzorzosDij { sSzolg = "K_TER", sSzolgCsopKod = "", sRelacio = "", sTipus = "", sSzorzando = "ALAPDIJ", dSzorzo = 0.12m } };
+                    Verzio(adat, TorzsadatVerzioTipus.SzorzosDij, azon).SzorzosDijak = new List<sclsSzorzosDij> { new sclsSzorzosDij { sSzolg = "K_TER", sSzolgCsopKod = "", sRelacio = "", sTipus = "", sSzorzando = "ALAPDIJ", dSzorzo = 0.12m },
+                        new sclsSzorzosDij { sSzolg = "K_EKE", sSzolgCsopKod = "", sRelacio = "", sTipus = "", sSzorzando = "ALAPDIJ", dSzorzo = 0.2m } };
                     Verzio(adat, TorzsadatVerzioTipus.LepcsosDij, azon).LepcsosDijak = new List<sclsLepcsosDij>();
                 }
                 // Service conditions: each service allowed without limits ("def"), the extras under the
                 // business parcel; domestic ones in relation B, international ones abroad (K).
-                Verzio(adat, TorzsadatVerzioTipus.SzolgFelt, null).SzolgFelt = "A_175_UZL,K_TER,K_ORZ,K_LEH,K_UVT,K_TEV,A_121_CSG,A_122_ECS,A_13_EMS,A_123_EUP,A_125_HAR,A_125_HAI".Split(',')
-                    .Select((szolg, i) => new sclsSzolgFelt { sSzolg = szolg, sSzolgCsopKod = szolg.StartsWith("K_") ? "A_175_UZL" : "", sRelacio = i < 6 ? "B" : "K", sOrszag = "", sFKod1 = "def" }).ToList();
-                // The storage times a home-delivered business parcel may have; declared value needed from 40 kg.
+                Verzio(adat, TorzsadatVerzioTipus.SzolgFelt, null).SzolgFelt = "A_175_UZL,K_TER,K_ORZ,K_LEH,K_UVT,K_TEV,K_EKE,A_121_CSG,A_122_ECS,A_13_EMS,A_123_EUP,A_125_HAR,A_125_HAI".Split(',')
+                    .Select((szolg, i) => new sclsSzolgFelt { sSzolg = szolg, sSzolgCsopKod = szolg.StartsWith("K_") ? "A_175_UZL" : "", sRelacio = i < 7 ? "B" : "K", sOrszag = "", sFKod1 = "def" }).ToList();
+                // The storage times a home- or pallet-delivered (RA) business parcel may have; declared value needed from 40 kg.
                 Verzio(adat, TorzsadatVerzioTipus.SzolgParam, null).SzolgParams = new List<sclsSzolgParam> { new sclsSzolgParam { sSzolgId = "A_175_UZL", sSzolgCsopKod = "", sParNev = "orz_ido_HA", sParErtek = "0,5,10" },
+                    new sclsSzolgParam { sSzolgId = "A_175_UZL", sSzolgCsopKod = "", sParNev = "orz_ido_RA", sParErtek = "0,5,10" },
                     new sclsSzolgParam { sSzolgId = "K_ENY", sSzolgCsopKod = "A_175", sParNev = "sulytol_kotelezo", sParErtek = "40000" } };
                 Verzio(adat, TorzsadatVerzioTipus.AfaKulcs, null).AfaKulcsok = new List<sclsAFAKulcs>();
                 lokalis.IrasvedettAdatRepo.AddIrasvedettAdatToLocal(adat);
