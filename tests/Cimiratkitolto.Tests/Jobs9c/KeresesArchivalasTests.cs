@@ -105,40 +105,38 @@ namespace Cimiratkitolto.Tests.Jobs9c
             Assert.Equal(0L, TesztCeg.Sql(_archiv, "SELECT COUNT(*) FROM kuldemenyek"));
         }
 
+        /// <summary>Needs cupsd with the printer "Teszt" (.ci/run) for the reprint.</summary>
         [Fact]
-        public void E2_LezartJegyzekek_KuldemenyekEsNyomtatvanyokPdfben()
+        public void E2_LezartJegyzekek_KuldemenyekEsNyomtatvanyokPdfbenEsNyomtaton()
         {
             _jegyzek.Lezar();
             FeladojegyzekManager.Instance.ReloadUow();
             var kivalasztott = FeladojegyzekManager.Instance.GetLezartJegyzekek().Single();
             Assert.Equal(new[] { "Kiss Anna", "Nagy Béla" }, kivalasztott.Kuldemenyek.Select(k => k.CimzettNev).OrderBy(n => n));
 
-            // JegyzekUtolagosNyomtatasPDF: summary and list into <folder>\<opened>\….pdf.
-            string mappa = $@"{_ceg.Mappa}\{kivalasztott.Nyitas:yyyyMMdd_HHmmss}";
-            var j = kivalasztott;
-            var osszesito = new JegyzekOsszesitoNyomtatvanyManager
-            {
-                Felado = j.FeladoNev, FeladoTeljesCim = $"{j.FeladoIranyitoszam} {j.FeladoTelepules} {j.FeladoTeljeKozelebbiCim}", FelvevoPostahelyNev = j.FelvevoHelyMegnevezes,
-                FizMod = j.UvKezMod.Equals("UV_AT") ? "Banki átutalás" : "Készpénzes", Idoszak = $"{j.Nyitas:yyyy.MM.dd HH:mm} - {j.Zaras.Value:yyyy.MM.dd HH:mm}",
-                MegallapodasAzonosito = j.Megallapodas.Azonosito, VevoKod = FelhasznaloEntity.AktualisFelhasznalo.Azonosito, Datum = j.Feladas.ToString("yyyy.MM.dd")
-            };
-            osszesito.Setkuldemenyek(j.Kuldemenyek.Where(k => !k.IsInverz).ToList());
-            osszesito.MentesEgyPdfbe($@"{mappa}\Összesítő_{j.Id}.pdf");
-            var jegyzekNyomtatvany = new JegyzekNyomtatvanyManager
-            {
-                Felado = j.FeladoNev, FeladoTeljesCim = $"{j.FeladoIranyitoszam} {j.FeladoTelepules} {j.FeladoTeljeKozelebbiCim}", FelvevoPostahelyNev = j.FelvevoHelyMegnevezes,
-                FizMod = j.UvKezMod.Equals("UV_AT") ? "Banki átutalás" : "Készpénzes", Idoszak = $"{j.Nyitas:yyyy.MM.dd HH:mm} - {j.Zaras.Value:yyyy.MM.dd HH:mm}",
-                MegallapodasAzonosito = j.Megallapodas.Azonosito, VevoKod = FelhasznaloEntity.AktualisFelhasznalo.Azonosito, Datum = j.Feladas.ToString("yyyy.MM.dd")
-            };
-            jegyzekNyomtatvany.Setkuldemenyek(j.Kuldemenyek.Where(k => !k.IsInverz).ToList());
-            jegyzekNyomtatvany.MentesEgyPdfbe($@"{mappa}\Jegyzék_{j.Id}.pdf");
+            // JegyzekUtolagosNyomtatasPDF: summary and list into <folder>\<now>\….pdf.
+            string Fajl(string nev) => $@"{_ceg.Mappa}\{DateTime.Now:yyyyMMdd_HHmmss}\{nev}_{kivalasztott.Id}.pdf";
+            string osszesito = Fajl("Összesítő"), lista = Fajl("Jegyzék");
+            NyomtatasTests.Urlap<JegyzekOsszesitoNyomtatvanyManager>(kivalasztott).MentesEgyPdfbe(osszesito);
+            NyomtatasTests.Urlap<JegyzekNyomtatvanyManager>(kivalasztott).MentesEgyPdfbe(lista);
+            (osszesito, lista) = (osszesito.Replace('\\', Path.DirectorySeparatorChar), lista.Replace('\\', Path.DirectorySeparatorChar));
 
-            string lista = NyomtatasTests.PdfSzoveg(Path.Combine(_ceg.Mappa, kivalasztott.Nyitas.ToString("yyyyMMdd_HHmmss"), $"Jegyzék_{kivalasztott.Id}.pdf"));
+            string szoveg = NyomtatasTests.PdfSzoveg(lista);
             foreach (var k in kivalasztott.Kuldemenyek)
-                Assert.Contains(k.Azonosito + k.CimzettNev.Replace(" ", ""), lista.Replace(" ", ""));
+                Assert.Contains(k.Azonosito + k.CimzettNev.Replace(" ", ""), szoveg.Replace(" ", ""));
             // The total row: weight, value and fee of the shipments.
-            Assert.Contains($"ÖSSZESEN{kivalasztott.Kuldemenyek.Sum(k => k.Tomeg):0}0{kivalasztott.Kuldemenyek.Sum(k => k.FizDij):0}", lista);
-            Assert.Contains("Feladó Kft", NyomtatasTests.PdfSzoveg(Path.Combine(_ceg.Mappa, kivalasztott.Nyitas.ToString("yyyyMMdd_HHmmss"), $"Összesítő_{kivalasztott.Id}.pdf")));
+            Assert.Contains($"ÖSSZESEN{kivalasztott.Kuldemenyek.Sum(k => k.Tomeg):0}0{kivalasztott.Kuldemenyek.Sum(k => k.FizDij):0}", szoveg);
+            Assert.Contains("Feladó Kft", NyomtatasTests.PdfSzoveg(osszesito));
+
+            // JegyzekUtolagosNyomtatas, both questions answered yes: GetPrinterSettings(Feladojegyzek) with its preset copy.
+            var nyomtatvanyok = NyomtatasTests.Nyomtatvanyok(() =>
+            {
+                NyomtatasTests.Nyomtat(NyomtatasTests.Urlap<JegyzekOsszesitoNyomtatvanyManager>(kivalasztott), 1, 0);
+                NyomtatasTests.Nyomtat(NyomtatasTests.Urlap<JegyzekNyomtatvanyManager>(kivalasztott), 1, 0);
+            }, 2);
+            Assert.All(nyomtatvanyok, n => Assert.Equal("1", (string)n.Opciok.Attribute("copies")));
+            // The printed forms are the PDF's.
+            Assert.Equal(new[] { szoveg, NyomtatasTests.PdfSzoveg(osszesito) }.OrderBy(t => t), nyomtatvanyok.Select(n => n.Szoveg).OrderBy(t => t));
         }
     }
 }

@@ -1,8 +1,8 @@
 using System;
+using System.Collections.Generic;
 using System.Drawing.Printing;
 using System.IO;
 using System.Linq;
-using System.Reflection;
 using System.Threading;
 using System.Xml.Linq;
 using Cimiratkitolto.Logic;
@@ -17,6 +17,7 @@ namespace Cimiratkitolto.Tests.Logic
     /// Labels (C6), return receipts (C7) and closing a list with its forms (C8), called as
     /// KuldemenyListaViewModel (its PDF and print workers, TertivevenyDialogModel, the close command
     /// and its form printing) calls the Logic; the printer device is 004's spool stand-in.
+    /// The printer tests need cupsd with the printer "Teszt" (.ci/run starts and adds them).
     /// </summary>
     [Collection("Logic")]
     public class NyomtatasTests : IDisposable
@@ -32,29 +33,71 @@ namespace Cimiratkitolto.Tests.Logic
         }
 
         /// <summary>
-        /// The printer App.GetPrinterSettings hands over (the print dialog's choice). Mono loads a named
-        /// printer's settings from CUPS when the name is set, and there is none here, so the name goes in
-        /// as the dialog would leave it.
+        /// The printer App.GetPrinterSettings hands over (the print dialog's choice): the CUPS printer "Teszt",
+        /// which .ci/run adds (cupsd running; Mono takes a printer name only when CUPS knows it).
         /// </summary>
-        internal static PrinterSettings Nyomtato(short peldany)
-        {
-            var ps = new PrinterSettings { Copies = peldany };
-            typeof(PrinterSettings).GetField("printer_name", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(ps, "Nyomtató " + Guid.NewGuid().ToString("N"));
-            return ps;
-        }
+        internal static PrinterSettings Nyomtato(short peldany) => new PrinterSettings { PrinterName = "Teszt", Copies = peldany };
 
-        /// <summary>The spooled job of a printer (PdfPrinter prints on a background task): its options and its text.</summary>
-        internal static (XElement Opciok, string Szoveg) Nyomtatvany(string nyomtato)
+        /// <summary>The jobs that <paramref name="nyomtatas"/> spools (PdfPrinter prints on a background task): their options and text.</summary>
+        internal static List<(XElement Opciok, string Szoveg)> Nyomtatvanyok(Action nyomtatas, int db)
         {
             string spool = Path.Combine(Path.GetTempPath(), "BelleTorSpool");
-            for (int i = 0; i < 100; i++)
-            {
-                var opciok = Directory.Exists(spool) ? Directory.GetFiles(spool, "*.xml").Select(XElement.Load).FirstOrDefault(x => (string)x.Attribute("printer") == nyomtato) : null;
-                if (opciok != null)
-                    return (opciok, PdfSzoveg(Path.Combine(spool, (string)opciok.Attribute("file"))));
+            Directory.CreateDirectory(spool);
+            var elotte = Directory.GetFiles(spool, "*.xml");
+            nyomtatas();
+            for (int i = 0; i < 100 && Directory.GetFiles(spool, "*.xml").Except(elotte).Count() < db; i++)
                 Thread.Sleep(100);
-            }
-            throw new TimeoutException(nyomtato);
+            var uj = Directory.GetFiles(spool, "*.xml").Except(elotte).Select(XElement.Load).ToList();
+            Assert.Equal(db, uj.Count);
+            Assert.All(uj, x => Assert.Equal("Teszt", (string)x.Attribute("printer")));
+            return uj.Select(x => (x, PdfSzoveg(Path.Combine(spool, (string)x.Attribute("file"))))).ToList();
+        }
+
+        /// <summary>
+        /// The form methods of KuldemenyListaViewModel and LezartFeladoJegyzekListaViewModel (OsszesitoJegyzekNyomtatasa,
+        /// JegyzekNyomtatasa, RaklaposJegyzekNyomtatasa): the header from the closed list, the non-inverse shipments (that pass the filter).
+        /// </summary>
+        internal static T Urlap<T>(Feladojegyzek j, Func<Kuldemeny, bool> szuro = null) where T : new()
+        {
+            dynamic urlap = new T();
+            urlap.Felado = j.FeladoNev;
+            urlap.FeladoTeljesCim = string.Format("{0} {1} {2}", j.FeladoIranyitoszam, j.FeladoTelepules, j.FeladoTeljeKozelebbiCim);
+            urlap.FelvevoPostahelyNev = j.FelvevoHelyMegnevezes;
+            urlap.FizMod = j.UvKezMod.Equals("UV_AT") ? "Banki átutalás" : "Készpénzes";
+            urlap.Idoszak = string.Format("{0} - {1}", j.Nyitas.ToString("yyyy.MM.dd HH:mm"), j.Zaras.Value.ToString("yyyy.MM.dd HH:mm"));
+            urlap.MegallapodasAzonosito = j.Megallapodas.Azonosito;
+            urlap.VevoKod = FelhasznaloEntity.AktualisFelhasznalo.Azonosito;
+            urlap.Datum = j.Feladas.ToString("yyyy.MM.dd");
+            urlap.Setkuldemenyek(j.Kuldemenyek.Where(k => !k.IsInverz && (szuro == null || szuro(k))).ToList());
+            return urlap;
+        }
+
+        /// <summary>The forms' print branch: the dialog's printer (copies preset), a configured automatic copy count over it, the printer's orientation.</summary>
+        internal static void Nyomtat(dynamic urlap, short dialogPeldany, int automatikusPeldany)
+        {
+            var ps = Nyomtato(dialogPeldany);
+            if (automatikusPeldany > 0)
+                ps.Copies = (short)automatikusPeldany;
+            urlap.Landscape = ps.DefaultPageSettings.Landscape;
+            urlap.Nyomtatas(ps);
+        }
+
+        /// <summary>RaklaposJegyzekNyomtatasa's filter: delivered on a pallet or with individual handling.</summary>
+        internal static bool Raklapos(Kuldemeny k) => k.KezbHely == "RA" || k.Kulonszolgaltatasok.Contains("K_EKE") || k.Kulonszolgaltatasok.Contains("K_EXT");
+
+        /// <summary>Kiss Anna (3000 g, K_TER: 2800) and Nagy Béla (900 g, 1500 and its extras) recorded, their labels printed, the list closed as the close commands close it.</summary>
+        private static Feladojegyzek LezartJegyzek(params string[] nagyBelaKulonszolgaltatasai)
+        {
+            var jegyzek = BelfoldiJegyzekTests.JegyzekNyitas(false);
+            BelfoldiJegyzekTests.KuldemenyRogzites(jegyzek, BelfoldiJegyzekTests.PartnerMentes("Kiss Anna", "1011", "Budapest", "Fő", "utca", "2"), 3000, "K_TER");
+            BelfoldiJegyzekTests.KuldemenyRogzites(jegyzek, BelfoldiJegyzekTests.PartnerMentes("Nagy Béla", "1051", "Budapest", "Nádor", "utca", "5"), 900, nagyBelaKulonszolgaltatasai);
+            jegyzek = BelfoldiKuldemenyTests.NyitottLista();
+            foreach (var k in jegyzek.Kuldemenyek)
+                k.CimiratStatusz = Kuldemeny.CimiratNyomtatasiStatus.Nyomtatva;
+            jegyzek.Save();
+            Assert.True(jegyzek.IsLezarhato());
+            jegyzek.Lezar();
+            return jegyzek;
         }
 
         [Fact]
@@ -76,12 +119,10 @@ namespace Cimiratkitolto.Tests.Logic
             // PrintWorker: normal labels to the A4 label printer, then the status saved with the list.
             var manager = new CimiratManager(new QrKodManager(null)) { Kuldemenyek = jegyzek.Kuldemenyek.ToList() };
             Assert.True(manager.IsVanNormalKuldemeny);
-            var nyomtato = Nyomtato(2);
-            manager.Nyomtatas(nyomtato, CimiratManager.NyomtatandoCimiratTipus.Normal);
+            var nyomtatvany = Nyomtatvanyok(() => manager.Nyomtatas(Nyomtato(2), CimiratManager.NyomtatandoCimiratTipus.Normal), 1).Single();
             kuldemeny.CimiratStatusz = Kuldemeny.CimiratNyomtatasiStatus.Nyomtatva;
             jegyzek.Save();
 
-            var nyomtatvany = Nyomtatvany(nyomtato.PrinterName);
             Assert.Equal("2", (string)nyomtatvany.Opciok.Attribute("copies"));
             Assert.Contains("Kiss Anna", nyomtatvany.Szoveg);
             Assert.Equal(Kuldemeny.CimiratNyomtatasiStatus.Nyomtatva, BelfoldiKuldemenyTests.NyitottLista().Kuldemenyek.Single().CimiratStatusz);
@@ -114,63 +155,72 @@ namespace Cimiratkitolto.Tests.Logic
             Assert.DoesNotContain("Nagy Béla", szoveg);
 
             // StartPrinting
-            var nyomtato = Nyomtato(1);
             var manager = new TertivevenyManager(new QrKodManager(null)) { Landscape = !beallitas.IsAllo };
             foreach (var k in tertivevenyesek)
                 manager.AddKuldemeny(k, beallitas.XEltolas, beallitas.YEltolas);
-            manager.Nyomtatas(nyomtato);
+            var nyomtatvany = Nyomtatvanyok(() => manager.Nyomtatas(Nyomtato(1)), 1).Single();
             foreach (var k in tertivevenyesek)
                 k.TertivevenyStatusz = Kuldemeny.TertivevenyNyomtatasiStatus.Nyomtatva;
             tertivevenyesek[0].Feladojegyzek.Save();
 
-            var nyomtatvany = Nyomtatvany(nyomtato.PrinterName);
             Assert.Equal("1", (string)nyomtatvany.Opciok.Attribute("pages"));
             Assert.Contains("Kiss Anna", nyomtatvany.Szoveg);
             Assert.Equal(Kuldemeny.TertivevenyNyomtatasiStatus.Nyomtatva, BelfoldiKuldemenyTests.NyitottLista().Kuldemenyek.Single(k => k.CimzettNev == "Kiss Anna").TertivevenyStatusz);
         }
-            [Fact]
+        [Fact]
         public void C8_JegyzekLezarasaEsNyomtatvanyaiPdfben()
         {
-            var jegyzek = BelfoldiJegyzekTests.JegyzekNyitas(false);
-            BelfoldiJegyzekTests.KuldemenyRogzites(jegyzek, BelfoldiJegyzekTests.PartnerMentes("Kiss Anna", "1011", "Budapest", "Fő", "utca", "2"), 3000, "K_TER");
-            BelfoldiJegyzekTests.KuldemenyRogzites(jegyzek, BelfoldiJegyzekTests.PartnerMentes("Nagy Béla", "1051", "Budapest", "Nádor", "utca", "5"), 900);
-            jegyzek = BelfoldiKuldemenyTests.NyitottLista();
-            foreach (var k in jegyzek.Kuldemenyek)
-                k.CimiratStatusz = Kuldemeny.CimiratNyomtatasiStatus.Nyomtatva;
-            jegyzek.Save();
-
             // JegyzekLezarasPDFExecute
-            Assert.True(jegyzek.IsLezarhato());
-            jegyzek.Lezar();
-            var now = DateTime.Now;
-            string Fajl(string nev) => string.Format("{0}\\{1}\\{2}_{3}.pdf", _ceg.Mappa, now.ToString("yyyyMMdd_HHmmss"), nev, jegyzek.Id);
-            var nemInverzek = jegyzek.Kuldemenyek.Where(k => !k.IsInverz).ToList();
-            var osszesito = new JegyzekOsszesitoNyomtatvanyManager { Felado = jegyzek.FeladoNev, FeladoTeljesCim = string.Format("{0} {1} {2}", jegyzek.FeladoIranyitoszam, jegyzek.FeladoTelepules, jegyzek.FeladoTeljeKozelebbiCim),
-                FelvevoPostahelyNev = jegyzek.FelvevoHelyMegnevezes, FizMod = jegyzek.UvKezMod.Equals("UV_AT") ? "Banki átutalás" : "Készpénzes" };
-            osszesito.Idoszak = string.Format("{0} - {1}", jegyzek.Nyitas.ToString("yyyy.MM.dd HH:mm"), jegyzek.Zaras.Value.ToString("yyyy.MM.dd HH:mm"));
-            osszesito.MegallapodasAzonosito = jegyzek.Megallapodas.Azonosito;
-            osszesito.VevoKod = FelhasznaloEntity.AktualisFelhasznalo.Azonosito;
-            osszesito.Datum = jegyzek.Feladas.ToString("yyyy.MM.dd");
-            osszesito.Setkuldemenyek(nemInverzek);
-            osszesito.MentesEgyPdfbe(Fajl("Összesítő"));
-            var lista = new JegyzekNyomtatvanyManager { Felado = jegyzek.FeladoNev, FeladoTeljesCim = osszesito.FeladoTeljesCim, FelvevoPostahelyNev = jegyzek.FelvevoHelyMegnevezes, FizMod = osszesito.FizMod };
-            lista.Idoszak = osszesito.Idoszak;
-            lista.MegallapodasAzonosito = jegyzek.Megallapodas.Azonosito;
-            lista.VevoKod = FelhasznaloEntity.AktualisFelhasznalo.Azonosito;
-            lista.Datum = osszesito.Datum;
-            lista.Setkuldemenyek(nemInverzek);
-            lista.MentesEgyPdfbe(Fajl("Jegyzék"));
+            var jegyzek = LezartJegyzek();
+            string Fajl(string nev) => string.Format("{0}\\{1}\\{2}_{3}.pdf", _ceg.Mappa, DateTime.Now.ToString("yyyyMMdd_HHmmss"), nev, jegyzek.Id);
+            string osszesito = Fajl("Összesítő"), lista = Fajl("Jegyzék");
+            Urlap<JegyzekOsszesitoNyomtatvanyManager>(jegyzek).MentesEgyPdfbe(osszesito);
+            Urlap<JegyzekNyomtatvanyManager>(jegyzek).MentesEgyPdfbe(lista);
+            (osszesito, lista) = (osszesito.Replace('\\', Path.DirectorySeparatorChar), lista.Replace('\\', Path.DirectorySeparatorChar));
 
             var lezart = FeladojegyzekManager.Instance.GetLezartJegyzekek().Single(j => j.Id == jegyzek.Id);
             Assert.Equal(FeladojegyzekAllapot.Lezart, lezart.Allapot);
             Assert.NotNull(lezart.Zaras);
             Assert.Null(FeladojegyzekManager.Instance.GetNyitottFeladojegyzek(false));
-            string osszesitoSzoveg = PdfSzoveg(Fajl("Összesítő").Replace('\\', Path.DirectorySeparatorChar));
+            string osszesitoSzoveg = PdfSzoveg(osszesito);
             Assert.Contains("Feladó Kft", osszesitoSzoveg);
             Assert.Contains("4300", osszesitoSzoveg); // 2800 + 1500
-            string listaSzoveg = PdfSzoveg(Fajl("Jegyzék").Replace('\\', Path.DirectorySeparatorChar));
+            string listaSzoveg = PdfSzoveg(lista);
             Assert.Contains("Kiss Anna", listaSzoveg);
             Assert.Contains("Nagy Béla", listaSzoveg);
+        }
+
+        /// <summary>
+        /// JegyzekLezarasExecute with automatic printing of the three forms on (the print settings screen saved it): each
+        /// form goes to the printer with its CIBEALL_*_PELDANY copies, the pallet list only with Nagy Béla (K_EKE).
+        /// Needs cupsd with the printer "Teszt" (.ci/run).
+        /// </summary>
+        [Fact]
+        public void C8_JegyzekLezarasaEsNyomtatvanyaiNyomtaton()
+        {
+            var bm = new BeallitasokManager();
+            var beallitas = bm.GetCimiratNyomtatasBeallitas();
+            beallitas.bAutomatikusNyomtatasOsszesito = beallitas.bAutomatikusNyomtatasFeladojegyzek = beallitas.bAutomatikusNyomtatasRaklapos = true;
+            (beallitas.iFeladasOsszesitoPeldany, beallitas.iFeladojegyzekPeldany, beallitas.iRaklaposPeldany) = (1, 3, 2);
+            bm.SaveCimiratNyomtatasBeallitas(beallitas);
+            var jegyzek = LezartJegyzek("K_EKE");
+
+            // App.AutomatikusNyomtatas*Peldany: the stored copy count when automatic printing is on.
+            beallitas = new BeallitasokManager().GetCimiratNyomtatasBeallitas();
+            var nyomtatvanyok = Nyomtatvanyok(() =>
+            {
+                Nyomtat(Urlap<JegyzekOsszesitoNyomtatvanyManager>(jegyzek), 1, beallitas.bAutomatikusNyomtatasOsszesito ? beallitas.iFeladasOsszesitoPeldany : 0);
+                Nyomtat(Urlap<JegyzekNyomtatvanyManager>(jegyzek), 2, beallitas.bAutomatikusNyomtatasFeladojegyzek ? beallitas.iFeladojegyzekPeldany : 0);
+                Nyomtat(Urlap<RaklaposJegyzekNyomtatvanyManager>(jegyzek, Raklapos), 1, beallitas.bAutomatikusNyomtatasRaklapos ? beallitas.iRaklaposPeldany : 0);
+            }, 3);
+
+            string Szoveg(int peldany) => nyomtatvanyok.Single(n => (int)n.Opciok.Attribute("copies") == peldany).Szoveg;
+            Assert.Contains("4600", Szoveg(1)); // 2800 + 1500 + 20 % K_EKE
+            Assert.Contains("Kiss Anna", Szoveg(3));
+            Assert.Contains("Nagy Béla", Szoveg(3));
+            Assert.Contains("Nagy Béla", Szoveg(2));
+            Assert.DoesNotContain("Kiss Anna", Szoveg(2));
+            Assert.Equal(FeladojegyzekAllapot.Lezart, FeladojegyzekManager.Instance.GetLezartJegyzekek().Single(j => j.Id == jegyzek.Id).Allapot);
         }
     }
 }
