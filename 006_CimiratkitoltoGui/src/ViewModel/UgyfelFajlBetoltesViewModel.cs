@@ -1,15 +1,13 @@
 using System;
 using System.Windows.Input;
 using Cimiratkitolto.Logic;
-using Cimiratkitolto.Logic.Common;
 
 namespace Cimiratkitolto.Gui.ViewModel
 {
     /// <summary>
     /// Kapcsolat / loading the client files by hand: loads the master-data files and the client
     /// files waiting in their folders (UpdateManager.UpdateGlobalAndLocal). The main window shows
-    /// the progress and the result, as for the load at start-up. Like that load, the client files
-    /// are not loaded while a list is open.
+    /// the progress and the result, as for the load at start-up.
     /// </summary>
     public class UgyfelFajlBetoltesViewModel : ViewModelBase
     {
@@ -47,15 +45,6 @@ namespace Cimiratkitolto.Gui.ViewModel
 
         private void Betoltes()
         {
-            if (FeladojegyzekManager.Instance.VanNyitottFeladojegyzek())
-            {
-                var dp = new Telerik.Windows.Controls.DialogParameters
-                {
-                    Content = Lokalizacio.Instance.GetUIString("VAN_NYITOTT_JEGYZEK")
-                };
-                App.Current.SharedDialogService.ShowWindow(dp, DialogWindowType.Alert);
-                return;
-            }
             UpdateManager.Instance.UpdateGlobalAndLocal();
         }
 
