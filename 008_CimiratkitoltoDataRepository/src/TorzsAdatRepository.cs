@@ -112,9 +112,9 @@ namespace Cimiratkitolto.DataRepository
 
         public IList<sclsSzolgParam> ListSzolgParam(DateTime mikor, string paramNev)
         {
-            // Parameters belong to the base-service version that is valid at the given time.
+            // Parameters belong to the service-parameter version that is valid at the given time.
             var torzsVer =
-                GetTorzsadatVerzio(Cimiratkitolto.Model.TorzsadatVerzioTipus.AlapszolgDij, mikor);
+                GetTorzsadatVerzio(Cimiratkitolto.Model.TorzsadatVerzioTipus.SzolgParam, mikor);
 
             // Ha nincs megfelelő verzió, akkor visszaadjuk, hogy nincs paraméter.
             if (torzsVer == null)

@@ -190,5 +190,13 @@ namespace Cimiratkitolto.Tests.Logic
             Assert.NotEqual("", kuldemeny.Mentes(true, kuldemeny.GetValasztahatoAlapszolgaltatasok().OrderBy(s => s.FizDij).First().SzolgValtozat, 0, false, false));
             Assert.Empty(new Feladojegyzek(jegyzek.Id).Kuldemenyek);
         }
+
+        [Fact]
+        public void SzolgaltatasiParameter_AzErvenyesParameterVerziobolOlvasva()
+        {
+            // The label's per-item limits (CimiratManager) read the parameters through ListSzolgParam.
+            using (var db = new UnitOfWorkLocalDb())
+                Assert.Equal("40000", db.TorzsadatRepo.ListSzolgParam(DateTime.Now, "sulytol_kotelezo").Single(p => p.sSzolgId == "K_ENY").sParErtek);
+        }
     }
 }
