@@ -1,5 +1,3 @@
-using System;
-using System.Collections.Generic;
 using System.Runtime.InteropServices;
 
 namespace ceTe.BelleTor.Printing
@@ -52,61 +50,18 @@ namespace ceTe.BelleTor.Printing
 	}
 
 	/// <summary>
-	/// Contains the media types of a printer, looked up by name without regard to case.
+	/// Contains the media types of a printer.
 	/// </summary>
-	public class MediaTypeList : IEnumerable<MediaType>
+	public class MediaTypeList : NamedItemList<MediaType>
 	{
-		private MediaType[] mediaTypes;
-		private Dictionary<string, MediaType> mediaTypesByName;
-
 		internal MediaTypeList(MediaType[] mediaTypes)
+			: base(mediaTypes, item => item.Name)
 		{
-			this.mediaTypes = mediaTypes;
-			this.mediaTypesByName = new Dictionary<string, MediaType>(StringComparer.CurrentCultureIgnoreCase);
-			foreach (MediaType item in mediaTypes)
-			{
-				if (!this.mediaTypesByName.ContainsKey(item.Name))
-				{
-					this.mediaTypesByName.Add(item.Name, item);
-				}
-			}
-		}
-
-		/// <summary>
-		/// Gets the media type with the given name, or null when the printer has none by that name.
-		/// </summary>
-		public MediaType this[string name]
-		{
-			get
-			{
-				MediaType item = null;
-				if (name != null)
-				{
-					this.mediaTypesByName.TryGetValue(name, out item);
-				}
-				return item;
-			}
-		}
-
-		public MediaType this[int index]
-		{
-			get
-			{
-				return this.mediaTypes[index];
-			}
-		}
-
-		public int Count
-		{
-			get
-			{
-				return this.mediaTypes.Length;
-			}
 		}
 
 		internal unsafe MediaType FindByDevMode(DevMode* devMode)
 		{
-			foreach (MediaType item in this.mediaTypes)
+			foreach (MediaType item in this.items)
 			{
 				if (!item.MatchesDeviceMode(devMode))
 				{
@@ -114,16 +69,6 @@ namespace ceTe.BelleTor.Printing
 				}
 			}
 			return null;
-		}
-
-		System.Collections.IEnumerator System.Collections.IEnumerable.GetEnumerator()
-		{
-			return this.mediaTypes.GetEnumerator();
-		}
-
-		IEnumerator<MediaType> IEnumerable<MediaType>.GetEnumerator()
-		{
-			return (this.mediaTypes as IEnumerable<MediaType>).GetEnumerator();
 		}
 	}
 }

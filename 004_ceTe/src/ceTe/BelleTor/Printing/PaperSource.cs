@@ -1,5 +1,3 @@
-using System;
-using System.Collections.Generic;
 using System.Runtime.InteropServices;
 
 namespace ceTe.BelleTor.Printing
@@ -52,61 +50,18 @@ namespace ceTe.BelleTor.Printing
 	}
 
 	/// <summary>
-	/// Contains the paper source (tray)s of a printer, looked up by name without regard to case.
+	/// Contains the paper sources (trays) of a printer.
 	/// </summary>
-	public class PaperSourceList : IEnumerable<PaperSource>
+	public class PaperSourceList : NamedItemList<PaperSource>
 	{
-		private PaperSource[] paperSources;
-		private Dictionary<string, PaperSource> paperSourcesByName;
-
 		internal PaperSourceList(PaperSource[] paperSources)
+			: base(paperSources, item => item.Name)
 		{
-			this.paperSources = paperSources;
-			this.paperSourcesByName = new Dictionary<string, PaperSource>(StringComparer.CurrentCultureIgnoreCase);
-			foreach (PaperSource item in paperSources)
-			{
-				if (!this.paperSourcesByName.ContainsKey(item.Name))
-				{
-					this.paperSourcesByName.Add(item.Name, item);
-				}
-			}
-		}
-
-		/// <summary>
-		/// Gets the paper source (tray) with the given name, or null when the printer has none by that name.
-		/// </summary>
-		public PaperSource this[string name]
-		{
-			get
-			{
-				PaperSource item = null;
-				if (name != null)
-				{
-					this.paperSourcesByName.TryGetValue(name, out item);
-				}
-				return item;
-			}
-		}
-
-		public PaperSource this[int index]
-		{
-			get
-			{
-				return this.paperSources[index];
-			}
-		}
-
-		public int Count
-		{
-			get
-			{
-				return this.paperSources.Length;
-			}
 		}
 
 		internal unsafe PaperSource FindByDevMode(DevMode* devMode)
 		{
-			foreach (PaperSource item in this.paperSources)
+			foreach (PaperSource item in this.items)
 			{
 				if (!item.MatchesDeviceMode(devMode))
 				{
@@ -114,16 +69,6 @@ namespace ceTe.BelleTor.Printing
 				}
 			}
 			return null;
-		}
-
-		System.Collections.IEnumerator System.Collections.IEnumerable.GetEnumerator()
-		{
-			return this.paperSources.GetEnumerator();
-		}
-
-		IEnumerator<PaperSource> IEnumerable<PaperSource>.GetEnumerator()
-		{
-			return (this.paperSources as IEnumerable<PaperSource>).GetEnumerator();
 		}
 	}
 }
