@@ -128,6 +128,29 @@ namespace Cimiratkitolto.Tests.Jobs9b
             Assert.Contains("K_TER", kuldemenyek[1].Kulonszolgaltatasok);
             Assert.Equal(fajl, new ImpSzerkezet(ImportTipus.Kuldemeny, GlobalStatic.GetKuldemenyOszlopokSzerkezet(), false).MentettIMPFileName);
         }
+        /// <summary>The sample files shipped in the program's import folder (Súgó, MintafajlokCommand) pass the header check and the
+        /// load, and each gives an accepted shipment on the list.</summary>
+        [Fact]
+        public void C13_MintafajlokImportalhatok()
+        {
+            var mappa = new DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory);
+            while (!Directory.Exists(Path.Combine(mappa.FullName, "006_CimiratkitoltoGui")))
+                mappa = mappa.Parent;
+            var fajlok = Directory.GetFiles(Path.Combine(mappa.FullName, "006_CimiratkitoltoGui", "src", "import"));
+            Assert.Equal(new[] { ".CSV", ".XLS", ".XLSX", ".XML" }, fajlok.Select(f => Path.GetExtension(f).ToUpper()).OrderBy(x => x));
+            var jegyzek = BelfoldiJegyzekTests.JegyzekNyitas(false);
+            foreach (var fajl in fajlok)
+            {
+                Assert.True(FejlecEllenorzes(fajl), fajl);
+                Assert.Null(Betoltes(fajl, out var adatok));
+                var import = Feldolgozas(adatok, jegyzek);
+                var importalt = import.GetImportKuldemenyek().Single();
+                Assert.True(importalt.ImportStatusz != "FALSE", fajl + ": " + importalt.ImportHibauzenet);
+                Assert.Null(import.Lezar());
+            }
+            Assert.Equal(fajlok.Length, new Feladojegyzek(jegyzek.Id).Kuldemenyek.Count(k => k.CimzettNev == "Kiss Anna"));
+        }
+
         [Fact]
         public void C13_Fejlec_TomegNelkulNemFejlecKotelezoOszlopHianyaHiba()
         {
