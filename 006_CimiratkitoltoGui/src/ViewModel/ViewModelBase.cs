@@ -18,13 +18,14 @@ namespace Cimiratkitolto.Gui.ViewModel
         }
 
         /// <summary>
-        /// designMode true: the view model is treated as shown in the designer (DesignMode).
+        /// designMode true (MenuViewModelBase: the tiles' view models, which MainWindow.xaml makes and
+        /// so the designer makes too): in the designer the view model leaves the App alone. It does not
+        /// make DesignMode true; DesignMode asks the designer.
         /// </summary>
         protected ViewModelBase(bool designMode)
         {
-            _designMode = designMode;
             Validator = new ValidationHelper();
-            if (App.Current != null)
+            if (!(designMode && DesignMode) && App.Current != null)
             {
                 App.Current.TileMaximized += App_TileMaximized;
             }
@@ -32,13 +33,11 @@ namespace Cimiratkitolto.Gui.ViewModel
 
         public event PropertyChangedEventHandler PropertyChanged;
 
-        private readonly bool _designMode;
-
         protected ValidationHelper Validator { get; private set; }
 
         protected bool DesignMode
         {
-            get { return _designMode || DesignerProperties.GetIsInDesignMode(new DependencyObject()); }
+            get { return DesignerProperties.GetIsInDesignMode(new DependencyObject()); }
         }
 
         /// <summary>

@@ -1,4 +1,5 @@
-// Stand-in for Telerik's RadGridView: rows of cells made by the columns over ItemsSource, the selection (SelectedItem,
+// Stand-in for Telerik's RadGridView: rows of cells made by the columns over ItemsSource (with AutoGenerateColumns, a
+// column for each public property of the items), the selection (SelectedItem,
 // SelectedItems, SelectAll), scrolling a row into view, and the column filters (ColumnFilterDescriptor, ClearFilters,
 // FilterDescriptors), which filter Items, or are handed to a VirtualQueryableCollectionView source so they run in its query.
 using System;
@@ -126,7 +127,7 @@ namespace Telerik.Windows.Controls
             {
                 if (_filter == null)
                 {
-                    _filter = new ColumnFilterDescriptor(UniqueName);
+                    _filter = new ColumnFilterDescriptor(MemberPath);
                     _filter.PropertyChanged += (s, e) => UpdateGridFilters();
                 }
                 return _filter;
@@ -134,6 +135,12 @@ namespace Telerik.Windows.Controls
         }
 
         public event PropertyChangedEventHandler PropertyChanged;
+
+        /// <summary>The member the column shows and filters on.</summary>
+        protected virtual string MemberPath
+        {
+            get { return UniqueName; }
+        }
 
         /// <summary>The element that shows the column's value of dataItem in cell.</summary>
         public virtual FrameworkElement CreateCellElement(GridViewCell cell, object dataItem)
@@ -173,14 +180,21 @@ namespace Telerik.Windows.Controls
         }
     }
 
-    /// <summary>A column that shows the value of the member named by UniqueName.</summary>
+    /// <summary>A column that shows the value of the member DataMemberBinding names, or else UniqueName.</summary>
     public class GridViewDataColumn : GridViewColumn
     {
+        public Binding DataMemberBinding { get; set; }
+
+        protected override string MemberPath
+        {
+            get { return DataMemberBinding != null ? DataMemberBinding.Path.Path : UniqueName; }
+        }
+
         public override FrameworkElement CreateCellElement(GridViewCell cell, object dataItem)
         {
             var text = new TextBlock();
-            if (!string.IsNullOrEmpty(UniqueName))
-                text.SetBinding(TextBlock.TextProperty, new Binding(UniqueName) { Source = dataItem });
+            if (!string.IsNullOrEmpty(MemberPath))
+                text.SetBinding(TextBlock.TextProperty, new Binding(MemberPath) { Source = dataItem });
             return text;
         }
 
@@ -217,6 +231,9 @@ namespace Telerik.Windows.Controls
 
         public static readonly DependencyProperty SelectionModeProperty = DependencyProperty.Register(
             "SelectionMode", typeof(SelectionMode), typeof(RadGridView), new PropertyMetadata(SelectionMode.Single));
+
+        public static readonly DependencyProperty AutoGenerateColumnsProperty = DependencyProperty.Register(
+            "AutoGenerateColumns", typeof(bool), typeof(RadGridView), new PropertyMetadata(true));
 
         private GridViewItemsControl _rows;
         private bool _syncingSelection;
@@ -258,6 +275,12 @@ namespace Telerik.Windows.Controls
         {
             get { return (SelectionMode)GetValue(SelectionModeProperty); }
             set { SetValue(SelectionModeProperty, value); }
+        }
+
+        public bool AutoGenerateColumns
+        {
+            get { return (bool)GetValue(AutoGenerateColumnsProperty); }
+            set { SetValue(AutoGenerateColumnsProperty, value); }
         }
 
         /// <summary>The items shown: ItemsSource with the filters applied.</summary>
@@ -353,6 +376,27 @@ namespace Telerik.Windows.Controls
             SelectedItems.Clear();
             Items.SetSource(ItemsSource);
             ApplyFilters();
+            GenerateColumns();
+        }
+
+        /// <summary>
+        /// With AutoGenerateColumns, a column for each public property of the items that no column has as its UniqueName;
+        /// the item type is the source's element type (a collection view's: its source collection's), else the first item's.
+        /// </summary>
+        private void GenerateColumns()
+        {
+            if (!AutoGenerateColumns || ItemsSource == null)
+                return;
+            IEnumerable source = (ItemsSource is ICollectionView ? ((ICollectionView)ItemsSource).SourceCollection : null) ?? ItemsSource;
+            Type itemType = source.GetType().GetInterfaces()
+                .Where(i => i.IsGenericType && i.GetGenericTypeDefinition() == typeof(IEnumerable<>))
+                .Select(i => i.GetGenericArguments()[0]).FirstOrDefault(t => t != typeof(object));
+            if (itemType == null && Items.Count == 0)
+                return;
+            var properties = itemType != null ? TypeDescriptor.GetProperties(itemType) : TypeDescriptor.GetProperties(Items[0]);
+            foreach (PropertyDescriptor property in properties)
+                if (Columns[property.Name] == null)
+                    Columns.Add(new GridViewDataColumn { UniqueName = property.Name });
         }
 
         private void ApplyFilters()

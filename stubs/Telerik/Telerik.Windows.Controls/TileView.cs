@@ -66,6 +66,19 @@ namespace Telerik.Windows.Controls
 
         private bool _arranging;
 
+        /// <summary>
+        /// With the SingleClick trigger a click on a tile that no handler on its way has handled (the tile's own
+        /// MouseLeftButtonDown handlers run first) maximizes the tile, or restores a maximized one.
+        /// </summary>
+        protected override void OnMouseLeftButtonDown(MouseButtonEventArgs e)
+        {
+            base.OnMouseLeftButtonDown(e);
+            var source = e.OriginalSource as DependencyObject;
+            RadTileViewItem tile = source as RadTileViewItem ?? (source == null ? null : source.ParentOfType<RadTileViewItem>());
+            if (tile != null && TileStateChangeTrigger == TileStateChangeTrigger.SingleClick)
+                tile.TileState = tile.TileState == TileViewItemState.Maximized ? TileViewItemState.Restored : TileViewItemState.Maximized;
+        }
+
         internal void OnItemStateChanged(RadTileViewItem changed, TileViewItemState oldState)
         {
             if (_arranging)
@@ -120,15 +133,6 @@ namespace Telerik.Windows.Controls
         {
             add { AddHandler(TileStateChangedEvent, value); }
             remove { RemoveHandler(TileStateChangedEvent, value); }
-        }
-
-        /// <summary>With the SingleClick trigger a click maximizes the tile, or restores a maximized one.</summary>
-        protected override void OnMouseLeftButtonDown(MouseButtonEventArgs e)
-        {
-            base.OnMouseLeftButtonDown(e);
-            RadTileView view = this.ParentOfType<RadTileView>();
-            if (view != null && view.TileStateChangeTrigger == TileStateChangeTrigger.SingleClick)
-                TileState = TileState == TileViewItemState.Maximized ? TileViewItemState.Restored : TileViewItemState.Maximized;
         }
 
         private void OnTileStateChanged(TileViewItemState oldState)
