@@ -106,7 +106,7 @@ namespace Cimiratkitolto.Gui.ViewModel
 
             if (SessionManager.Instance.VanMasEbbeACegbeBejelentkezettFelhasznalo())
             {
-                MainWindow.Alert(Lokalizacio.Instance.GetUIString("VAN_MAS_BEJELNTKEZETT_FELHASZNALO"));
+                MainWindow.Alert(string.Format(Lokalizacio.Instance.GetUIString("VAN_MAS_BEJELNTKEZETT_FELHASZNALO"), string.Join(",", SessionManager.Instance.GetMasBejelentkezettFelhasznalok())));
             }
             else
             {

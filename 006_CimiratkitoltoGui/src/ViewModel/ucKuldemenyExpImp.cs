@@ -181,7 +181,7 @@ namespace Cimiratkitolto.Gui.ViewModel
             if (!Directory.Exists(mAlapbeallitasok.AutoImportBemMappa))
             {
                 bTalaltVanLetezoMappa = true;
-                AddAiLog(Lokalizacio.Instance.GetUIString("MAPPA_LETREHOZASA"));
+                AddAiLog(string.Format(Lokalizacio.Instance.GetUIString("MAPPA_LETREHOZASA"), mAlapbeallitasok.AutoImportBemMappa));
                 Directory.CreateDirectory(mAlapbeallitasok.AutoImportBemMappa);
             }
             if (!Directory.Exists(mAlapbeallitasok.AutoImportHibaMappa))
