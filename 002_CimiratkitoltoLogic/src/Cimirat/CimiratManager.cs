@@ -234,8 +234,8 @@ namespace Cimiratkitolto.Logic.Cimirat
                     }
                 }
 
-                // The normal labels are saved first and the inverse labels second, both under the
-                // same fileName.
+                // The normal labels are saved under fileName, the inverse labels beside them with
+                // "_inverz" before ".pdf" (under fileName when there are no normal labels).
                 if (UzlNormalManager != null)
                 {
                     UzlNormalManager.MentesEgyPdfbe(fileName);
@@ -243,7 +243,7 @@ namespace Cimiratkitolto.Logic.Cimirat
 
                 if (UzlInverzManager != null)
                 {
-                    UzlInverzManager.MentesEgyPdfbe(fileName);
+                    UzlInverzManager.MentesEgyPdfbe(UzlNormalManager == null ? fileName : System.IO.Path.ChangeExtension(fileName, null) + "_inverz.pdf");
                 }
             }
         }

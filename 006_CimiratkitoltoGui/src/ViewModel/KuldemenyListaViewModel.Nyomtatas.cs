@@ -88,7 +88,7 @@ namespace Cimiratkitolto.Gui.ViewModel
 				ElokeszitesNyomtatashoz(nyomtatasParameterek, ref nyomtatasLock);
 
 				var pdfManager = new CimiratManager(new QrKodManager(App.Current.QrCodeGenerateFunc)) { Kuldemenyek = nyomtatasParameterek.pKuldemenyek };
-				pdfManager.PDFKeszites(string.Format("{0}\\{1}", nyomtatasParameterek.path, DateTime.Now.ToString("yyyyMMdd_HHmmss")),
+				pdfManager.PDFKeszites(string.Format("{0}\\{1}.pdf", nyomtatasParameterek.path, DateTime.Now.ToString("yyyyMMdd_HHmmss")),
 					CimiratManager.NyomtatandoCimiratTipus.Normal, CimiratManager.NyomtatandoCimiratTipus.Inverz, CimiratManager.NyomtatandoCimiratTipus.Netcsomag);
 
 				foreach (Kuldemeny itUpdate in nyomtatasParameterek.pKuldemenyek)

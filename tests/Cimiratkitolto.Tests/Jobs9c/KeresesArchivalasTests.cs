@@ -3,6 +3,7 @@ using System.IO;
 using System.Linq;
 using System.Linq.Expressions;
 using System.Reflection;
+using Cimiratkitolto.Gui.ViewModel.Kereses;
 using Cimiratkitolto.Logic;
 using Cimiratkitolto.Logic.Common;
 using Cimiratkitolto.Logic.Nyomtatvanyok;
@@ -39,18 +40,8 @@ namespace Cimiratkitolto.Tests.Jobs9c
             _ceg.Dispose();
         }
 
-        /// <summary>KeresesPanelEgyszeruViewModel.GetFeltetel (the fields the test's shipments fill).</summary>
-        private static Expression<Func<Kuldemeny, bool>> Egyszeru(string szoveg)
-        {
-            var expr = new ExpressionBuilder<Kuldemeny>(string.IsNullOrEmpty(szoveg));
-            if (!string.IsNullOrEmpty(szoveg))
-            {
-                expr.Or(k => k.CimzettNev != null && k.CimzettNev.ToUpper().Contains(szoveg.ToUpper()));
-                expr.Or(k => k.CimzettTelepules != null && k.CimzettTelepules.ToUpper().Contains(szoveg.ToUpper()));
-                expr.Or(k => k.Azonosito != null && k.Azonosito.ToUpper().Contains(szoveg.ToUpper()));
-            }
-            return expr.GetExpression();
-        }
+        /// <summary>KeresesPanelEgyszeruViewModel.GetFeltetel for the typed text.</summary>
+        private static Expression<Func<Kuldemeny, bool>> Egyszeru(string szoveg) => new KeresesPanelEgyszeruViewModel { KeresendoSzoveg = szoveg }.GetFeltetel();
 
         /// <summary>KeresesViewModel.Kereses over the default range (two weeks back to the end of today).</summary>
         private static string[] Kereses(Expression<Func<Kuldemeny, bool>> feltetel) =>
@@ -69,6 +60,17 @@ namespace Cimiratkitolto.Tests.Jobs9c
             expr.And(k => k.CimzettNev != null && k.CimzettNev.ToUpper().Contains("A"));
             expr.And(k => k.CimzettKozteruletNev != null && k.CimzettKozteruletNev.ToUpper().Contains("KOSSUTH"));
             Assert.Equal(new[] { "Nagy Béla" }, Kereses(expr.GetExpression()));
+        }
+
+        /// <summary>The text is found in the address, the customer data and the remark whatever its case.</summary>
+        [Fact]
+        public void E1_EgyszeruKereses_KisbetusMezokben()
+        {
+            var lista = new Feladojegyzek(_jegyzek.Id);
+            lista.Kuldemenyek.Single(k => k.CimzettNev == "Kiss Anna").UgyfelAdat1 = "emelet 2";
+            lista.Kuldemenyek.Single(k => k.CimzettNev == "Nagy Béla").Megjegyzes = "Emelet";
+            lista.Save();
+            Assert.Equal(new[] { "Kiss Anna", "Nagy Béla" }, Kereses(Egyszeru("emelet")));
         }
 
         [Fact]
@@ -138,5 +140,16 @@ namespace Cimiratkitolto.Tests.Jobs9c
             // The printed forms are the PDF's.
             Assert.Equal(new[] { szoveg, NyomtatasTests.PdfSzoveg(osszesito) }.OrderBy(t => t), nyomtatvanyok.Select(n => n.Szoveg).OrderBy(t => t));
         }
+    }
+}
+
+namespace Cimiratkitolto.Gui.ViewModel.Kereses
+{
+    /// <summary>Stand-in for the GUI's search panel base (its ViewModelBase needs WPF): only what KeresesPanelEgyszeruViewModel uses.</summary>
+    public abstract class KeresesPanelViewModelBase
+    {
+        public void OnPropertyChanged(string propertyName) { }
+
+        public abstract Expression<Func<Kuldemeny, bool>> GetFeltetel();
     }
 }

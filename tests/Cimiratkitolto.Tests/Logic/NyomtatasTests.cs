@@ -104,17 +104,28 @@ namespace Cimiratkitolto.Tests.Logic
         public void C6_CimiratPdfEsNyomtato_CimzettEsRagszamAPapiron()
         {
             var cimzett = BelfoldiJegyzekTests.PartnerMentes("Kiss Anna", "1011", "Budapest", "Fő", "utca", "2");
-            BelfoldiJegyzekTests.KuldemenyRogzites(BelfoldiJegyzekTests.JegyzekNyitas(false), cimzett, 3000);
+            var felvett = BelfoldiJegyzekTests.JegyzekNyitas(false);
+            BelfoldiJegyzekTests.KuldemenyRogzites(felvett, cimzett, 3000);
+            BelfoldiJegyzekTests.KuldemenyRogzites(felvett, BelfoldiJegyzekTests.PartnerMentes("Nagy Béla", "1051", "Budapest", "Nádor", "utca", "5"), 900);
             var jegyzek = BelfoldiKuldemenyTests.NyitottLista();
-            var kuldemeny = jegyzek.Kuldemenyek.Single();
+            var kuldemeny = jegyzek.Kuldemenyek.Single(k => k.CimzettNev == "Kiss Anna");
 
-            // PDFWorker: the labels into <chosen folder>\<time>.
-            string fajl = string.Format("{0}\\{1}", Path.Combine(_ceg.Mappa, "cimiratok"), DateTime.Now.ToString("yyyyMMdd_HHmmss"));
-            var pdfManager = new CimiratManager(new QrKodManager(null)) { Kuldemenyek = jegyzek.Kuldemenyek.ToList() };
+            // PDFWorker: the selected labels into <chosen folder>\<time>.pdf, Nagy Béla's a return label.
+            // The return labels' own files go to the label folder of the settings.
+            var bm = new BeallitasokManager();
+            var beallitas = bm.GetCimiratNyomtatasBeallitas();
+            beallitas.sCimiratMentesiUtvonal = Path.Combine(_ceg.Mappa, "kepek");
+            bm.SaveCimiratNyomtatasBeallitas(beallitas);
+            var kijelolt = BelfoldiKuldemenyTests.NyitottLista().Kuldemenyek.ToList();
+            kijelolt.Single(k => k.CimzettNev == "Nagy Béla").IsInverz = true;
+            string mappa = Path.Combine(_ceg.Mappa, "cimiratok");
+            string fajl = string.Format("{0}\\{1}.pdf", mappa, DateTime.Now.ToString("yyyyMMdd_HHmmss"));
+            var pdfManager = new CimiratManager(new QrKodManager(null)) { Kuldemenyek = kijelolt };
             pdfManager.PDFKeszites(fajl, CimiratManager.NyomtatandoCimiratTipus.Normal, CimiratManager.NyomtatandoCimiratTipus.Inverz, CimiratManager.NyomtatandoCimiratTipus.Netcsomag);
-            string szoveg = PdfSzoveg(fajl.Replace('\\', Path.DirectorySeparatorChar));
+            Assert.All(Directory.GetFiles(mappa), f => Assert.EndsWith(".pdf", f));
+            string szoveg = string.Join("\n", Directory.GetFiles(mappa).Select(PdfSzoveg));
             Assert.Contains("Kiss Anna", szoveg);
-            Assert.Contains(kuldemeny.Azonosito, szoveg.Replace(" ", ""));
+            Assert.All(kijelolt, k => Assert.Contains(k.Azonosito, szoveg.Replace(" ", "")));
 
             // PrintWorker: normal labels to the A4 label printer, then the status saved with the list.
             var manager = new CimiratManager(new QrKodManager(null)) { Kuldemenyek = jegyzek.Kuldemenyek.ToList() };
@@ -125,7 +136,7 @@ namespace Cimiratkitolto.Tests.Logic
 
             Assert.Equal("2", (string)nyomtatvany.Opciok.Attribute("copies"));
             Assert.Contains("Kiss Anna", nyomtatvany.Szoveg);
-            Assert.Equal(Kuldemeny.CimiratNyomtatasiStatus.Nyomtatva, BelfoldiKuldemenyTests.NyitottLista().Kuldemenyek.Single().CimiratStatusz);
+            Assert.Equal(Kuldemeny.CimiratNyomtatasiStatus.Nyomtatva, BelfoldiKuldemenyTests.NyitottLista().Kuldemenyek.Single(k => k.Id == kuldemeny.Id).CimiratStatusz);
         }
 
         [Fact]

@@ -53,12 +53,10 @@ namespace Cimiratkitolto.Gui.ViewModel.Kereses
                 expr.Or(k => k.Partnerkod != null && k.Partnerkod.ToUpper().Contains(_keresendoSzoveg.ToUpper()));
                 expr.Or(k => k.CimzettNev != null && k.CimzettNev.ToUpper().Contains(_keresendoSzoveg.ToUpper()));
                 expr.Or(k => k.CimzettTelepules != null && k.CimzettTelepules.ToUpper().Contains(_keresendoSzoveg.ToUpper()));
-                // Here the field is not upper-cased while the search text is, so this field and
-                // the next three match case-sensitively against the upper-cased text.
-                expr.Or(k => k.CimzettCim != null && k.CimzettCim.Contains(_keresendoSzoveg.ToUpper()));
-                expr.Or(k => k.UgyfelAdat1 != null && k.UgyfelAdat1.Contains(_keresendoSzoveg.ToUpper()));
-                expr.Or(k => k.UgyfelAdat2 != null && k.UgyfelAdat2.Contains(_keresendoSzoveg.ToUpper()));
-                expr.Or(k => k.Megjegyzes != null && k.Megjegyzes.Contains(_keresendoSzoveg.ToUpper()));
+                expr.Or(k => k.CimzettCim != null && k.CimzettCim.ToUpper().Contains(_keresendoSzoveg.ToUpper()));
+                expr.Or(k => k.UgyfelAdat1 != null && k.UgyfelAdat1.ToUpper().Contains(_keresendoSzoveg.ToUpper()));
+                expr.Or(k => k.UgyfelAdat2 != null && k.UgyfelAdat2.ToUpper().Contains(_keresendoSzoveg.ToUpper()));
+                expr.Or(k => k.Megjegyzes != null && k.Megjegyzes.ToUpper().Contains(_keresendoSzoveg.ToUpper()));
                 expr.Or(k => k.Telefonszam != null && k.Telefonszam.ToUpper().Contains(_keresendoSzoveg.ToUpper()));
                 expr.Or(k => k.CimzettEmail != null && k.CimzettEmail.ToUpper().Contains(_keresendoSzoveg.ToUpper()));
                 // Both the list and its name are checked for null, because items need not belong

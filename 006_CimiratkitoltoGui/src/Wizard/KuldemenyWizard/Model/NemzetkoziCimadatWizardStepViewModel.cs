@@ -500,7 +500,7 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard.Model
 
 
 
-            BusinessObject.Kuldemeny.Mentes(null,null);
+            BusinessObject.Kuldemeny.Mentes(BusinessObject.Kuldemeny.NemzetkoziKuldemenyVamadatok.ToList(), BusinessObject.Kuldemeny.NemzetkoziKuldemenyDokumentumok.ToList());
             // Copies are created only after the original is saved. A failure is shown, but
             // finishing still goes ahead.
             if (DarabSzam > 0)
