@@ -59,7 +59,7 @@ Public Class clsDALVORIXVarazsoltKuldemeny
     Public sErrorString As String = ""
 
     ''' <summary>
-    ''' Eltüntet minden kSzolgot, így a küldeményből az alapértelmezett kSzolgok is –
+    ''' Eltünteti a választott kSzolgokat, az alapértelmezett kSzolgok maradnak –
     ''' így ezt normál esetben csak Variálás során szabad használni !!!
     ''' </summary>
     Public Sub RemoveValasztottKSzolgok()

@@ -167,10 +167,11 @@ hiba:
     End Function
 
     ''' <summary>
-    ''' Removes every taken service, the default ones too, as EltavolitKSzolgot does one by one.
+    ''' Removes the chosen and triggered services (ValasztottKSzolgok), as EltavolitKSzolgot does one
+    ''' by one; the defaults stay.
     ''' </summary>
     Sub RemoveValasztottKSzolgok()
-        For Each oIgKSzolg As clsIgKulonSzolg In New List(Of clsIgKulonSzolg)(mcolIgenybevettKSz.Values)
+        For Each oIgKSzolg As clsIgKulonSzolg In New List(Of clsIgKulonSzolg)(ValasztottKSzolgok().Values)
             EltavolitKSzolgot(oIgKSzolg.KulonSzolg)
         Next
     End Sub

@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Linq;
 using Cimiratkitolto.DataRepository;
 using Cimiratkitolto.Logic;
@@ -54,6 +55,57 @@ namespace Cimiratkitolto.Tests.Logic
             var modositott = NyitottLista().Kuldemenyek.Single();
             Assert.Equal((4200m, 2500m, 1000), (modositott.Tomeg, modositott.FizDij, modositott.Ragszam));
             Assert.Equal(99, new UnitOfWorkLocalDb().Ragszamok.GetFelhasznalhatoRagszamok(1));
+        }
+
+        /// <summary>
+        /// +inverse and +exchange package (PluszInverzCommand, PluszCsereCsomagCommand) on a recorded
+        /// item, as the wizard runs them: InitWizard's return item, the address step's SetCimadat with
+        /// its fee run, the data step's BeforeShow and KepernyoFrissit fee runs, then OnFinish.
+        /// </summary>
+        [Fact]
+        public void C3_PluszInverzEsCsereCsomag_AlapszolgaltatasAMasodikDijszamitasUtanIs()
+        {
+            var jegyzek = BelfoldiJegyzekTests.JegyzekNyitas(false);
+            BelfoldiJegyzekTests.KuldemenyRogzites(jegyzek, BelfoldiJegyzekTests.PartnerMentes("Kiss Anna", "1011", "Budapest", "Fő", "utca", "2"), 3000);
+            BelfoldiJegyzekTests.KuldemenyRogzites(jegyzek, BelfoldiJegyzekTests.PartnerMentes("Nagy Béla", "1011", "Budapest", "Fő", "utca", "3"), 3000);
+
+            foreach (var (ragszam, csere) in new[] { (1000, false), (1001, true) })
+            {
+                jegyzek = NyitottLista();
+                var szulo = jegyzek.Kuldemenyek.Single(k => k.Ragszam == ragszam).GetEntity();
+                var kuldemeny = Kuldemeny.GetUjKuldemeny(jegyzek, new Cimiratkitolto.Model.KuldemenyEntity
+                {
+                    CimzettNev = szulo.CimzettNev, CimzettIrsz = szulo.CimzettIrsz, CimzettTelepules = szulo.CimzettTelepules, CimzettKozterulet = szulo.CimzettKozterulet,
+                    CimzettKozteruletJelleg = szulo.CimzettKozteruletJelleg, CimzettHazszam = szulo.CimzettHazszam, CimzettPartnerKod = szulo.CimzettPartnerKod,
+                    KezbHely = csere ? szulo.KezbHely : "HA", IsInverz = true, IsCsereInverz = csere
+                });
+                kuldemeny.LoadDijszamitas(false, szulo, !csere, csere);
+                int import = 0;
+
+                var partner = kuldemeny.GetPartner();
+                kuldemeny.ResetWizard();
+                bool isUj = false;
+                Assert.Equal("", kuldemeny.SetPreCimadat(partner, ref isUj));
+                kuldemeny.SetCimadat(partner, isUj, partner.KivalasztottCim.KezbesitesiMod);
+                Assert.Equal("", kuldemeny.Dijszamitas(ref import, false));
+
+                // The data step's KepernyoFrissit (SetEngedelyezettEsOrokoltKulonszolgaltatasok): the implied set, then the item's own again.
+                var sajat = kuldemeny.Kulonszolgaltatasok;
+                kuldemeny.Kulonszolgaltatasok = new HashSet<string> { "K_INV", "K_ORZ" };
+                Assert.Equal("", kuldemeny.Dijszamitas(ref import, false));
+                kuldemeny.Kulonszolgaltatasok = sajat;
+                Assert.Equal("", kuldemeny.Dijszamitas(ref import, false));
+
+                var alapszolgaltatas = kuldemeny.GetValasztahatoAlapszolgaltatasok().OrderBy(s => s.FizDij).FirstOrDefault();
+                Assert.Equal("V_UZL_3", alapszolgaltatas?.SzolgValtozat);
+                Assert.Equal("", kuldemeny.Mentes(true, alapszolgaltatas.SzolgValtozat, 0, false, false));
+                jegyzek.Save();
+            }
+
+            var kuldemenyek = NyitottLista().Kuldemenyek;
+            Assert.Equal(new[] { "1000 False True", "1000 True False", "1001 False True", "1001 True False" }, kuldemenyek.Select(k => $"{k.Ragszam} {k.IsInverz} {k.HasInverz}").OrderBy(k => k));
+            Assert.Contains("K_CSE", kuldemenyek.Single(k => k.Ragszam == 1001 && !k.IsInverz).Kulonszolgaltatasok);
+            Assert.Contains("K_CSA", kuldemenyek.Single(k => k.Ragszam == 1001 && k.IsInverz).Kulonszolgaltatasok);
         }
 
         [Fact]

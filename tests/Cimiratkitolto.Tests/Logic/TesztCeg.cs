@@ -5,8 +5,8 @@
 // (Global.dat Felhasznalok) that is also FelhasznaloEntity.AktualisFelhasznalo, and a session for the
 // locks (the repository calls SessionManager.StartSession makes). What the activation (customer
 // file) would load is written here through the repositories:
-//  - master data (Global.dat): postcodes 1011 and 1051 Budapest; the business parcel A_175_UZL with its variants and the return
-//    receipt K_TEV, the bulky-item extra K_TER and K_EKE; the international services the engine builds, A_121_CSG (parcel) priced;
+//  - master data (Global.dat): postcodes 1011 and 1051 Budapest; the business parcel A_175_UZL with its variants (V_UZL_3, the
+//    return item's, has K_INV by default) and the return receipt K_TEV, the bulky-item extra K_TER and K_EKE, the exchange K_CSE and its return item's K_CSA; the international services the engine builds, A_121_CSG (parcel) priced;
 //  - agreement "M1" (domestic, pick-up point "Posta 1") and "N1" (international, anywhere), each
 //    with its fee tables: base fee 1500 up to 1000 g, 2500 up to 5000 g (N1: 9000, 12000);
 //    K_TER 12 % of the base fee; K_EKE (individual handling, puts the item on the pallet list) 20 %; K_ORZ (storage, every parcel has it) 0; K_LEH (makes M1 usable for call-off lists); K_UVT paid in cash (UV_KP);
@@ -64,9 +64,9 @@ namespace Cimiratkitolto.Tests.Logic
             {
                 Sql(Global, "INSERT INTO sclsSzolgaltatas (sSzolgId, sNev, sRovNev, iKezelesiMod, sErtRelacio) VALUES (@p0, @p0, @p1, 2, @p2)", szolg, szolg.Substring(szolg.Length - 3), szolg == "A_175_UZL" ? "B" : "N");
                 foreach (var valtozat in valtozatok.Split(','))
-                    Sql(Global, "INSERT INTO sclsSzolgValtozat (sValtozatId, sNev, sSzolg, sAlapKSzolg, sValKSzolgok) VALUES (@p0, @p0, @p1, '', @p2)", valtozat, szolg, szolg == "A_175_UZL" ? "K_TER,K_ORZ,K_LEH,K_UVT,K_TEV,K_EKE" : "");
+                    Sql(Global, "INSERT INTO sclsSzolgValtozat (sValtozatId, sNev, sSzolg, sAlapKSzolg, sValKSzolgok) VALUES (@p0, @p0, @p1, @p3, @p2)", valtozat, szolg, szolg == "A_175_UZL" ? "K_TER,K_ORZ,K_LEH,K_UVT,K_TEV,K_EKE,K_CSE,K_CSA" : "", valtozat == "V_UZL_3" ? "K_INV" : "");
             }
-            foreach (var kulonszolg in new[] { "K_TER", "K_ORZ", "K_LEH", "K_UVT", "K_TEV", "K_EKE" })
+            foreach (var kulonszolg in new[] { "K_TER", "K_ORZ", "K_LEH", "K_UVT", "K_TEV", "K_EKE", "K_INV", "K_CSE", "K_CSA" })
                 Sql(Global, "INSERT INTO sclsKulonSzolg (sKSzolgId, sSzolgCsopKod, sNev, sKSzolgKod, sAlapKSzolg, sKizartKSzolgok, sErtRelacio, sCsereKSzolgok, sTartKSzolgok, sCimDijKisero) VALUES (@p0, 'A_175', @p0, @p1, '', '', 'B', '', '', '1')", kulonszolg, kulonszolg.Substring(2));
             Sql(Global, "INSERT INTO sclsTipusXSzolg (sKuldTipus, iHossz, sOrszKod, sSzolg, sEgysRakTip, sErtRelacio) VALUES ('PN', 13, '', 'A_175_UZL', 'CS', 'B'), ('CC', 13, 'HU', 'A_121_CSG', 'CS', 'N')");
             Sql(Global, "INSERT INTO irszam (telepules, irsz, szolg) VALUES ('Budapest', '1011', ''), ('Budapest', '1051', '')");
@@ -100,6 +100,9 @@ namespace Cimiratkitolto.Tests.Logic
                         new sclsKulonszolgDij { sSzolg = "K_UVT", sBizTipus = "UV_KP", sDijak = "0", sMegallFuggo = "0" },
                         new sclsKulonszolgDij { sSzolg = "K_TEV", sDijak = "0", sMegallFuggo = "0" },
                         new sclsKulonszolgDij { sSzolg = "K_EKE", sDijak = "0", sMegallFuggo = "0" },
+                        new sclsKulonszolgDij { sSzolg = "K_INV", sDijak = "0", sMegallFuggo = "0" },
+                        new sclsKulonszolgDij { sSzolg = "K_CSE", sDijak = "0", sMegallFuggo = "0" },
+                        new sclsKulonszolgDij { sSzolg = "K_CSA", sDijak = "0", sMegallFuggo = "0" },
                     };
                     // K_TER of a business parcel is a share of its base fee: 12 %.
                     Verzio(adat, TorzsadatVerzioTipus.SzorzosDij, azon).SzorzosDijak = new List<sclsSzorzosDij> { new sclsSzorzosDij { sSzolg = "K_TER", sSzolgCsopKod = "", sRelacio = "", sTipus = "", sSzorzando = "ALAPDIJ", dSzorzo = 0.12m },
@@ -108,8 +111,8 @@ namespace Cimiratkitolto.Tests.Logic
                 }
                 // Service conditions: each service allowed without limits ("def"), the extras under the
                 // business parcel; domestic ones in relation B, international ones abroad (K).
-                Verzio(adat, TorzsadatVerzioTipus.SzolgFelt, null).SzolgFelt = "A_175_UZL,K_TER,K_ORZ,K_LEH,K_UVT,K_TEV,K_EKE,A_121_CSG,A_122_ECS,A_13_EMS,A_123_EUP,A_125_HAR,A_125_HAI".Split(',')
-                    .Select((szolg, i) => new sclsSzolgFelt { sSzolg = szolg, sSzolgCsopKod = szolg.StartsWith("K_") ? "A_175_UZL" : "", sRelacio = i < 7 ? "B" : "K", sOrszag = "", sFKod1 = "def" }).ToList();
+                Verzio(adat, TorzsadatVerzioTipus.SzolgFelt, null).SzolgFelt = "A_175_UZL,K_TER,K_ORZ,K_LEH,K_UVT,K_TEV,K_EKE,K_INV,K_CSE,K_CSA,A_121_CSG,A_122_ECS,A_13_EMS,A_123_EUP,A_125_HAR,A_125_HAI".Split(',')
+                    .Select((szolg, i) => new sclsSzolgFelt { sSzolg = szolg, sSzolgCsopKod = szolg.StartsWith("K_") ? "A_175_UZL" : "", sRelacio = i < 10 ? "B" : "K", sOrszag = "", sFKod1 = "def" }).ToList();
                 // The storage times a home- or pallet-delivered (RA) business parcel may have; declared value needed from 40 kg.
                 Verzio(adat, TorzsadatVerzioTipus.SzolgParam, null).SzolgParams = new List<sclsSzolgParam> { new sclsSzolgParam { sSzolgId = "A_175_UZL", sSzolgCsopKod = "", sParNev = "orz_ido_HA", sParErtek = "0,5,10" },
                     new sclsSzolgParam { sSzolgId = "A_175_UZL", sSzolgCsopKod = "", sParNev = "orz_ido_RA", sParErtek = "0,5,10" },
