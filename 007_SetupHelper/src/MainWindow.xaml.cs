@@ -64,7 +64,7 @@ namespace SetupHelper
                     {
                         FileName = string.Format("{0}", Application.InputPath),
                         Arguments = $"/SP- /NOCANCEL /NORESTART /LOG /DIR=expand:{"\""+Application.OutputPath+"\""} /LANG={Application.SelectedLanguage}",
-                        WorkingDirectory = Application.InputPath
+                        WorkingDirectory = Path.GetDirectoryName(Application.InputPath)
                     }
                 };
                 process.Start();

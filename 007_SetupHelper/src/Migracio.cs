@@ -34,7 +34,7 @@ namespace SetupHelper
                 MigracioElokeszulet();
 
                 // ha kisebb a verzio, mint amire a migralas kellene, akkor nem csinalunk semmit
-                if (CelVerzio.CompareTo(erreAVerziora) < 0)
+                if (erreAVerziora != null && new Version(CelVerzio) < new Version(erreAVerziora))
                 {
                     return "";
                 }

@@ -172,6 +172,26 @@ namespace Cimiratkitolto.Tests.Jobs9c
         }
 
         [Fact]
+        public void C11_TajekoztatoLevel_UjTelepitesen_ASablonbolKeszul()
+        {
+            // TajekoztatoEmail: its constructor reads the settings and the template (Global.dat), EmailKuldes makes the body.
+            var jegyzek = BelfoldiJegyzekTests.JegyzekNyitas(false);
+            BelfoldiJegyzekTests.KuldemenyRogzites(jegyzek, BelfoldiJegyzekTests.PartnerMentes("Kovács Éva", "1011", "Budapest", "Fő", "utca", "2"), 500);
+            using (var mgr = new BeallitasokManager())
+                mgr.SaveTajekoztatoEmailBeallitas(new TajekoztatoEmailBeallitas { Aktiv = true, HtmlCustom = "Csomagja úton van." });
+            var kuldemeny = new Feladojegyzek(jegyzek.Id).Kuldemenyek.Single();
+
+            string body;
+            using (var mgr = new BeallitasokManager())
+                body = mgr.TajekoztatoEmailLegeneralasa(mgr.GetTajekoztatoEmailBeallitas(), mgr.GetTajekoztatoEmailBeallitasPostaTemplate(), new[] { kuldemeny }.ToList());
+
+            Assert.NotNull(body);
+            Assert.Contains("Tisztelt&nbsp; Kovács Éva!", body);
+            Assert.Contains("Csomagja úton van.", body);
+            Assert.Contains($">{kuldemeny.Azonosito}</a>", body);
+        }
+
+        [Fact]
         public void G6_Figyelmeztetes_KuszobMentve()
         {
             // FigyUzViewModel.SaveExecute: an empty count or day field is stored as 0.

@@ -60,5 +60,15 @@ namespace Cimiratkitolto.Tests.SetupHelper
             // 7.13.1.25 is older than the database, so it is not run again.
             Assert.Equal("K_ORZ", Sql("SELECT sAlapKSzolgok FROM sclsSzolgaltatas WHERE sSzolgId = 'A_176_1'"));
         }
+
+        [Fact]
+        public void Database_7_14_1_7_RunsStep_7_14_1_10()
+        {
+            Sql("UPDATE Beallitasok SET Ertek = '7.14.1.7' WHERE Kulcs = 'Verzio'");
+
+            Assert.Equal("", new DatabaseManager().UjVerzioMigracio(_globalDb));
+
+            Assert.Equal("1", Sql("SELECT rendben FROM Migracio WHERE cel_verzio = '7.14.1.10'"));
+        }
     }
 }
