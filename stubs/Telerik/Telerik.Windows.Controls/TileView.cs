@@ -67,15 +67,15 @@ namespace Telerik.Windows.Controls
         private bool _arranging;
 
         /// <summary>
-        /// With the SingleClick trigger a click on a tile that no handler on its way has handled (the tile's own
-        /// MouseLeftButtonDown handlers run first) maximizes the tile, or restores a maximized one.
+        /// With the SingleClick trigger a click on a tile's header that no handler on its way has handled (the tile's
+        /// own MouseLeftButtonDown handlers run first) maximizes the tile, or restores a maximized one.
         /// </summary>
         protected override void OnMouseLeftButtonDown(MouseButtonEventArgs e)
         {
             base.OnMouseLeftButtonDown(e);
             var source = e.OriginalSource as DependencyObject;
             RadTileViewItem tile = source as RadTileViewItem ?? (source == null ? null : source.ParentOfType<RadTileViewItem>());
-            if (tile != null && TileStateChangeTrigger == TileStateChangeTrigger.SingleClick)
+            if (tile != null && TileStateChangeTrigger == TileStateChangeTrigger.SingleClick && tile.IsInHeader(source))
                 tile.TileState = tile.TileState == TileViewItemState.Maximized ? TileViewItemState.Restored : TileViewItemState.Maximized;
         }
 
@@ -133,6 +133,18 @@ namespace Telerik.Windows.Controls
         {
             add { AddHandler(TileStateChangedEvent, value); }
             remove { RemoveHandler(TileStateChangedEvent, value); }
+        }
+
+        /// <summary>Whether source lies in the header: under the template's presenter of Header.</summary>
+        internal bool IsInHeader(DependencyObject source)
+        {
+            for (DependencyObject element = source; element != null && element != this; element = ParentOfTypeExtensions.GetParent(element))
+            {
+                var presenter = element as ContentPresenter;
+                if (presenter != null && presenter.TemplatedParent == this && presenter.ContentSource == "Header")
+                    return true;
+            }
+            return false;
         }
 
         private void OnTileStateChanged(TileViewItemState oldState)
