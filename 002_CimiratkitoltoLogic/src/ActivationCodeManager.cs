@@ -48,9 +48,9 @@ namespace Cimiratkitolto.Logic
                 return null;
             }
 
-            // A null response from the call above throws NullReferenceException here, outside the
-            // try block.
-            switch (updateResponseResponse.ResponseType)
+            // A null response from the call above matches no case here, so url stays null and
+            // null is returned.
+            switch (updateResponseResponse?.ResponseType)
             {
                 // DoNothing and TryLater both mean try again later, so the caller receives null
                 // just as for a failure.
