@@ -237,7 +237,7 @@ namespace Cimiratkitolto.Logic.Cimirat.Nemzetkozi
             // egész negyvenöt század". Only the integer part is kept after this.
             if (Strings.Left(Strings.Right(Convert.ToString(kiolvasando, CultureInfo.InvariantCulture), 3), 1) == decimalSeparator)
             {
-                tagolas1000 = Kiolvas1(Strings.Left(Strings.Right(Convert.ToString(kiolvasando, CultureInfo.InvariantCulture), 2), 1), 1, "") + Kiolvas1(Strings.Right(Convert.ToString(kiolvasando, CultureInfo.InvariantCulture), 1), 0, "");
+                tagolas1000 = Kiolvas1(Strings.Left(Strings.Right(Convert.ToString(kiolvasando, CultureInfo.InvariantCulture), 2), 1), 1, Strings.Right(Convert.ToString(kiolvasando, CultureInfo.InvariantCulture), 1)) + Kiolvas1(Strings.Right(Convert.ToString(kiolvasando, CultureInfo.InvariantCulture), 1), 0, "");
                 if (!string.IsNullOrEmpty(tagolas1000))
                     tagolas1000 = string.Format(" egész {0} század", tagolas1000);
                 kiolvasando = Convert.ToDecimal(Strings.Left(Convert.ToString(kiolvasando, CultureInfo.InvariantCulture), Strings.Len(Convert.ToString(kiolvasando, CultureInfo.InvariantCulture)) - 3));
@@ -255,9 +255,9 @@ namespace Cimiratkitolto.Logic.Cimirat.Nemzetkozi
 
             }
 
-            // Up to three characters: the single group is read, with a space after the prefix.
+            // Up to three characters: the single group is read after the prefix; a zero integer part reads as "nulla".
             if (Strings.Len(Convert.ToString(kiolvasando, CultureInfo.InvariantCulture)) <= 3)
-                return string.Format("{0} {1}{2}", eloteg, Kiolvas3(Strings.Left(Strings.Right(Convert.ToString(kiolvasando, CultureInfo.InvariantCulture), 3), 3)), tagolas1000);
+                return string.Format("{0}{1}{2}", eloteg, kiolvasando == 0 ? "nulla" : Kiolvas3(Strings.Left(Strings.Right(Convert.ToString(kiolvasando, CultureInfo.InvariantCulture), 3), 3)), tagolas1000);
             // Four to six characters: the thousands group and the units group.
             if (Strings.Len(Convert.ToString(kiolvasando, CultureInfo.InvariantCulture)) <= 6)
             {
@@ -293,7 +293,8 @@ namespace Cimiratkitolto.Logic.Cimirat.Nemzetkozi
                 if (!string.IsNullOrEmpty(negyedik3szam))
                     negyedik3szam = string.Format("{0}ezer", negyedik3szam);
 
-                ötödik3szam = string.Format("{0}{1}{2}milliárd-", masodik3szam, negyedik3szam, harmadik3szam);
+                if (!string.IsNullOrEmpty(negyedik3szam + harmadik3szam))
+                    ötödik3szam = string.Format("{0}{1}{2}milliárd-", masodik3szam, negyedik3szam, harmadik3szam);
                 harmadik3szam = Kiolvas3(Strings.Right(Convert.ToString(kiolvasando, CultureInfo.InvariantCulture), 3));
                 negyedik3szam = Kiolvas3(Strings.Right(Strings.Left(Convert.ToString(kiolvasando, CultureInfo.InvariantCulture), Strings.Len(Convert.ToString(kiolvasando, CultureInfo.InvariantCulture)) - 3), 3));
                 masodik3szam = Kiolvas3(Strings.Right(Strings.Left(Convert.ToString(kiolvasando, CultureInfo.InvariantCulture), Strings.Len(Convert.ToString(kiolvasando, CultureInfo.InvariantCulture)) - 6), 3));
