@@ -98,9 +98,10 @@ namespace Cimiratkitolto.Logic.Cimirat
                         //A nem shegeni csomag és nyomtatvány címirathoz nem tartozik unkcsr tájékoztató
 
                         var desztinacio = GetOrszagByOrszagKod(nyomtatandoKuldemeny.CimzettOrszag);
-                        // For a non-Schengen destination, the three listed services get a second
-                        // page added with false. Other services get no extra page.
-                        if (!desztinacio.bShengeni)
+                        // For a non-Schengen destination, or one missing from the country list
+                        // (counted as non-Schengen, as on the shipment), the three listed services
+                        // get a second page added with false. Other services get no extra page.
+                        if (desztinacio == null || !desztinacio.bShengeni)
                         {
                             switch (nyomtatandoKuldemeny.Alapszolgaltatas)
                             {
@@ -151,7 +152,7 @@ namespace Cimiratkitolto.Logic.Cimirat
                         manager.KuldemenyHozzadasa(nyomtatandoKuldemeny, true);
                         //A nem shegeni csomag és nyomtatvány címirathoz nem tartozik unkcsr tájékoztató
                         var desztinacio = GetOrszagByOrszagKod(nyomtatandoKuldemeny.CimzettOrszag);
-                        if (!desztinacio.bShengeni)
+                        if (desztinacio == null || !desztinacio.bShengeni)
                         {
                             switch (nyomtatandoKuldemeny.Alapszolgaltatas)
                             {
