@@ -27,13 +27,12 @@ namespace Cimiratkitolto.Logic.Cimirat
 
 
         /// <summary>
-        /// Returns null when the code is not found in the country list, and callers that read sNevA
-        /// then throw NullReferenceException.
+        /// Returns null when the code is not found in the country list.
         /// </summary>
         protected sclsOrszag GetOrszagByOrszagKod(string orszagKod)
         {
             // Hungary is answered in code, case-insensitively, without a database round trip. All
-            // other codes must match sOrszId exactly, case included.
+            // other codes are matched against sOrszId, also case-insensitively.
             if(String.Compare(orszagKod,"hu",true)==0)
             {
                 return new sclsOrszag()
@@ -55,7 +54,7 @@ namespace Cimiratkitolto.Logic.Cimirat
             {
                 // A fresh unit of work per call, so every recipient costs one full country list
                 // query.
-                return uow.Alapadatok.ListsclsOrszagok().FirstOrDefault(o => o.sOrszId == orszagKod);
+                return uow.Alapadatok.ListsclsOrszagok().FirstOrDefault(o => String.Compare(o.sOrszId, orszagKod, true) == 0);
             }
 
         }
@@ -226,8 +225,8 @@ namespace Cimiratkitolto.Logic.Cimirat
 
         #region külemények hozzáadásának segédmetódusai
         /// <summary>
-        /// Fills fields shared by every international form. The shipment's Feladojegyzek and the
-        /// recipient country lookup must not be null.
+        /// Fills fields shared by every international form. The shipment's Feladojegyzek must not be
+        /// null. A recipient country code missing from the list is printed as given.
         /// </summary>
         private void KozosenHasznalAdatokHozzadasa(NemzetkoziItemBase nemzetkoziItem            , NemzetkoziKuldemeny nemzetkoziKuldemeny)
         {
@@ -240,7 +239,8 @@ namespace Cimiratkitolto.Logic.Cimirat
             nemzetkoziItem.CimzettKozelebbiCim = nemzetkoziKuldemeny.CimzettCim;
             nemzetkoziItem.CimzettIrsz = nemzetkoziKuldemeny.CimzettIranyitoszam;
             nemzetkoziItem.CimzettHelyseg = nemzetkoziKuldemeny.CimzettTelepules;
-            nemzetkoziItem.CimzettOrszag = GetOrszagByOrszagKod(nemzetkoziKuldemeny.CimzettOrszag).sNevA.ToUpper();
+            sclsOrszag cimzettOrszag = GetOrszagByOrszagKod(nemzetkoziKuldemeny.CimzettOrszag);
+            nemzetkoziItem.CimzettOrszag = cimzettOrszag != null ? cimzettOrszag.sNevA.ToUpper() : (nemzetkoziKuldemeny.CimzettOrszag ?? string.Empty).ToUpper();
             nemzetkoziItem.FeladoVamHiv = string.Empty;
             nemzetkoziItem.BruttoOsszeg = string.Empty;
             nemzetkoziItem.OsszErtek = nemzetkoziKuldemeny.Vamertek.ToString("N2") + " " + nemzetkoziKuldemeny.Valutanem;
