@@ -190,8 +190,8 @@ namespace Cimiratkitolto.Logic.Cimirat
                     IsPostaSzolgalati = pKuldemeny.Feladojegyzek.Megallapodas.Postaszolgalati,
                     IsV = (pKuldemeny.KezelesiMod ?? ((pKuldemeny.IsFizDijalNoveltUv ? pKuldemeny.FizDijjalNoveltUv : pKuldemeny.Utanvetel) > _tetelesUVHatar || pKuldemeny.Ertek > _tetelesErtekHatar
                                                           ? 3 : 0)) == 3,
-                    DokAzon = pKuldemeny.Kulonszolgaltatasok.Contains("K_DOK") ? "D" + pKuldemeny.Azonosito.Substring(0, 13) : string.Empty,
-                    DokAzonBontott = pKuldemeny.Kulonszolgaltatasok.Contains("K_DOK") ? ("D" + pKuldemeny.Azonosito.Substring(0, 13)).Insert(3, " ").Insert(7, " ") : string.Empty,
+                    DokAzon = pKuldemeny.Kulonszolgaltatasok != null && pKuldemeny.Kulonszolgaltatasok.Contains("K_DOK") ? "D" + pKuldemeny.Azonosito.Substring(0, 13) : string.Empty,
+                    DokAzonBontott = pKuldemeny.Kulonszolgaltatasok != null && pKuldemeny.Kulonszolgaltatasok.Contains("K_DOK") ? ("D" + pKuldemeny.Azonosito.Substring(0, 13)).Insert(3, " ").Insert(7, " ") : string.Empty,
                     IsSzallitmany = pKuldemeny.IsSzallitmanyKezelet,
                     BalEtikett = (int)_beallitasok.sEtikettBeallitasokBal,
                     BalEtikettText = _beallitasok.sEtikettBeallitasok_SzabadszovegBal,
@@ -213,7 +213,7 @@ namespace Cimiratkitolto.Logic.Cimirat
                     UvOsszeg = pKuldemeny.IsFizDijalNoveltUv ? pKuldemeny.FizDijjalNoveltUv.ToString() : pKuldemeny.Utanvetel.ToString(),
                     VevoKod = String.Format("{0} Vevőkód: {1}", FelhasznaloEntity.AktualisFelhasznalo.FelhasznaloNev, FelhasznaloEntity.AktualisFelhasznalo.Azonosito),
                     IdoAblak = pKuldemeny.Idoablak ?? string.Empty,
-                    Cserecsomag = pKuldemeny.Kulonszolgaltatasok.Contains("K_CSE")
+                    Cserecsomag = pKuldemeny.Kulonszolgaltatasok != null && pKuldemeny.Kulonszolgaltatasok.Contains("K_CSE")
                                                         ? "CSERECSOMAG " + pKuldemeny.KapcsolodoInverz.RagszamRovid
                                                         : string.Empty
                 };
@@ -255,8 +255,8 @@ namespace Cimiratkitolto.Logic.Cimirat
                     IsPostaSzolgalati = pKuldemeny.Feladojegyzek.Megallapodas.Postaszolgalati,
                     IsV = (pKuldemeny.KezelesiMod ?? ((pKuldemeny.IsFizDijalNoveltUv ? pKuldemeny.FizDijjalNoveltUv : pKuldemeny.Utanvetel) > _tetelesUVHatar || pKuldemeny.Ertek > _tetelesErtekHatar
                                                           ? 3 : 0)) == 3,
-                    DokAzon = pKuldemeny.Kulonszolgaltatasok.Contains("K_DOK") ? "D" + pKuldemeny.Azonosito.Substring(0, 13) : string.Empty,
-                    DokAzonBontott = pKuldemeny.Kulonszolgaltatasok.Contains("K_DOK") ? ("D" + pKuldemeny.Azonosito.Substring(0, 13)).Insert(3, " ").Insert(7, " ") : string.Empty,
+                    DokAzon = pKuldemeny.Kulonszolgaltatasok != null && pKuldemeny.Kulonszolgaltatasok.Contains("K_DOK") ? "D" + pKuldemeny.Azonosito.Substring(0, 13) : string.Empty,
+                    DokAzonBontott = pKuldemeny.Kulonszolgaltatasok != null && pKuldemeny.Kulonszolgaltatasok.Contains("K_DOK") ? ("D" + pKuldemeny.Azonosito.Substring(0, 13)).Insert(3, " ").Insert(7, " ") : string.Empty,
                     IsSzallitmany = pKuldemeny.IsSzallitmanyKezelet,
                     BalEtikett = (int)_beallitasok.sEtikettBeallitasokBal,
                     BalEtikettText = _beallitasok.sEtikettBeallitasok_SzabadszovegBal,
@@ -278,7 +278,7 @@ namespace Cimiratkitolto.Logic.Cimirat
                     UvOsszeg = pKuldemeny.IsFizDijalNoveltUv ? pKuldemeny.FizDijjalNoveltUv.ToString() : pKuldemeny.Utanvetel.ToString(),
                     VevoKod = String.Format("{0} Vevőkód: {1}", FelhasznaloEntity.AktualisFelhasznalo.FelhasznaloNev, FelhasznaloEntity.AktualisFelhasznalo.Azonosito),
                     IdoAblak = pKuldemeny.Idoablak ?? string.Empty,
-                    Cserecsomag = pKuldemeny.Kulonszolgaltatasok.Contains("K_CSE")
+                    Cserecsomag = pKuldemeny.Kulonszolgaltatasok != null && pKuldemeny.Kulonszolgaltatasok.Contains("K_CSE")
                                                         ? "CSERECSOMAG " + pKuldemeny.KapcsolodoInverz.RagszamRovid
                                                         : string.Empty
                 };
