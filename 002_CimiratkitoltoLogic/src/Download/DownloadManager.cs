@@ -50,6 +50,7 @@ namespace Cimiratkitolto.Logic.Download
 				if (_vanLetoltes != value)
 				{
 					_vanLetoltes = value;
+					OnVanLetoltesChanged();
 				}
 			}
 		}
