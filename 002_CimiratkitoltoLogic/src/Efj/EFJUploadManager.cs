@@ -232,8 +232,12 @@ namespace Cimiratkitolto.Logic.Efj
                     }
                     else
                     {
-                        retval = oFirstResponse.GenericResponseData;
+                        retval = string.IsNullOrEmpty(oFirstResponse.GenericResponseData) ? "Hiba! A szerver elutasította a kérést!" : oFirstResponse.GenericResponseData;
                     }
+                }
+                else
+                {
+                    retval = "Hiba! A szerver nem küldött választ!";
                 }
             }
             catch (Exception ex)
