@@ -195,7 +195,7 @@ namespace Cimiratkitolto.Logic.Efj
 
     /// <summary>
     /// Queues one e-mail per e-FJ file, each with that file as its attachment. Any exception is
-    /// swallowed, so some of the mails may already be queued when it stops.
+    /// logged, so some of the mails may already be queued when it stops.
     /// </summary>
     private void SendEmail(IList<IJegyzekXml> efjk)
     {
@@ -240,8 +240,9 @@ namespace Cimiratkitolto.Logic.Efj
         }
 
       }
-      catch
+      catch (Exception ex)
       {
+        Logolas.Instance.Error("Váratlan hiba történt az EFJ e-mailek összeállítása közben!", ex);
       }
 
     }
