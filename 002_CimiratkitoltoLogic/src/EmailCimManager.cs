@@ -70,7 +70,7 @@ namespace Cimiratkitolto.Logic
             if (_dicEmailCimek == null)
             {
                 string emailConfigPath = Database.EmailConfigPath;
-                _dicEmailCimek = new Dictionary<string, string>();
+                Dictionary<string, string> dicEmailCimek = new Dictionary<string, string>();
                 if (!string.IsNullOrEmpty(emailConfigPath) && File.Exists(emailConfigPath))
                 {
                     XmlDocument emailConfig = new XmlDocument();
@@ -81,19 +81,20 @@ namespace Cimiratkitolto.Logic
                     {
                         foreach (XmlNode node in emailConfig.DocumentElement)
                         {
-                            _dicEmailCimek.Add(node.LocalName, node.InnerText.Trim('\n', '\r', ' '));
+                            dicEmailCimek.Add(node.LocalName, node.InnerText.Trim('\n', '\r', ' '));
                         }
                     }
                 }
                 else
                 {
-                    _dicEmailCimek.Add("EMAIL_CIMZETT_POSTAUGYFELRENDELKEZES", "ugyfelszolgalat@shipping.example");
-                    _dicEmailCimek.Add("EMAIL_CIMZETT_POSTAUGYFELSZOLGALAT", "ugyfelszolgalat@shipping.example");
-                    _dicEmailCimek.Add("EMAIL_CIMZETT_POSTAHIBAJELZES", "ugyfelszolgalat@shipping.example");
-                    _dicEmailCimek.Add("EMAIL_CIMZETT_POSTAEFJ", "feladas@shipping.example");
-                    _dicEmailCimek.Add("EMAIL_CIMZETT_POSTASZALLITASRENDELES", "rendeles@shipping.example");
-                    _dicEmailCimek.Add("EMAIL_CIMZETT_TESZTEMAIL", "feladas@shipping.example");
+                    dicEmailCimek.Add("EMAIL_CIMZETT_POSTAUGYFELRENDELKEZES", "ugyfelszolgalat@shipping.example");
+                    dicEmailCimek.Add("EMAIL_CIMZETT_POSTAUGYFELSZOLGALAT", "ugyfelszolgalat@shipping.example");
+                    dicEmailCimek.Add("EMAIL_CIMZETT_POSTAHIBAJELZES", "ugyfelszolgalat@shipping.example");
+                    dicEmailCimek.Add("EMAIL_CIMZETT_POSTAEFJ", "feladas@shipping.example");
+                    dicEmailCimek.Add("EMAIL_CIMZETT_POSTASZALLITASRENDELES", "rendeles@shipping.example");
+                    dicEmailCimek.Add("EMAIL_CIMZETT_TESZTEMAIL", "feladas@shipping.example");
                 }
+                _dicEmailCimek = dicEmailCimek;
             }
 
             if (!_dicEmailCimek.ContainsKey(kulcs))
