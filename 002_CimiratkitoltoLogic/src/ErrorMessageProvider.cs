@@ -245,6 +245,7 @@ namespace Cimiratkitolto.Logic
 					 ARogzitettVamadatokErtekeNemEgyenloAMegadottVamertek = Lokalizacio.Instance.GetUIString("ARogzitettVamadatokErtekeNemEgyenloAMegadottVamertek"),
 					 ARogzitettVamadatokErtekeModositvaLettAzOsszErtekre = Lokalizacio.Instance.GetUIString("ARogzitettVamadatokErtekeModositvaLettAzOsszErtekre"),
 					 VamadatokRogziteseNemEngedelyezett = Lokalizacio.Instance.GetUIString("VamadatokRogziteseNemEngedelyezett"),
+					 DokumentumokRogziteseNemEngedelyezett = Lokalizacio.Instance.GetUIString("DokumentumokRogziteseNemEngedelyezett"),
 					 KuldemenyKategoriaMegadasaKotelezo = Lokalizacio.Instance.GetUIString("KuldemenyKategoriaMegadasaKotelezo"),
 					 KuldemenyKategoriaMagyarazatMegadasaKotelezo = Lokalizacio.Instance.GetUIString("KuldemenyKategoriaMagyarazatMegadasaKotelezo"),
 					 KuldemenyKategoriaMagyarazatMaximum45KarakterLehet = Lokalizacio.Instance.GetUIString("KuldemenyKategoriaMagyarazatMaximum45KarakterLehet"),
