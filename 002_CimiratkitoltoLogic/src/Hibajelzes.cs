@@ -287,9 +287,8 @@ namespace Cimiratkitolto.Logic
                 sb.AppendLine(string.Format("{0}", mKuldemeny.CimzettNev));
             }
 
-            // Only an exactly empty street name selects the free-form address line; a null street
-            // name takes the structured branch.
-            if (mKuldemeny.CimzettKozteruletNev == "")
+            // A null or empty street name selects the free-form address line.
+            if (string.IsNullOrEmpty(mKuldemeny.CimzettKozteruletNev))
             {
                 sb.AppendLine(string.Format("{0} {1}", mKuldemeny.CimzettIranyitoszam, mKuldemeny.CimzettTelepules));
                 sb.AppendLine(string.Format("{0}", mKuldemeny.CimzettCim));
