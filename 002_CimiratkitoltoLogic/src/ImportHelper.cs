@@ -568,10 +568,10 @@ namespace Cimiratkitolto.Logic
                         for (int col = 0; col < dtContent.Columns.Count; col++)
                         {
                             // beszúrjuk az oszlopot a cimkeneve alapján
-                            dtAdatok.Columns.Add(drCurrent[col].ToString());
+                            DataColumn ujOszlop = dtAdatok.Columns.Add(drCurrent[col].ToString());
                             // Duplicate header texts make Columns.Add throw, so such a file fails
                             // to import.
-                            columnLink.Add(drCurrent[col].ToString(), col);
+                            columnLink.Add(ujOszlop.ColumnName, col);
                         }
 
                         result = checkMandatoryFields(dtAdatok, importTetelekTipusa);
