@@ -801,8 +801,7 @@ namespace Cimiratkitolto.Logic
 		public long VezerId
 		{
 			get { return _kuldemenyEntity.VezerId; }
-			// The setter ignores value and always stores 0.
-			set { _kuldemenyEntity.VezerId = 0; }
+			set { _kuldemenyEntity.VezerId = value; }
 		}
 
 		public string CimadatMegnevezes
