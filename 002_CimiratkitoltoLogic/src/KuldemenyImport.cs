@@ -259,12 +259,13 @@ namespace Cimiratkitolto.Logic
                         }
 
                         // This runs on the street-type column after the split. A known typo is
-                        // replaced and the row becomes AUTO, even if it was FALSE before.
+                        // replaced and the row becomes AUTO, unless it was FALSE before.
                         var altalanosanismertehibaelgepeles = addressParser.findInGyakoriElgepelesiHibak(dr["cimzett_kozterulet_jelleg"].ToString().Trim());
                         if (!string.IsNullOrWhiteSpace(altalanosanismertehibaelgepeles))
                         {
                             dr["cimzett_kozterulet_jelleg"] = altalanosanismertehibaelgepeles;
-                            importkuldemeny.ImportStatusz = "AUTO";
+                            if (importkuldemeny.ImportStatusz != "FALSE")
+                                importkuldemeny.ImportStatusz = "AUTO";
                         }
 
                         importkuldemeny.EUtDijSzazalek = alapbeallitasok.EUtDijFelar;
@@ -778,9 +779,10 @@ namespace Cimiratkitolto.Logic
             }
             var aps =
                 feladoJegyzek.DalvorixJegyzek.KuldemenyImport(ref modositottkuldemeny, ref hibauzenet, alapbeallitasok.AlapertelmezettKulonszolgaltatasokImport);
-            // After a failure with default services switched on, each preferred service missing
-            // from the shipment is tried one at a time. A service whose attempt returns an error
-            // is removed again. A final call without defaults gives the result used below.
+            // With default services switched on, the call above is only a test run. After it
+            // passes, each preferred service missing from the shipment is tried one at a time in a
+            // test run, and one whose attempt returns an error is removed again. A final call that
+            // is no test imports the shipment and gives the result used below.
             if (aps != 1 && alapbeallitasok.AlapertelmezettKulonszolgaltatasokImport)
             {
                 foreach (var szolg in alapertelmezesreJeloltKulonszolgaltatasok)
