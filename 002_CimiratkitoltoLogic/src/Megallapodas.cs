@@ -272,7 +272,7 @@ namespace Cimiratkitolto.Logic
         {
             get
             {
-                if (_isLehivasosIgenbeveheto == null)
+                if (_isLehivasosIgenbeveheto == null && KulonszolgDijak != null)
                 {
                     // A service counts as usable when at least one K_LEH row has '0' or '1' in
                     // sMegallFuggo. The sSzolg match ignores case, unlike the exact-case checks on
@@ -289,7 +289,7 @@ namespace Cimiratkitolto.Logic
         {
             get
             {
-                if (_isInverzIgenybeVeheto == null)
+                if (_isInverzIgenybeVeheto == null && KulonszolgDijak != null)
                 {
                     var dijak = KulonszolgDijak.Where(x => x.sSzolg.ToUpper().Equals("K_INV"));
                     _isInverzIgenybeVeheto = dijak.Any() && dijak.FirstOrDefault(d => (d.sMegallFuggo.Contains('0') || d.sMegallFuggo.Contains('1'))) != null;
@@ -303,7 +303,7 @@ namespace Cimiratkitolto.Logic
         {
             get
             {
-                if (_isCsereIgenybeVeheto == null)
+                if (_isCsereIgenybeVeheto == null && KulonszolgDijak != null)
                 {
                     var dijak = KulonszolgDijak.Where(x => x.sSzolg.ToUpper().Equals("K_CSE"));
                     _isCsereIgenybeVeheto = dijak.Any() && dijak.FirstOrDefault(d => (d.sMegallFuggo.Contains('0') || d.sMegallFuggo.Contains('1'))) != null;
