@@ -74,6 +74,8 @@ namespace Cimiratkitolto.Logic
                 // replaces all of them, so keys absent from it come back empty.
                 var cfgPath = Config.Database.NemzetkoziEmailConfigPath;
                 _dicEmailCimek = new Dictionary<string, string>();
+                try
+                {
                 if (!string.IsNullOrEmpty(cfgPath) && File.Exists(cfgPath))
                 {
                     var fileName = cfgPath;
@@ -95,6 +97,12 @@ namespace Cimiratkitolto.Logic
                     _dicEmailCimek.Add("EMAIL_CIMZETT_POSTAHIBAJELZES", "business.desk@carrier.example");
                     _dicEmailCimek.Add("EMAIL_CIMZETT_POSTAEFJ", "intl.parcels@carrier.example");
                     _dicEmailCimek.Add("EMAIL_CIMZETT_TESZTEMAIL", "parcel.dispatch@carrier.example");
+                }
+                }
+                catch
+                {
+                    _dicEmailCimek = null;
+                    throw;
                 }
             }
 
