@@ -816,14 +816,13 @@ namespace Cimiratkitolto.Logic
 
         /// <summary>
         /// Initialises the global calculation data from this list's agreement and the shared base
-        /// data, then creates the dispatch-list object. Callers must have the agreement loaded
-        /// before this runs.
+        /// data, then creates the dispatch-list object.
         /// </summary>
         public void LoadDalvorixJegyzek()
         {
             var adatok = new UnitOfWorkGlobalDb().Alapadatok;
 
-            var szolgfels = this._megallapodas.SzolgFelt.ToList();
+            var szolgfels = this.Megallapodas.SzolgFelt.ToList();
             var init = new clsInitData
             {
                 listAlapszolgDij = this.Megallapodas.AlapszolgDijak.ToList(),
