@@ -1278,17 +1278,17 @@ namespace Cimiratkitolto.Logic
             _kuldemenyEntity.CimzettPartnerKod = pPartner.PartnerKod;
             _kuldemenyEntity.Ugyfeladat1 = pPartner.Ugyfeladat1;
             _kuldemenyEntity.Ugyfeladat2 = pPartner.Ugyfeladat2;
-            _kuldemenyEntity.CimzettIrsz = pPartner.KivalasztottCim.Irsz;
+            _kuldemenyEntity.CimzettIrsz = pPartner.KivalasztottCim?.Irsz;
             _kuldemenyEntity.CimzettNev = pPartner.Nev;
-            _kuldemenyEntity.CimzettTelepules = pPartner.KivalasztottCim.Telepules;
-            _kuldemenyEntity.CimzettCim = pPartner.KivalasztottCim.Cim;
-            _kuldemenyEntity.Megjegyzes = pPartner.KivalasztottCim.Megjegyzes;
+            _kuldemenyEntity.CimzettTelepules = pPartner.KivalasztottCim?.Telepules;
+            _kuldemenyEntity.CimzettCim = pPartner.KivalasztottCim?.Cim;
+            _kuldemenyEntity.Megjegyzes = pPartner.KivalasztottCim?.Megjegyzes;
             _kuldemenyEntity.KezbHely = pKezbMod;
             _kuldemenyEntity.CimzettSzervezet = pPartner.SzervezetNev;
             _kuldemenyEntity.CimzettFax = pPartner.Fax;
 
-            // This guards only the country and currency lookup. The earlier address fields and the
-            // Megnevezes line below read KivalasztottCim with no check.
+            // This guards the country and currency lookup. The address fields and the Megnevezes
+            // line below read KivalasztottCim through null-conditional access.
             if (pPartner.KivalasztottCim != null)
             {
                 _kuldemenyEntity.CimzettOrszag = pPartner.KivalasztottCim.OrszagKod;
@@ -1296,7 +1296,7 @@ namespace Cimiratkitolto.Logic
                 // so a change of address can change the currency.
                 UtanvetelValutanem = Feladojegyzek.Megallapodas.GetUtanvetelValutanemByOrszag(_kuldemenyEntity.CimzettOrszag, _kuldemenyEntity.Tipus);
             }
-            _kuldemenyEntity.CimadatMegnevezes = pPartner.KivalasztottCim.Megnevezes;
+            _kuldemenyEntity.CimadatMegnevezes = pPartner.KivalasztottCim?.Megnevezes;
         }
 
         public NemzetkoziPartner GetPartner()
@@ -1351,10 +1351,9 @@ namespace Cimiratkitolto.Logic
 
             if (Kulonszolgaltatasok != null)
             {
-                // The services string is rebuilt from the display text before saving, so whatever
-                // GetSzolgaltatasokDisplayStr leaves out (for example K_ORZ) is not stored in
-                // Szolgaltatasok.
-                _kuldemenyEntity.Szolgaltatasok = TobbletSzolgaltatasok;
+                // The services string is rebuilt from the services set before saving, with the
+                // codes in their stored comma-separated form.
+                _kuldemenyEntity.Szolgaltatasok = GetKulonszolgString();
             }
 
             if (_isBriteviaLoaded)
