@@ -52,7 +52,12 @@ namespace Cimiratkitolto.Logic
         public Int32 DokumentumTipus
         {
             get { return _entity.DokumentumTipus; }
-            set { _entity.DokumentumTipus = value; OnPropertyChanged("DokumentumTipus"); }
+            set
+            {
+                if (_entity.DokumentumTipus != value)
+                    NyomtatvanySzam = "";// Ha változik a dokumentum típus, akkor a nyomtatvány szám legyen üres
+                _entity.DokumentumTipus = value; OnPropertyChanged("DokumentumTipus");
+            }
         }
 
         /// <summary>
@@ -279,10 +284,6 @@ namespace Cimiratkitolto.Logic
                 }
                 if (columnName == "DokumentumTipus")
                 {
-                    // Reading the error text for DokumentumTipus clears NyomtatvanySzam as a side
-                    // effect, so any binding that queries this indexer for the type also wipes the
-                    // form number and raises its change notification.
-                    NyomtatvanySzam = "";// Ha változik a dokumentum típus, akkor a nyomtatvány szám legyen üres
                     result = DokumentumTipusEllenorzes(this.DokumentumTipus);
                 }
                 if (columnName == "NyomtatvanySzam")
