@@ -30,7 +30,7 @@ namespace Cimiratkitolto.Logic
 
         /// <summary>
         /// Static list shared by all instances and reloaded by every constructor;
-        /// SzarmazasiOrszagEllenorzes relies on it having been filled by at least one constructor.
+        /// SzarmazasiOrszagEllenorzes loads it itself when no constructor has filled it yet.
         /// </summary>
         private static List<string> _orszagKodok = null;
         private readonly MvvmValidation.DataErrorInfoAdapter _dataErrorInfoAdapter;
@@ -193,6 +193,9 @@ namespace Cimiratkitolto.Logic
 
             // Passes only for an exact, case-sensitive match against the loaded country codes, so
             // null or "hu" fails.
+            if (_orszagKodok == null)
+                using (var uow = new UnitOfWorkGlobalDb())
+                    _orszagKodok = uow.Alapadatok.ListsclsOrszagok().Select(o => o.sOrszId).ToList();
             if (!_orszagKodok.Any(o => o == szarmazasiOrszag))
                 hn = Lokalizacio.Instance.GetUIString("ASzarmazasiOrszagMaximum2KarakterLehet");
             else hn = "";
