@@ -23,8 +23,8 @@ namespace Cimiratkitolto.Logic.PdfTools
 
 
         /// <summary>
-        /// The job runs on a background task; exceptions raised there never reach this caller and
-        /// surface only through the task.
+        /// The job runs on a background task; exceptions raised there never reach this caller; they
+        /// are logged and surface through the task.
         /// </summary>
         public void Print(byte[] pPdf, S.PrinterSettings ps)
         {
@@ -109,9 +109,10 @@ namespace Cimiratkitolto.Logic.PdfTools
                         }
                     }
                 }
-                catch
+                catch (Exception ex)
                 {
-                    throw new ApplicationException("A nyomtatás sikertelen.");
+                    Logolas.Instance.Error("A nyomtatás sikertelen.", ex);
+                    throw new ApplicationException("A nyomtatás sikertelen.", ex);
                 }
             });
         }
