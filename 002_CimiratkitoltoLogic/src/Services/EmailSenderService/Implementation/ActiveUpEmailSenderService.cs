@@ -108,14 +108,7 @@ namespace Cimiratkitolto.Logic.Services.EmailSenderService.Implementation
                 // dispose it mid-send.
                 using (var smtpClient = _currentSmtpClient = new SmtpClient())
                 {
-                    if (useSslAuthentication)
-                    {
-                        _currentSmtpClient.ConnectSsl(host, port);
-                    }
-                    else
-                    {
-                        _currentSmtpClient.Connect(host, port);
-                    }
+                    _currentSmtpClient.Connect(host, port);
 
                     // Falls back to HELO when the server rejects EHLO.
                     try
