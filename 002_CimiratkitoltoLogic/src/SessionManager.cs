@@ -49,10 +49,17 @@ namespace Cimiratkitolto.Logic
             if (this.CurrentSession != null)
                 sessionId = this.CurrentSession.Id;
 
-            using (UnitOfWorkGlobalDb unitOfWork = new UnitOfWorkGlobalDb())
+            try
             {
-                unitOfWork.SessionRepo.UpdateSession(sessionId);
-                unitOfWork.Commit();
+                using (UnitOfWorkGlobalDb unitOfWork = new UnitOfWorkGlobalDb())
+                {
+                    unitOfWork.SessionRepo.UpdateSession(sessionId);
+                    unitOfWork.Commit();
+                }
+            }
+            catch (Exception ex)
+            {
+                Logolas.Instance.Error("TimerHandler - UpdateSession", ex);
             }
         }
 
@@ -153,6 +160,8 @@ namespace Cimiratkitolto.Logic
                 // cleanup.
                 sessionIdk.Add(CurrentSession.Id);
                 LockTorles(sessionIdk, globalDb);
+                _CurrentSession = null;
+                LockManager.Session = null;
             } 
         }
 
