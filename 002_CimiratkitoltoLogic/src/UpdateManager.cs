@@ -218,8 +218,10 @@ namespace Cimiratkitolto.Logic
         }
         private void CheckTimerCallback(object obj)
         {
-            CheckForUpdates();
             this._updateCheckTimer.Change(-1, -1);
+            CheckForUpdates();
+            if (!LekerdezesFolyamatban)
+                this._updateCheckTimer.Change(Math.Max(OnlineUpdateCheckDelay, 600000), System.Threading.Timeout.Infinite);
         }
 
         private void IncrementAktivServiceHivasok()
