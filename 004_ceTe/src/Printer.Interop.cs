@@ -224,9 +224,8 @@ internal unsafe class NativePrinter : IDisposable
     internal DeviceContext* OpenHandle()
     {
       DeviceContext* @printer = NativeMethods.CreatePrinterContext(null, this._namePointer, null, null);
-      // Failure is detected by comparing against -1, not null; a null result passes through to the
-      // caller.
-      if ((IntPtr)@printer == new IntPtr(-1))
+      // Failure is detected by comparing against null and -1.
+      if (@printer == null || (IntPtr)@printer == new IntPtr(-1))
         throw new PrintingException(string.Concat("The printer, ", this._name, ", could not be openned."));
       return @printer;
     }
