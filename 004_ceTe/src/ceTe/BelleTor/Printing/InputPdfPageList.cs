@@ -23,14 +23,20 @@ namespace ceTe.BelleTor.Printing
 			get
 			{
 				// The lock makes page creation lazy and once-only per index under concurrent
-				// access. It is not released if the index is out of range, because Exit is not in
-				// a finally block.
+				// access. It is released in a finally block, so an out-of-range index does not leave
+				// it held.
 				Monitor.Enter(this);
-				if (this._pages[index] == null)
+				try
 				{
-					this._pages[index] = new InputPdfPage(this, index);
+					if (this._pages[index] == null)
+					{
+						this._pages[index] = new InputPdfPage(this, index);
+					}
 				}
-				Monitor.Exit(this);
+				finally
+				{
+					Monitor.Exit(this);
+				}
 				// Read after the lock is released; this relies on a slot never being set back to
 				// null except by ReleasePages.
 				return this._pages[index];
