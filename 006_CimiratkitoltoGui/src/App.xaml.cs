@@ -383,8 +383,13 @@ namespace Cimiratkitolto.Gui
                         }
 
                         // Runs after every path that did not exit, including each caught
-                        // exception, so the session lock is always held again before login.
-                        sessionLock.aquire();
+                        // exception, so the session lock is held again before login, or startup stops.
+                        if (!sessionLock.aquire())
+                        {
+                            Logolas.Instance.Fatal("Login nem engedélyezett! Lockolva van!");
+                            HibauzenetEsLeallitas("FUNKCIO_LOCKOLT");
+                            return;
+                        }
                     }
                 }
                 catch (Exception ex)
