@@ -925,9 +925,8 @@ namespace Cimiratkitolto.Gui
                 e.Cancel = IsCancel;
             }
 
-            // This check runs even if the e-mail prompt already cancelled, and a Yes here clears
-            // that cancel.
-            if ((App.Current.FolyamatbanLevoVarazslokSzama > 0))
+            // This check runs only when the e-mail prompt has not already cancelled the close.
+            if (e.Cancel != true && (App.Current.FolyamatbanLevoVarazslokSzama > 0))
             {
                 bool IsCancel = false;
                 Confirm(new DialogParameters()
