@@ -178,7 +178,7 @@ namespace Cimiratkitolto.Gui.View
                     {
                         var index = this.RadGridView.Items.IndexOf(this.RadGridView.SelectedItem);
                         this.RadGridView.SelectedItems.Clear();
-                        for (int i = index; i < this.RadGridView.Items.Count; i++)
+                        for (int i = index; i >= 0 && i < this.RadGridView.Items.Count; i++)
                         {
                             this.RadGridView.SelectedItems.Add(this.RadGridView.Items[i]);
                         }
