@@ -168,12 +168,12 @@ namespace Cimiratkitolto.Gui.View
 			{
 				case CsoportosKijelolesMode.Aktualistol:
 					{
-						// When nothing is selected IndexOf returns -1. The loop would then start
-						// at -1, so this mode assumes a current row exists.
+						// When nothing is selected IndexOf returns -1, and then no row is
+						// selected.
 						int selectedIndex = this.RadGridView.Items.IndexOf(this.RadGridView.SelectedItem);
 						this.RadGridView.SelectedItems.Clear();
 
-						for (int i = selectedIndex; i < this.RadGridView.Items.Count; i++)
+						for (int i = selectedIndex; i >= 0 && i < this.RadGridView.Items.Count; i++)
 						{
 							this.RadGridView.SelectedItems.Add(this.RadGridView.Items[i]);
 						}
