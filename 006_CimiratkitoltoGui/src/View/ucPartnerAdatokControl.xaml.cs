@@ -122,16 +122,16 @@ namespace Cimiratkitolto.Gui.View
         }
 
         /// <summary>
-        /// Unlike the focus handlers, this assumes Cimadat is not null.
+        /// Like the focus handlers, the call is skipped when Cimadat is null.
         /// </summary>
         private void RadAutoCompleteBox_IranyitoszamEsTelepules_KeyUp(object sender, KeyEventArgs e)
         {
-            ((ucPartnerAdatokViewModel)DataContext).PartnerVM.Cimadat.IranyitoszamEsTelepulesKeyUp(e);
+            ((ucPartnerAdatokViewModel)DataContext).PartnerVM.Cimadat?.IranyitoszamEsTelepulesKeyUp(e);
         }
 
         private void RadAutoCompleteBox_KezbesitoHely_KeyUp(object sender, KeyEventArgs e)
         {
-            ((ucPartnerAdatokViewModel)DataContext).PartnerVM.Cimadat.KezbesitoHelyKeyUp(e);
+            ((ucPartnerAdatokViewModel)DataContext).PartnerVM.Cimadat?.KezbesitoHelyKeyUp(e);
         }
 
         /// <summary>
