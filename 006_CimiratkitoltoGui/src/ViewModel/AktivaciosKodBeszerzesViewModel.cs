@@ -1,5 +1,6 @@
 using System;
 using System.Configuration;
+using System.Runtime.Remoting.Messaging;
 using System.Windows.Input;
 using Cimiratkitolto.Gui.Services.DialogService;
 using Cimiratkitolto.Logic;
@@ -201,7 +202,7 @@ namespace Cimiratkitolto.Gui.ViewModel
 		private void LoadData(ActivationCodeManager akt, string path, string key)
 		{
 			// Loading runs on a pool thread via BeginInvoke; exceptions there are not caught by
-			// the surrounding try, only by EndInvoke, which is never called.
+			// the surrounding try, only by EndInvoke, which FinishLoadData calls.
 			Action<string, string> f = akt.LoadUgyfelFajl;
 
 			// The manager is passed as state so FinishLoadData can read VanAktivaciosKod from the
@@ -222,8 +223,21 @@ namespace Cimiratkitolto.Gui.ViewModel
 		{
 			IsBusy = false;
 
+			bool sikertelen = false;
+			try
+			{
+				((Action<string, string>)((AsyncResult)ar).AsyncDelegate).EndInvoke(ar);
+			}
+			catch (Exception ex)
+			{
+				Logolas.Instance.Error("Nem sikerült az ügyfél fájl betöltése!", ex);
+				sikertelen = true;
+			}
+
 			if ((ar.AsyncState as ActivationCodeManager).VanAktivaciosKod)
 				OnAktivaciosKodBiztositva();
+			else if (sikertelen)
+				MainWindow.Alert(Lokalizacio.Instance.GetUIString("UGYFELFAJL_BETOLTES_SIKERTELEN"));
 			else
 			{
 				Logolas.Instance.Error("A betöltött ügyfél fájl nem tartalmazott aktivációs kódot!");
@@ -255,8 +269,17 @@ namespace Cimiratkitolto.Gui.ViewModel
 
 		private void GetUgyfelFajlCallback(IAsyncResult ar)
 		{
-			// EndInvoke rethrows any exception from GetUgyfelFajlUrl here on the pool thread.
-			var url = (ar.AsyncState as Func<string, string>).EndInvoke(ar);
+			// EndInvoke rethrows any exception from GetUgyfelFajlUrl here on the pool thread; it is
+			// logged and the URL stays null.
+			string url = null;
+			try
+			{
+				url = (ar.AsyncState as Func<string, string>).EndInvoke(ar);
+			}
+			catch (Exception ex)
+			{
+				Logolas.Instance.Error("Nem sikerült az ügyfél fájl címének lekérése!", ex);
+			}
 
 			App.Current.Dispatcher.Invoke(new Action<string>(ContinueDownload), url);
 		}
