@@ -374,6 +374,9 @@ namespace Cimiratkitolto.Gui.ViewModel.Beallitasok
             if (process != null)
             {
                 process.WaitForExit();
+            }
+            if (process != null && process.ExitCode == 0)
+            {
                 App.Current.IsBusy = false;
 
                 App.Current.SharedDialogService.ShowWindow(new DialogParameters { Content = String.Format(Lokalizacio.Instance.GetUIString("BIZTONSAGIMENTESSIKERES"), Infrastructure.ApplicationInstallPath) }, DialogWindowType.Information, (a) =>
