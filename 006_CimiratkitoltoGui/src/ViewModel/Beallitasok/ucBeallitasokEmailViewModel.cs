@@ -674,6 +674,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Beallitasok
             {
                 cimzettUgyfelszolgalatCc = value;
                 OnPropertyChanged("CimzettUgyfelszolgalatCc");
+                Validate();
             }
         }
         public String CimzettUgyfelRendelkezes
