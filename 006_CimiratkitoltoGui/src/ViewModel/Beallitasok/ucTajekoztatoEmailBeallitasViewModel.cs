@@ -173,21 +173,25 @@ namespace Cimiratkitolto.Gui.ViewModel.Beallitasok
                         ujParam.sInverzCimiratkep = HtmlCustom;
 
                         mgr.SaveCimiratNyomtatasBeallitas(ujParam);
-                        // Renders a sample inverse label with placeholder data, only to build the
-                        // preview.
-                        var pdfman = new Logic.Cimirat.UzletiCsomagInverzCimiratManager(0,0,0,0,null);
-                        pdfman.QrKodGenerator = new QrKodManager(App.Current.QrCodeGenerateFunc);
-                        Kuldemeny kuldemeny = Kuldemeny.GetUjKuldemeny(new Feladojegyzek {Megallapodas = new Megallapodas((MegallapodasEntity)null)}, null);
-                        kuldemeny.KezbHely = "0000";
-                        kuldemeny.IsInverz = true;
-                        kuldemeny.Kulonszolgaltatasok.Add("K_INV");
-                        pdfman.AddKuldemeny(kuldemeny);
+                        try
+                        {
+                            // Renders a sample inverse label with placeholder data, only to build the
+                            // preview.
+                            var pdfman = new Logic.Cimirat.UzletiCsomagInverzCimiratManager(0,0,0,0,null);
+                            pdfman.QrKodGenerator = new QrKodManager(App.Current.QrCodeGenerateFunc);
+                            Kuldemeny kuldemeny = Kuldemeny.GetUjKuldemeny(new Feladojegyzek {Megallapodas = new Megallapodas((MegallapodasEntity)null)}, null);
+                            kuldemeny.KezbHely = "0000";
+                            kuldemeny.IsInverz = true;
+                            kuldemeny.Kulonszolgaltatasok.Add("K_INV");
+                            pdfman.AddKuldemeny(kuldemeny);
                         
-                        this.Pdf = new PdfDocumentSource(new MemoryStream(pdfman.MentesPdfbe()));
-
-                        // Puts the original print settings back. If generation throws, this line
-                        // is not reached and the edited image stays stored.
-                        mgr.SaveCimiratNyomtatasBeallitas(veled);
+                            this.Pdf = new PdfDocumentSource(new MemoryStream(pdfman.MentesPdfbe()));
+                        }
+                        finally
+                        {
+                            // Puts the original print settings back, also when generation throws.
+                            mgr.SaveCimiratNyomtatasBeallitas(veled);
+                        }
                     }
                 };
 
