@@ -149,7 +149,7 @@ namespace Cimiratkitolto.Gui.ViewModel
             {
                 RadWindow.Alert(new DialogParameters()
                 {
-                    Content = Lokalizacio.Instance.GetUIString((string)validationEredmeny.ErrorList[0]),
+                    Content = validationEredmeny.ErrorList[0].ErrorText,
                     Header = "Hiba!"
                 });
             }
