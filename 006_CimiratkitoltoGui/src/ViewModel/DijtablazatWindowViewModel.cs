@@ -330,8 +330,8 @@ namespace Cimiratkitolto.Gui.ViewModel
                     {
                         // K_IDA is laid out by hour count. The hour counts come from the DARAB
                         // record, and each count indexes the CIMVEZ and CIMKIS price lists at the
-                        // same position. Those lists therefore need at least as many entries as
-                        // there are hour counts. A price of "-1" is shown as "-".
+                        // same position. A position missing from those lists gives an empty
+                        // price. A price of "-1" is shown as "-".
                         if (kSzolg.sKSzolgId == "K_IDA")
                         {
                             // Length-one arrays let a missing record still produce one row, with
@@ -365,8 +365,8 @@ namespace Cimiratkitolto.Gui.ViewModel
                                 {
                                     Sulyhatar = String.Format(Lokalizacio.Instance.GetUIString("DIJT_ORAS_01"), nev, oraszamok[i]),
                                     S1napos_Darab = String.Format("{0}", (oradijak[i] == "-1" ? "-" : oradijak[i]+" Ft")),
-                                    S1napos_Vezer = String.Format("{0}", (cimvezdijak[i] == "-1" ? "-" : cimvezdijak[i] + " Ft")),
-                                    S1napos_Kisero = String.Format("{0}", (cimkisdijak[i] == "-1" ? "-" : cimkisdijak[i] + " Ft"))
+                                    S1napos_Vezer = String.Format("{0}", (cimvezdijak.ElementAtOrDefault(i) == "-1" ? "-" : cimvezdijak.ElementAtOrDefault(i) + " Ft")),
+                                    S1napos_Kisero = String.Format("{0}", (cimkisdijak.ElementAtOrDefault(i) == "-1" ? "-" : cimkisdijak.ElementAtOrDefault(i) + " Ft"))
                                 };
                                 UcsDijak.Add(sor);
                             }
