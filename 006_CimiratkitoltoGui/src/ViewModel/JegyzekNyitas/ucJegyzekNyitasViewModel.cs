@@ -227,8 +227,10 @@ namespace Cimiratkitolto.Gui.ViewModel.JegyzekNyitas
             set
             {
                 _megallapodasSelector.KivalasztottMegallapodas = value;
-                // The account list is cached and rebuilt only while it is null or empty. Raising
-                // this notification alone does not rebuild a filled list.
+                // The account list is cached and rebuilt only while it is null or empty. It is
+                // cleared here, with the selection, so the next read uses the new agreement.
+                _valszthatoSzamlaszamok = null;
+                _kivalasztottSzamlaszam = null;
                 OnPropertyChanged(nameof(ValaszthatoSzamlaszamok));
             }
         }
@@ -331,7 +333,7 @@ namespace Cimiratkitolto.Gui.ViewModel.JegyzekNyitas
                 // Cash is stored as "Készpénzes" when there is no account or its number is empty.
                 // The constructor reads this same marker back.
                 String szamlaszam = "Készpénzes";
-                if (this.KivalasztottSzamlaszam.Szamlaszam != null && !String.IsNullOrEmpty(this.KivalasztottSzamlaszam.Szamlaszam.Szamlaszam))
+                if (this.KivalasztottSzamlaszam != null && this.KivalasztottSzamlaszam.Szamlaszam != null && !String.IsNullOrEmpty(this.KivalasztottSzamlaszam.Szamlaszam.Szamlaszam))
                     szamlaszam = this.KivalasztottSzamlaszam.Szamlaszam.Szamlaszam;
 
                 FeladojegyzekBeallitas feladojegyzekBeallitas = new FeladojegyzekBeallitas()
@@ -392,7 +394,7 @@ namespace Cimiratkitolto.Gui.ViewModel.JegyzekNyitas
                     cimEnt = new CimekEntity();
 
                 // Only home delivery and pallet shipping modes stay selectable for the sender.
-                _partnerAdatokView= new ucPartnerAdatokViewModel(ucPartnerAdatokViewModel.Partner.CimadatTipus.Felado, ucPartnerAdatokViewModel.Uzemmod.Altalanos, partner, cimEnt, false, false, false, false);
+                PartnerAdatokView = new ucPartnerAdatokViewModel(ucPartnerAdatokViewModel.Partner.CimadatTipus.Felado, ucPartnerAdatokViewModel.Uzemmod.Altalanos, partner, cimEnt, false, false, false, false);
                 _partnerAdatokView.SzukitValaszthatoSzallitasiModok(ucPartnerAdatokViewModel.Partner.SzallitasiModok.Hazhozkezbesites, ucPartnerAdatokViewModel.Partner.SzallitasiModok.Raklapos);
                 
                 // A partner loaded from the settings counts as valid straight away, without
@@ -405,7 +407,7 @@ namespace Cimiratkitolto.Gui.ViewModel.JegyzekNyitas
             }
             else
             {
-                _partnerAdatokView = new ucPartnerAdatokViewModel(ucPartnerAdatokViewModel.Partner.CimadatTipus.Felado, ucPartnerAdatokViewModel.Uzemmod.Altalanos, null, null, false, false, false, false);
+                PartnerAdatokView = new ucPartnerAdatokViewModel(ucPartnerAdatokViewModel.Partner.CimadatTipus.Felado, ucPartnerAdatokViewModel.Uzemmod.Altalanos, null, null, false, false, false, false);
             }
             // Each call builds a new partner view, so the handler is attached to that new instance
             // every time.
