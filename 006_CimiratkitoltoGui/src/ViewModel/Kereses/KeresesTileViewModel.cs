@@ -386,24 +386,26 @@ namespace Cimiratkitolto.Gui.ViewModel.Kereses
 
         private void SzallitasMegrendelesWizViewModel_FinishEvent(object o, EventArgs e)
         {
-            // The previous shipment list instance is overwritten here. Only exit, ordering and
-            // customer-instruction navigation are attached to the new instance.
+            // The previous shipment list instance is overwritten here. Exit, ordering, export/import
+            // and customer-instruction navigation are attached to the new instance.
             _kuldemenyListaViewModel = new KuldemenyListaViewModel(_szallitasRendelesWizardViewModel.Jegyzek, true);
             _kuldemenyListaViewModel.ExitRequested += KuldemenyListaViewModelExitRequested;
             _kuldemenyListaViewModel.SzallitasMegrendelesRequested += KuldemenyListaViewModelSzallitasMegrendelesRequested;
             _kuldemenyListaViewModel.UgyfelRendelkezesRequested += KuldemenyListaViewModelUgyfelRendelkezesRequested;
+            _kuldemenyListaViewModel.ExportImportRequested += KuldemenyListaViewModelExportImportRequested;
             CurrentView = _kuldemenyListaViewModel;
         }
 
         private void NemzetkoziSzallitasMegrendelesWizViewModel_FinishEvent(object o, EventArgs e)
         {
             // This overwrites the earlier international shipment list with a new one built from
-            // the wizard's list. Only exit, ordering and customer-instruction navigation are
-            // attached to it.
+            // the wizard's list. Exit, ordering, export/import and customer-instruction navigation
+            // are attached to it.
             _nemzetkoziKuldemenyListaViewModel = new NemzetkoziKuldemenyListaViewModel(_nemzetkoziSzallitasRendelesWizardViewModel.Jegyzek, true);
             _nemzetkoziKuldemenyListaViewModel.ExitRequested += NemzetkoziKuldemenyListaViewModelExitRequested;
             _nemzetkoziKuldemenyListaViewModel.SzallitasMegrendelesRequested += NemzetkoziKuldemenyListaViewModelSzallitasMegrendelesRequested;
             _nemzetkoziKuldemenyListaViewModel.UgyfelRendelkezesRequested += NemzetkoziKuldemenyListaViewModelUgyfelRendelkezesRequested;
+            _nemzetkoziKuldemenyListaViewModel.ExportImportRequested += NemzetkoziKuldemenyListaViewModelExportImportRequested;
             CurrentView = _nemzetkoziKuldemenyListaViewModel;
         }
 
