@@ -373,6 +373,11 @@ namespace Cimiratkitolto.Gui.ViewModel.Kereses
                     }
                 }
 
+                if (string.IsNullOrEmpty(selectedPath))
+                {
+                    return;
+                }
+
                 // One timestamp is taken once so all files land in the same folder, e.g.
                 // 2024-03-05 14:07:09 gives subfolder "20240305_140709".
                 var nyitas = DateTime.Now;
