@@ -121,11 +121,11 @@ namespace Cimiratkitolto.Gui.ViewModel.Kereses
             set
             {
                 // Every character that is not a digit is removed, so "+36 (1) 234-567" is stored
-                // as "361234567". A null value throws here, because Where is called on it. The
+                // as "361234567". A null value clears the field. The
                 // search then looks for this digit string inside the stored numbers, so a number
                 // stored with separators may not match.
                 var temp = value;
-                temp = new string(temp.Where(char.IsDigit).ToArray());
+                temp = temp == null ? null : new string(temp.Where(char.IsDigit).ToArray());
                 if (_telefonszam != temp)
                 {
                     _telefonszam = temp;
