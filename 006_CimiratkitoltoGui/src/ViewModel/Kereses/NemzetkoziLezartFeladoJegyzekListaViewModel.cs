@@ -240,8 +240,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Kereses
 
         private void JegyzekUtolagosNyomtatasPDF()
         {
-            // Stays empty if the folder dialog is cancelled, and the PDF path below is then built
-            // from an empty folder.
+            // Stays empty if the folder dialog is cancelled, and no PDF is then generated below.
             string selectedPath = string.Empty;
 
             using (UnitOfWorkLocalDb uow = new UnitOfWorkLocalDb())
@@ -274,7 +273,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Kereses
                 }
             }
 
-            if (kivalasztottJegyzek.Kuldemenyek.Any())
+            if (!string.IsNullOrEmpty(selectedPath) && kivalasztottJegyzek.Kuldemenyek.Any())
             {
                 // Each save goes into a time-stamped subfolder, e.g. 20240131_142005, so repeated
                 // saves of the same list do not overwrite each other.
