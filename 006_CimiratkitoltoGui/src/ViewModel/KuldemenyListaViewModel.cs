@@ -761,7 +761,12 @@ namespace Cimiratkitolto.Gui.ViewModel
 				// Only Ids are captured, because LoadKuldemenyek replaces every Kuldemeny
 				// instance. The items to delete are then taken from the fresh list by Id.
 				var TorlendoIds = GetSelectedItems().Select(k => k.Id).ToList();
-				LoadKuldemenyek();
+				if (!LoadKuldemenyek())
+				{
+					App.Current.IsBusy = false;
+					torlesLock.release();
+					return;
+				}
 				var Torlendo = kuldemenyek.Where(k => TorlendoIds.Contains(k.Id)).ToList();
 				// Deleting stops if, after the reload, the register was closed or any chosen item
 				// was already removed by someone else.
@@ -1059,6 +1064,7 @@ namespace Cimiratkitolto.Gui.ViewModel
 					{
 						Content=Services.DialogService.HyperlinkDialogs.TrackingNumber(Lokalizacio.Instance.GetUIString("RAGSZAM_ELFOGYOTT"))
 					});
+					torlesLock.release();
 					return;
 				}
 
@@ -2247,7 +2253,7 @@ namespace Cimiratkitolto.Gui.ViewModel
 										}
 									});
 
-								if (!savePath.Equals(selectedPath))
+								if (!String.IsNullOrEmpty(selectedPath) && !savePath.Equals(selectedPath))
 								{
 									repo.Beallitasok.InsertOrUpdate("LEZARAS_PDF_MENTESIUTVONAL", selectedPath);
 									repo.Commit();
@@ -2261,17 +2267,17 @@ namespace Cimiratkitolto.Gui.ViewModel
 
 						if (Kuldemenyek.Any(k => !k.IsInverz))
 						{
-							OsszesitoJegyzekNyomtatasa(true, String.Format("{0}\\{1}\\Összesítő_{2}.pdf", selectedPath, now.ToString("yyyyMMdd_HHmmss"), feladoJegyzek.Id));
+							OsszesitoJegyzekNyomtatasa(true, String.IsNullOrEmpty(selectedPath) ? null : String.Format("{0}\\{1}\\Összesítő_{2}.pdf", selectedPath, now.ToString("yyyyMMdd_HHmmss"), feladoJegyzek.Id));
 						}
 
 						if (Kuldemenyek.Any(k => !k.IsInverz))
 						{
-							JegyzekNyomtatasa(true, String.Format("{0}\\{1}\\Jegyzék_{2}.pdf", selectedPath, now.ToString("yyyyMMdd_HHmmss"), feladoJegyzek.Id));
+							JegyzekNyomtatasa(true, String.IsNullOrEmpty(selectedPath) ? null : String.Format("{0}\\{1}\\Jegyzék_{2}.pdf", selectedPath, now.ToString("yyyyMMdd_HHmmss"), feladoJegyzek.Id));
 						}
 
 						if (Kuldemenyek.Any(k => !k.IsInverz && (k.KezbHely == "RA" || k.Kulonszolgaltatasok.Contains("K_EKE") || k.Kulonszolgaltatasok.Contains("K_EXT"))))
 						{
-							RaklaposJegyzekNyomtatasa(true, String.Format("{0}\\{1}\\Raklapos_{2}.pdf", selectedPath, now.ToString("yyyyMMdd_HHmmss"), feladoJegyzek.Id));
+							RaklaposJegyzekNyomtatasa(true, String.IsNullOrEmpty(selectedPath) ? null : String.Format("{0}\\{1}\\Raklapos_{2}.pdf", selectedPath, now.ToString("yyyyMMdd_HHmmss"), feladoJegyzek.Id));
 						}
 
 						var efjGenerator = new Cimiratkitolto.Logic.Efj.Generator(feladoJegyzek);
