@@ -287,6 +287,7 @@ namespace Cimiratkitolto.Gui.ViewModel
                     if (FeladojegyzekManager.Instance.VanNyitottFeladojegyzek())
                     {
                         MainWindow.Alert(Lokalizacio.Instance.GetUIString("FRISSITES_VAN_NYITOTT_JEGYZEK_HIBA"));
+                        return;
                     }
 
 					var mgr = new UgyfelFajlManager();
