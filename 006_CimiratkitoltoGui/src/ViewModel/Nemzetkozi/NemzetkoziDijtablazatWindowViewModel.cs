@@ -384,7 +384,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
                     Megne1 = (double.Parse(sulyhatar) / 1000).ToString() + " kg";
 
                     //fuggo dolgok
-                    if (alapdij.sMegallFuggo == "")
+                    if (string.IsNullOrEmpty(alapdij.sMegallFuggo))
                     {
                         Erte2 = string.Format("{0} {1}", alapdij.sDijak.Split(',')[i], Lokalizacio.Instance.GetUIString("FT"));
                     }
@@ -491,7 +491,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
                     Megne1 = (double.Parse(sulyhatar) / 1000).ToString() + " kg";
 
                     //fuggo dolgok
-                    if (alapdij.sMegallFuggo == "")
+                    if (string.IsNullOrEmpty(alapdij.sMegallFuggo))
                     {
                         Erte2 = string.Format("{0} {1}", alapdij.sDijak.Split(',')[i], Lokalizacio.Instance.GetUIString("FT"));
                     }
@@ -587,7 +587,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
                     Megne1 = (double.Parse(sulyhatar) / 1000).ToString() + " kg";
 
                     //fuggo dolgok
-                    if (alapdij.sMegallFuggo == "")
+                    if (string.IsNullOrEmpty(alapdij.sMegallFuggo))
                     {
                         Erte2 = string.Format("{0} {1}", alapdij.sDijak.Split(',')[i], Lokalizacio.Instance.GetUIString("FT"));
                     }
@@ -770,7 +770,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
                     Megne1 = (double.Parse(sulyhatar) / 1000).ToString() + " kg";
 
                     //fuggo dolgok
-                    if (alapdij.sMegallFuggo == "")
+                    if (string.IsNullOrEmpty(alapdij.sMegallFuggo))
                     {
                         Erte2 = string.Format("{0} {1}", alapdij.sDijak.Split(',')[i], Lokalizacio.Instance.GetUIString("FT"));
                     }
@@ -948,7 +948,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
                     Megne1 = (double.Parse(sulyhatar) / 1000).ToString() + " kg";
 
                     //fuggo dolgok
-                    if (alapdij.sMegallFuggo == "")
+                    if (string.IsNullOrEmpty(alapdij.sMegallFuggo))
                     {
                         Erte2 = string.Format("{0} {1}", alapdij.sDijak.Split(',')[i], Lokalizacio.Instance.GetUIString("FT"));
                     }
