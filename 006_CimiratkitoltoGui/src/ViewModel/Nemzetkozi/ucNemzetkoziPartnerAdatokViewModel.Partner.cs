@@ -190,6 +190,10 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
 
     // Sets the delivery mode first; its change handler fills ValaszthatoCimadatok, which
     // SetPartnerEsCimadat then searches for the matching entry.
+    if (nemzetkoziPartnerEntity != null)
+    {
+     SetValue(PartnerIdProperty, nemzetkoziPartnerEntity.Id);
+    }
     ValaszthatoSzallitasiModokBeallitasa();
 
     if (nemzetkoziPartnerEntity == null)
@@ -1034,7 +1038,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
        return;
       }
 
-      if (nemzetkoziPartnerEntity.Cimek == null)
+      if (nemzetkoziPartnerEntity.Cimek == null || !nemzetkoziPartnerEntity.Cimek.Any())
       {
        return;
       }
