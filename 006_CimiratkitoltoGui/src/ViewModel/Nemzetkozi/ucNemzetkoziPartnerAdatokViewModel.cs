@@ -363,7 +363,7 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
    #endregion ModositottPartnerVagyCimadat
    // The confirmation dialog is non-modal from this method's point of view: the partner and
    // address are saved later in CimadatMentesAnswerProcess, so the Id copy-back below runs before
-   // that save and sees the Ids as they were before saving.
+   // that save and sees the Ids as they were before saving; the callback copies them back again.
    if (PartnerModositottMar || CimModositottMar)
    {
     DialogParameters dp = null;
@@ -438,6 +438,16 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
     Manager.SavePartnerEsCimadat(CimadatMentesAnswerProcess_PartnerEntity, _cimadatMentesAnswerProcessNemzetkoziCimekEntity, false,
         CimadatMentesAnswerProcess_Ugyfeladat1Update, CimadatMentesAnswerProcess_Ugyfeladat2Update,
         CimadatMentesAnswerProcess_CimadatMegjegyzesUpdate);
+   }
+
+   Partner partnerVM = PartnerVM;
+   if (partnerVM != null)
+   {
+    partnerVM.PartnerId = CimadatMentesAnswerProcess_PartnerEntity.Id;
+    if (partnerVM.Cimadat != null)
+    {
+     partnerVM.Cimadat.Id = _cimadatMentesAnswerProcessNemzetkoziCimekEntity.Id;
+    }
    }
   }
   #endregion
