@@ -353,11 +353,11 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
         /// </summary>
         void worker_RunWorkerCompleted(object sender, RunWorkerCompletedEventArgs e)
         {
-            List<object> res = (List<object>)e.Result;
+            List<object> res = e.Error == null ? (List<object>)e.Result : null;
             // The command states depend on worker.IsBusy, which raises no change notification.
             // Forcing a requery re-enables the buttons once the work has finished.
             System.Windows.Input.CommandManager.InvalidateRequerySuggested();
-            Exception ex = (Exception)res.ElementAt(0);
+            Exception ex = e.Error ?? (Exception)res.ElementAt(0);
             if (ex == null)
             {
                 if (Export)
