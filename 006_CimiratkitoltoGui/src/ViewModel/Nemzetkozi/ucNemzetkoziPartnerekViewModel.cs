@@ -750,7 +750,11 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
         {
             // The selection is checked again because the address may have been deleted elsewhere
             // while the dialog was open.
-            if (!KivalasztottTetelekLeteznekMeg()) return;
+            if (!KivalasztottTetelekLeteznekMeg())
+            {
+                AktualisAllapot = Allapot.Bongeszes;
+                return;
+            }
 
             if (result.DialogResult == true)
             {
@@ -893,6 +897,15 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
         {
             // Runs on the UI thread once the save is done. It reloads the list, returns to
             // browsing and frees all import state, including the lock.
+            if (e.Error != null)
+            {
+                DialogParameters dp = new DialogParameters
+                {
+                    Content = e.Error.Message,
+                    Header = Lokalizacio.Instance.GetUIString("ERROR")
+                };
+                App.Current.SharedDialogService.ShowWindow(dp, DialogWindowType.Alert, (s) => { });
+            }
             _importBgPartnerTetelek = null;
             Cimadatok = PartnerAdatokManager.Cimadatok(true);
             AktualisAllapot = Allapot.Bongeszes;
@@ -1118,6 +1131,21 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
                     }
                 }
                 eredetiPartner.Telefonszam = KivalasztottImportTetelek[0].Telefonszam;
+            }
+
+            /// FAX
+            KivalasztottImportTetelek[0].Fax = PartnerEntity.Fax;
+            if (KivalasztottImportTetelek[0].Fax != eredetiPartner.Fax)
+            {
+                foreach (NemzetkoziPartnerImportItem ip in ImportalandoPartnerTetelek)
+                {
+                    if (ip.PartnerNev == eredetiPartner.PartnerNev && ip.Email == eredetiPartner.Email && ip.Telefonszam == eredetiPartner.Telefonszam && ip.Fax == eredetiPartner.Fax && ip.SzervezetNev == eredetiPartner.SzervezetNev && ip.Ugyfeladat1 == eredetiPartner.Ugyfeladat1 && ip.Ugyfeladat2 == eredetiPartner.Ugyfeladat2)
+                    {
+                        ip.Fax = KivalasztottImportTetelek[0].Fax;
+                        modositottSorok.Add(ip);
+                    }
+                }
+                eredetiPartner.Fax = KivalasztottImportTetelek[0].Fax;
             }
 
             /// UGYFELADAT_1
@@ -1420,6 +1448,18 @@ namespace Cimiratkitolto.Gui.ViewModel.Nemzetkozi
         /// </summary>
         private void ImportalandoPartnerekEllenorzeseCompleted(Object sender, RunWorkerCompletedEventArgs e)
         {
+            if (e.Error != null)
+            {
+                DialogParameters dp = new DialogParameters
+                {
+                    Content = Lokalizacio.Instance.GetUIString("DOCREAD_ERROR"),
+                    Header = Lokalizacio.Instance.GetUIString("ERROR")
+                };
+                App.Current.SharedDialogService.ShowWindow(dp, DialogWindowType.Alert, (s) => { });
+                AktualisAllapot = Allapot.Bongeszes;
+                ImportMemoryClean();
+                return;
+            }
             bool hibas = false;
             ImportalandoPartnerTetelek = new ObservableCollection<NemzetkoziPartnerImportItem>();
             foreach (NemzetkoziPartnerImportItemPOCO poco in _importBgPartnerTetelek)
