@@ -159,6 +159,7 @@ namespace Cimiratkitolto.Gui.ViewModel
                 {
                     megallapodasokLista = value;
                     OnPropertyChanged("MegallapodasokLista");
+                    SelectedMegallapodas = null;
                     Validate();
                 }
                 // A single available agreement is selected automatically, even when the list
