@@ -43,6 +43,8 @@ namespace Cimiratkitolto.Gui.ViewModel
             _targy = GetTargy();
             _celMappa = EfjBeallitasok.CelMappa;
 
+            InitValidator();
+
             App.Current.ActiveTileHeader = Lokalizacio.Instance.GetUIString("ELEKTRONIKUS_FELADOJEGYZEK_KESSZETESE");
         }
         
