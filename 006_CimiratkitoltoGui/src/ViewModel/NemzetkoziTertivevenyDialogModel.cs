@@ -138,9 +138,9 @@ namespace Cimiratkitolto.Gui.ViewModel
                     {
                         kuldemeny.TertivevenyStatusz = NemzetkoziKuldemeny.TertivevenyNyomtatasiStatus.Nyomtatva;
                     }
-                    // The shipments' record is saved through the first filtered shipment. An empty
-                    // filtered list makes this index throw.
-                    _kuldemenyek[0].Feladojegyzek.Save();
+                    // The shipments' record is saved through the first filtered shipment, if there is one.
+                    if (_kuldemenyek.Count > 0)
+                        _kuldemenyek[0].Feladojegyzek.Save();
                 }
             }
         }
@@ -178,7 +178,7 @@ namespace Cimiratkitolto.Gui.ViewModel
             // Reset so that a repeated print starts again from the first shipment.
             counter = 0;
             PrinterSettings printerSettings = App.Current.GetPrinterSettings(CimiratNyomtatasBeallitas.NyomtatvanyTipusok.Tertiveveny, null, true, 1);
-            if (printerSettings != null)
+            if (printerSettings != null && _kuldemenyek.Count > 0)
             {
                 PrintDocument = new PrintDocument();
                 PrintDocument.PrintPage += PrintDocument_PrintPage;
@@ -229,10 +229,9 @@ namespace Cimiratkitolto.Gui.ViewModel
             generator.ExportToImage(ms, 300, 300, new PngBitmapEncoder());
 
             Bitmap barcode = new Bitmap(ms, false); //a Bitmap muködési elve nem emészti meg a MemoryStreamet ezért tovább utazik
-            // The offsets come from the settings object loaded at construction, not from
-            // XPos/YPos.
-            var xEltolas = beallitasok.XEltolas; //cimke eltolás x irányban
-            var yEltolas = beallitasok.YEltolas; //cimke eltolás y irányban
+            // The offsets come from XPos/YPos as currently set in the dialog.
+            var xEltolas = xPos; //cimke eltolás x irányban
+            var yEltolas = yPos; //cimke eltolás y irányban
 
             // Position equals the configured coordinate plus the offset. For example, x=10 with an
             // offset of 2 gives 12 mm.
