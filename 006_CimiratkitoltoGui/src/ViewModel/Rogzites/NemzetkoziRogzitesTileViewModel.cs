@@ -98,8 +98,16 @@ namespace Cimiratkitolto.Gui.ViewModel.Rogzites
 					JegyzekLoadTask = Task.Factory.StartNew(delegate
 					{
 						nyitottJegyzek.LoadDalvorixJegyzek();
-					}).ContinueWith(delegate
+					}).ContinueWith(delegate(Task t)
 					{
+						if (t.IsFaulted)
+						{
+							Logolas.Instance.Error(t.Exception);
+							MainWindow.Alert(t.Exception.GetBaseException().Message);
+							JegyzekLoadTask = null;
+							App.Current.IsBusy = false;
+							return;
+						}
 						InitKuldListaView();
 						CurrentView = _kuldListaView;
 						// Cleared only after the view is set, so a BeforeShow arriving during the
