@@ -61,8 +61,16 @@ namespace Cimiratkitolto.Gui.ViewModel.Rogzites
                     })
                     .ContinueWith((res) =>
                     {
-                        InitKuldListaView();
-                        CurrentView = _kuldListaView;
+                        if (res.IsFaulted)
+                        {
+                            Logolas.Instance.Error(res.Exception);
+                            MainWindow.Alert(res.Exception.GetBaseException().Message);
+                        }
+                        else
+                        {
+                            InitKuldListaView();
+                            CurrentView = _kuldListaView;
+                        }
                         // Clearing the task here re-enables BeforeShow; IsBusy is reset in the
                         // same continuation, so a faulted load still reaches this point because
                         // ContinueWith runs regardless of the antecedent's outcome.
