@@ -136,7 +136,10 @@ namespace Cimiratkitolto.Gui.ViewModel
                 {
                     item.TertivevenyStatusz = Kuldemeny.TertivevenyNyomtatasiStatus.Nyomtatva;
                 }
-                _kuldemenyek[0].Feladojegyzek.Save();
+                if (_kuldemenyek.Count > 0)
+                {
+                    _kuldemenyek[0].Feladojegyzek.Save();
+                }
             }
         }
 
