@@ -63,6 +63,7 @@ namespace Cimiratkitolto.Gui.ViewModel
         private bool isSzerkezet;
         private DataTable mdtAdatokBg;
         private DataTable mdtKuldemenyAdatok;
+        private string _fejlecEllenorzottFileNev;
 
         private BeallitasokManager _mBeallitasokManager;
         private BeallitasokManager mBeallitasokManager
@@ -777,10 +778,11 @@ namespace Cimiratkitolto.Gui.ViewModel
                 OnPropertyChanged("IsReady");
                 OnPropertyChanged("FileNev");
                 // For import, each newly chosen file starts a header check in the background. Auto
-                // import skips it because it works only from the saved structure. RunWorkerAsync
-                // throws if a previous check is still running.
-                if (!Export && !string.IsNullOrEmpty(mFileNev) && !AutoImportFolyamatban)
+                // import skips it because it works only from the saved structure. If a previous
+                // check is still running, the newest name is checked when that one completes.
+                if (!Export && !string.IsNullOrEmpty(mFileNev) && !AutoImportFolyamatban && !_workerfejlechez.IsBusy)
                 {
+                    _fejlecEllenorzottFileNev = mFileNev;
                     _workerfejlechez.RunWorkerAsync();
                 }
             }
@@ -1092,6 +1094,12 @@ namespace Cimiratkitolto.Gui.ViewModel
                         OnProcessEnd();
                     }
                 }
+                else if (AutoImportFolyamatban)
+                {
+                    CurrentProgress = 0;
+                    Logolas.Instance.Error("AutoImport fájl betöltési hiba!", ex);
+                    AutomatikusImportVege(false, 0, 0, 0);
+                }
                 else
                 {
                     App.Current.ActivateMainWindow();
@@ -1142,6 +1150,11 @@ namespace Cimiratkitolto.Gui.ViewModel
             // DoWorkfejlechez always puts exactly one bool in the list, so index 0 is safe here.
             fejlec = (bool)a.ElementAt(0);
             IsFejlec = fejlec;
+            if (!Export && !string.IsNullOrEmpty(mFileNev) && !AutoImportFolyamatban && mFileNev != _fejlecEllenorzottFileNev)
+            {
+                _fejlecEllenorzottFileNev = mFileNev;
+                _workerfejlechez.RunWorkerAsync();
+            }
         }
 
         private void ProgressChanged(object sender, ProgressChangedEventArgs e)
