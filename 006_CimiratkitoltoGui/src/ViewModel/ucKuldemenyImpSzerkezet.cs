@@ -554,6 +554,18 @@ namespace Cimiratkitolto.Gui.ViewModel
                 return errors;
             });
 
+
+            Validator.AddRule(() => FIXNAP, () => {
+                RuleResult errors = new RuleResult();
+                colRendben.Remove("FIXNAP");
+                if (!string.IsNullOrEmpty(FIXNAP))
+                {
+                    errors = RuleResult.Assert(mcolret["FIXNAP"], Lokalizacio.Instance.GetUIString("VALIDEUNIQ"));
+                    if (!errors.IsValid) colRendben.Add("FIXNAP");
+                }
+                return errors;
+            });
+
             #endregion //Values
         }
 
