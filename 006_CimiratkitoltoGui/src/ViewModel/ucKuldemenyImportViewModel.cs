@@ -87,6 +87,10 @@ namespace Cimiratkitolto.Gui.ViewModel
             IsAutoImport = isAutoImport;
             IsAutoImportMegsem = false;
             Zaroworker = new BackgroundWorker();
+            Zaroworker.DoWork += DoZaroWork;
+            Zaroworker.ProgressChanged += (sender, e) => { KuldemenyImportProgressBarValue = e.ProgressPercentage; };
+            Zaroworker.WorkerReportsProgress = true;
+            Zaroworker.RunWorkerCompleted += worker_RunZaroWorkerCompleted;
             alapbeallitasok = new BeallitasokManager().GetAlapbeallitasok();
 
             importaltKuldemenyekFeldolgozoFolyamat = new BackgroundWorker();
@@ -565,12 +569,13 @@ namespace Cimiratkitolto.Gui.ViewModel
         private void PozicionaljErreAKuldemenyre(Kuldemeny oKuld)
         {
             TaskScheduler uiThread = null;
+            var uiDispatcher = Dispatcher.CurrentDispatcher;
             System.Threading.Tasks.Task.Factory.StartNew(() =>
             {
                 System.Threading.Thread.Sleep(50);
             }).ContinueWith(t =>
             {
-                Dispatcher.CurrentDispatcher.Invoke(new Action(() =>
+                uiDispatcher.Invoke(new Action(() =>
                 {
                     uiThread = TaskScheduler.FromCurrentSynchronizationContext();
                     if (oKuld != null) MoveToPostionEvent(this, new MoveToPostionEventArgs(oKuld));
@@ -810,12 +815,7 @@ namespace Cimiratkitolto.Gui.ViewModel
             ProgressHeader = Lokalizacio.Instance.GetUIString("IMPORTALAS");
             Homokora = true;
 
-            // These handlers are added each time this runs. A second run would attach them again
-            // and they would fire more than once.
-            Zaroworker.DoWork += DoZaroWork;
-            Zaroworker.ProgressChanged += (sender, e) => { KuldemenyImportProgressBarValue = e.ProgressPercentage; };
-            Zaroworker.WorkerReportsProgress = true;
-            Zaroworker.RunWorkerCompleted += worker_RunZaroWorkerCompleted;
+            // The closing worker's handlers are attached once, in the constructor.
             importaltKuldemenyFeldolgozo.ProgressRefresh -= ImportaltKuldemenyFeldolgozoProgressRefresh;
 
             if (!IsAutoImportMegsem) Zaroworker.RunWorkerAsync();
