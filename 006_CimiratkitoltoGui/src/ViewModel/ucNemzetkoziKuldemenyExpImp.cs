@@ -65,6 +65,7 @@ namespace Cimiratkitolto.Gui.ViewModel
         private bool _autoImportFolyamatban = false;
         private string _autoImportLog;
         private string _autoImportCommandText = string.Empty;
+        private bool _fejlecUjraEllenorzes = false;
 
         private GlobalStatic.KivalaszthatoTipus allomanyTipus;
         private DataTable mdtAdatokBg;
@@ -419,7 +420,10 @@ namespace Cimiratkitolto.Gui.ViewModel
                 // that.
                 if (!this.Export && !this.WCIKimport && !String.IsNullOrEmpty(this.mFileNev) && !AutoImportFolyamatban)
                 {
-                    this._workerfejlechez.RunWorkerAsync();
+                    if (this._workerfejlechez.IsBusy)
+                        this._fejlecUjraEllenorzes = true;
+                    else
+                        this._workerfejlechez.RunWorkerAsync();
                 }
             }
         }
@@ -1019,6 +1023,12 @@ namespace Cimiratkitolto.Gui.ViewModel
             CommandManager.InvalidateRequerySuggested();
             bool isMegfelelo = (bool)results.ElementAt(0);
             this.IsFejlec = isMegfelelo;
+            if (this._fejlecUjraEllenorzes)
+            {
+                this._fejlecUjraEllenorzes = false;
+                if (!this.Export && !this.WCIKimport && !String.IsNullOrEmpty(this.mFileNev) && !AutoImportFolyamatban)
+                    this._workerfejlechez.RunWorkerAsync();
+            }
         }
 
         private void ProgressChanged(object sender, ProgressChangedEventArgs e)
@@ -1239,7 +1249,7 @@ namespace Cimiratkitolto.Gui.ViewModel
 
                 // Returns the zero-based index of the first row whose value parses as an integer
                 // greater than maxValue, or -1 if none does. A column missing from the table falls
-                // back to the column id mapped to "masolatok_szama". Values that do not parse,
+                // back to the column id mapped to the given column name. Values that do not parse,
                 // such as empty cells, are ignored. Example: values 1, 5, 1000 with maxValue 999
                 // give 2, and the message then shows row 3.
                 Func<string, int, int> findFirstErrorRow = (string column, int maxValue) =>
@@ -1247,9 +1257,9 @@ namespace Cimiratkitolto.Gui.ViewModel
                     if (!this.mdtAdatokBg.Columns.Contains(column))
                     {
                         if (this.WCIKImport)
-                            column = oKuldImpSzerkUl.GetOszlopAzonosito("masolatok_szama");
+                            column = oKuldImpSzerkUl.GetOszlopAzonosito(column);
                         else
-                            column = oKuldImpSzerkUl.GetOszlopAzonosito("masolatok_szama");
+                            column = oKuldImpSzerkUl.GetOszlopAzonosito(column);
                     }
 
                     if (!String.IsNullOrEmpty(column) && this.mdtAdatokBg.Columns.Contains(column))
