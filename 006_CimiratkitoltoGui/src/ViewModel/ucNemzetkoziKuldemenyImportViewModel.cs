@@ -190,7 +190,7 @@ namespace Cimiratkitolto.Gui.ViewModel
                 if (importKuldemenyek == null)
                 {
                     // Loaded lazily from the processor on first access. OrderKuldemenyList later
-                    // replaces this list.
+                    // reorders this list in place.
                     importKuldemenyek = importaltKuldemenyFeldolgozo.GetImportKuldemenyek();
                 }
 
@@ -484,7 +484,11 @@ namespace Cimiratkitolto.Gui.ViewModel
                 listKuld.Add(kuld);
             }
 
-            importKuldemenyek = new ObservableCollection<NemzetkoziKuldemeny>(listKuld);
+            importKuldemenyek.Clear();
+            foreach (var kuld in listKuld)
+            {
+                importKuldemenyek.Add(kuld);
+            }
             HibasDbBeallit();
         }
 
@@ -636,7 +640,7 @@ namespace Cimiratkitolto.Gui.ViewModel
                 Thread.Sleep(50);
             }).ContinueWith(t =>
                 {
-                    Dispatcher.CurrentDispatcher.Invoke((Action)(() =>
+                    App.Current.Dispatcher.Invoke((Action)(() =>
                     {
                         uiThread = TaskScheduler.FromCurrentSynchronizationContext();
                         if (oKuld != null)
@@ -878,6 +882,7 @@ namespace Cimiratkitolto.Gui.ViewModel
             ProgressHeader = Lokalizacio.Instance.GetUIString("IMPORTALAS");
             //Egyelőre a Progressbar header
             Homokora = true;
+            Zaroworker.DoWork -= DoZaroWork;
             Zaroworker.DoWork += DoZaroWork;
             Zaroworker.ProgressChanged += (sender, e) =>
                                           {
@@ -886,6 +891,7 @@ namespace Cimiratkitolto.Gui.ViewModel
 
             Zaroworker.WorkerReportsProgress = true;
 
+            Zaroworker.RunWorkerCompleted -= worker_RunZaroWorkerCompleted;
             Zaroworker.RunWorkerCompleted += worker_RunZaroWorkerCompleted;
 
             // Progress from the processor is detached from the check worker here, so that further
