@@ -227,7 +227,7 @@ namespace Cimiratkitolto.Gui.ViewModel
             if (!engedelyezettSzallitasiModok.Any())
                 return;
 
-            Partner.SzallitasiModok valasztott = partnerVM.KivalasztottSzallitasiMod.SzallMod;
+            Partner.SzallitasiModok valasztott = partnerVM.KivalasztottSzallitasiMod != null ? partnerVM.KivalasztottSzallitasiMod.SzallMod : engedelyezettSzallitasiModok.First();
             if (!engedelyezettSzallitasiModok.Contains(valasztott))
                 valasztott = engedelyezettSzallitasiModok.First();
 
@@ -248,9 +248,9 @@ namespace Cimiratkitolto.Gui.ViewModel
                     valasztottSzallitasiMod = partnerVM.ValaszthatoSzallitasiModok[i];
                 }
             }
-            // Writes the list back to itself; because it is the same instance, WPF sees no change
-            // and does not notify.
-            partnerVM.ValaszthatoSzallitasiModok = partnerVM.ValaszthatoSzallitasiModok;
+            // Assigns a new list instance with the remaining modes, so WPF sees a change and
+            // notifies.
+            partnerVM.ValaszthatoSzallitasiModok = new List<SzallitasiMod>(partnerVM.ValaszthatoSzallitasiModok);
             // Null when the chosen allowed mode was not among the partner's modes.
             partnerVM.KivalasztottSzallitasiMod = valasztottSzallitasiMod;
         }
@@ -524,7 +524,7 @@ namespace Cimiratkitolto.Gui.ViewModel
                 }
                 // For pickup modes the stored point is reselected by name, settlement and
                 // postcode; FirstOrDefault leaves it null when the point is no longer listed.
-                if (CimekEntity != null && "CS,PP,PM".Contains(CimekEntity.KezbesitesiMod))
+                if (CimekEntity != null && CimekEntity.KezbesitesiMod != null && "CS,PP,PM".Contains(CimekEntity.KezbesitesiMod))
                 {
                     this.KivalasztottTelvoTia = this.ValaszthatoTelvoTiaok.FirstOrDefault(x => x.Megnevezes.Equals(CimekEntity.Megnevezes) && x.Telepules.Equals(CimekEntity.Telepules) && x.Iranyitoszam.Equals(CimekEntity.Irsz));
                 }
@@ -1480,7 +1480,7 @@ namespace Cimiratkitolto.Gui.ViewModel
             public static DependencyProperty EmailProperty = DependencyProperty.Register("Email", typeof(string), typeof(Partner), new PropertyMetadata(OnEmailPropertyChanged));
             public static DependencyProperty TelefonszamProperty = DependencyProperty.Register("Telefonszam", typeof(string), typeof(Partner), new PropertyMetadata("", OnTelefonszamPropertyChanged, OnTelefonszamCoerceValue));
             public static DependencyProperty FaxProperty = DependencyProperty.Register("Fax", typeof(string), typeof(Partner), new PropertyMetadata("", OnFaxPropertyChanged, OnFaxCoerceValue));
-            public static DependencyProperty SzervezetNevProperty = DependencyProperty.Register("SzervezetNev", typeof(string), typeof(Partner));
+            public static DependencyProperty SzervezetNevProperty = DependencyProperty.Register("SzervezetNev", typeof(string), typeof(Partner), new PropertyMetadata(OnSzervezetNevPropertyChanged));
             public static DependencyProperty Ugyfeladat1Property = DependencyProperty.Register("Ugyfeladat1", typeof(string), typeof(Partner), new PropertyMetadata(OnUgyfeladat1PropertyChanged));
             public static DependencyProperty Ugyfeladat2Property = DependencyProperty.Register("Ugyfeladat2", typeof(string), typeof(Partner), new PropertyMetadata(OnUgyfeladat2PropertyChanged));
 
@@ -1729,8 +1729,9 @@ namespace Cimiratkitolto.Gui.ViewModel
             {
                 Partner partner = d as Partner;
                 // Setting Email to its trimmed value runs this callback again; it stops once the
-                // value no longer changes. A null Email throws here before the null check below.
-                partner.Email = partner.Email.Trim();
+                // value no longer changes. A null Email is left as it is.
+                if (partner != null && partner.Email != null)
+                    partner.Email = partner.Email.Trim();
                 if (d != null)
                 {
                     partner.RaiseEvent_PartnerChanged();
@@ -2231,6 +2232,7 @@ namespace Cimiratkitolto.Gui.ViewModel
                         // has to choose, so nothing is preloaded; a single address, or a hidden
                         // selector (sender), loads the first address automatically.
                         if (PartnerEntity.Cimek.Count != 1 && (Visibility)GetValue(ValaszthatoSzallitasiModokVisibilityProperty) == Visibility.Visible) return;
+                        if (PartnerEntity.Cimek.Count == 0) return;
                         //Ha létezik a modositand entitynek legalább 1 címe, akkor betöltjük a címet, hozzá továbblépünk a szállítási módhoz.
 
                         CimekEntity = PartnerEntity.Cimek.ElementAt(0);
