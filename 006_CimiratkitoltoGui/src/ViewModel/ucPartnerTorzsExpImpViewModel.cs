@@ -295,12 +295,12 @@ namespace Cimiratkitolto.Gui.ViewModel
 
         private void worker_RunWorkerCompleted(object sender, RunWorkerCompletedEventArgs e)
         {
-            var result = (List<object>)e.Result;
+            var result = e.Error == null ? (List<object>)e.Result : null;
 
             // Every CanExecute here checks worker.IsBusy, which WPF does not watch, so the buttons
             // are requeried once the worker has finished.
             CommandManager.InvalidateRequerySuggested();
-            var exception = (Exception)result.ElementAt(0);
+            var exception = e.Error ?? (Exception)result.ElementAt(0);
             // Only a successful export shows the message and leaves the screen. A successful
             // import hands the file to ProcessEnd instead.
             if (exception == null)
