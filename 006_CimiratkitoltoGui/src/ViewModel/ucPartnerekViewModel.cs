@@ -1068,6 +1068,16 @@ namespace Cimiratkitolto.Gui.ViewModel
         {
             // After saving, the migration is closed, which deletes the old-data file if one was
             // being migrated. The lock and the import state are also released.
+            if (e.Error != null)
+            {
+                // nem töröljük a régi adatfájlt, mert a mentés nem sikerült
+                RegiAdatotMigralasaSzukseges = false;
+                ImportalandoPartnerTetelekMegsemVisibility = Visibility.Visible;
+                DialogParameters dp = new DialogParameters();
+                dp.Header = Lokalizacio.Instance.GetUIString("ERROR");
+                dp.Content = e.Error.Message;
+                MainWindow.Alert(dp);
+            }
             _importBgPartnerTetelek = null;
             Cimadatok = PartnerAdatokManager.Cimadatok(true);
             AktualisAllapot = Allapot.Bongeszes;
@@ -1514,6 +1524,20 @@ namespace Cimiratkitolto.Gui.ViewModel
         /// </summary>
         private void ImportalandoPartnerekEllenorzeseCompleted(object sender, RunWorkerCompletedEventArgs e)
         {
+            if (e.Error != null)
+            {
+                // nem töröljük a régi adatfájlt, hátha legközelebb működik majd a beolvasás
+                RegiAdatotMigralasaSzukseges = false;
+                ImportalandoPartnerTetelekMegsemVisibility = Visibility.Visible;
+                DialogParameters dp = new DialogParameters();
+                dp.Header = Lokalizacio.Instance.GetUIString("ERROR");
+                dp.Content = e.Error.Message;
+                MainWindow.Alert(dp);
+                AktualisAllapot = Allapot.Bongeszes;
+                RegiAdatokMigralasaLezarult();
+                ImportMemoryClean();
+                return;
+            }
             bool vanHibasImportTetel = false;
             ImportalandoPartnerTetelek = new ObservableCollection<PartnerImportItem>();
             foreach (PartnerImportItemPOCO poco in _importBgPartnerTetelek)
