@@ -34,11 +34,12 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard
                 _merety = businessObject.Kuldemeny.MeretY > 0 ? businessObject.Kuldemeny.MeretY.ToString() : string.Empty;
                 _meretz = businessObject.Kuldemeny.MeretZ > 0 ? businessObject.Kuldemeny.MeretZ.ToString() : string.Empty;
 
+                var taroltMeretKategoria = businessObject.Kuldemeny.MeretKategoria;
                 SetMeretKategoria();
 
-                if (businessObject.Kuldemeny.MeretKategoria != null)
+                if (taroltMeretKategoria != null)
                 {
-                    _meretKategoria = businessObject.Kuldemeny.MeretKategoria;
+                    MeretKategoria = taroltMeretKategoria;
                 }
             }
             // Rules must exist and the panels must be built before the first ValidateAll, because
