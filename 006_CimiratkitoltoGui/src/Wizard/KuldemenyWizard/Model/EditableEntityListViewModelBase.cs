@@ -43,6 +43,7 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard.Model
             {
                 _selectedEntity = value;
                 this.OnPropertyChanged(() => this.SelectedEntity);
+                this.OnPropertyChanged(() => this.EditorControlDisabled);
             }
         }
 
