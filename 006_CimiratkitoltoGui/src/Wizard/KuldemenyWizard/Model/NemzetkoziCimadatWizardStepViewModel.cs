@@ -645,9 +645,13 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard.Model
                 BusinessObject.feladojegyzek.Reset();
                 if (BusinessObject.Kuldemeny.Id > 0)
                 {
-                    // FirstOrDefault yields null if the reloaded list no longer holds this Id. The
-                    // following LoadDijszamitas call uses the result directly.
-                    BusinessObject.Kuldemeny = BusinessObject.feladojegyzek.Kuldemenyek.FirstOrDefault(x => x.Id == BusinessObject.Kuldemeny.Id);
+                    // If the reloaded list no longer holds this Id, the current instance is kept
+                    // and attached to the reloaded list.
+                    var ujraToltott = BusinessObject.feladojegyzek.Kuldemenyek.FirstOrDefault(x => x.Id == BusinessObject.Kuldemeny.Id);
+                    if (ujraToltott != null)
+                        BusinessObject.Kuldemeny = ujraToltott;
+                    else
+                        BusinessObject.Kuldemeny.Feladojegyzek = BusinessObject.feladojegyzek;
                 }
                 else
                 {
