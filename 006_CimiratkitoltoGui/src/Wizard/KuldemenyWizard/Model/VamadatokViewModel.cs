@@ -129,8 +129,8 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard.Model
         {
             return new NemzetkoziKuldemenyVamadat(new Cimiratkitolto.Model.NemzetkoziKuldemenyVamadatEntity()
             {
-                KuldemenyId = _nemzetkoziKuldemenyAdatStepViewModel.BusinessObject.Kuldemeny.Id,
-                Kuldemeny = _nemzetkoziKuldemenyAdatStepViewModel.BusinessObject.Kuldemeny.GetEntity(),
+                KuldemenyId = _nemzetkoziKuldemeny.Id,
+                Kuldemeny = _nemzetkoziKuldemeny.GetEntity(),
                 SzarmazasiOrszag = "HU"
             });
         }
@@ -142,8 +142,11 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard.Model
         protected override void NewCommandHandler()
         {
             base.NewCommandHandler();
-            _nemzetkoziKuldemenyAdatStepViewModel.OnPropertyChanged("Vamertek");
-            _nemzetkoziKuldemenyAdatStepViewModel.OnPropertyChanged("Tomeg");
+            if (_nemzetkoziKuldemenyAdatStepViewModel != null)
+            {
+                _nemzetkoziKuldemenyAdatStepViewModel.OnPropertyChanged("Vamertek");
+                _nemzetkoziKuldemenyAdatStepViewModel.OnPropertyChanged("Tomeg");
+            }
             VamadatSzerkesztesPanelVisibility = Visibility.Visible;
             KulonszolgaltatasFrissites();
             Dijszamitas();
@@ -155,8 +158,11 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard.Model
         protected override void ModifyCommandHandler()
         {
             base.ModifyCommandHandler();
-            _nemzetkoziKuldemenyAdatStepViewModel.OnPropertyChanged("Vamertek");
-            _nemzetkoziKuldemenyAdatStepViewModel.OnPropertyChanged("Tomeg");
+            if (_nemzetkoziKuldemenyAdatStepViewModel != null)
+            {
+                _nemzetkoziKuldemenyAdatStepViewModel.OnPropertyChanged("Vamertek");
+                _nemzetkoziKuldemenyAdatStepViewModel.OnPropertyChanged("Tomeg");
+            }
             VamadatSzerkesztesPanelVisibility = Visibility.Visible;
         }
 
@@ -167,9 +173,12 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard.Model
         protected override void RejectChangesCommandHandler()
         {
             base.RejectChangesCommandHandler();
-            _nemzetkoziKuldemenyAdatStepViewModel.IsValid();
-            _nemzetkoziKuldemenyAdatStepViewModel.OnPropertyChanged("Vamertek");
-            _nemzetkoziKuldemenyAdatStepViewModel.OnPropertyChanged("Tomeg");
+            if (_nemzetkoziKuldemenyAdatStepViewModel != null)
+            {
+                _nemzetkoziKuldemenyAdatStepViewModel.IsValid();
+                _nemzetkoziKuldemenyAdatStepViewModel.OnPropertyChanged("Vamertek");
+                _nemzetkoziKuldemenyAdatStepViewModel.OnPropertyChanged("Tomeg");
+            }
             VamadatSzerkesztesPanelVisibility = Visibility.Hidden;
             KulonszolgaltatasFrissites();
             Dijszamitas();
@@ -214,13 +223,16 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard.Model
             if (_nemzetkoziKuldemeny.Tomeg < tomeg)
             {
                 _nemzetkoziKuldemeny.Tomeg = tomeg;
-                // The step holds the total as text. Invariant culture keeps the decimal point the
-                // same whatever the UI language.
-                _nemzetkoziKuldemenyAdatStepViewModel.Tomeg = tomeg.ToString(System.Globalization.CultureInfo.InvariantCulture);
-                _nemzetkoziKuldemenyAdatStepViewModel.TomegInfoMessage = Lokalizacio.Instance.GetUIString("AVamadatokOsszesitettTomegeModositvaLettAzOssztomegre");
-                _nemzetkoziKuldemenyAdatStepViewModel.OnPropertyChanged("TomegInfoMessage");
+                if (_nemzetkoziKuldemenyAdatStepViewModel != null)
+                {
+                    // The step holds the total as text. Invariant culture keeps the decimal point the
+                    // same whatever the UI language.
+                    _nemzetkoziKuldemenyAdatStepViewModel.Tomeg = tomeg.ToString(System.Globalization.CultureInfo.InvariantCulture);
+                    _nemzetkoziKuldemenyAdatStepViewModel.TomegInfoMessage = Lokalizacio.Instance.GetUIString("AVamadatokOsszesitettTomegeModositvaLettAzOssztomegre");
+                    _nemzetkoziKuldemenyAdatStepViewModel.OnPropertyChanged("TomegInfoMessage");
+                }
             }
-            else
+            else if (_nemzetkoziKuldemenyAdatStepViewModel != null)
             {
                 _nemzetkoziKuldemenyAdatStepViewModel.TomegInfoMessage = string.Empty;
                 _nemzetkoziKuldemenyAdatStepViewModel.OnPropertyChanged("TomegInfoMessage");
@@ -231,11 +243,14 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard.Model
             if (_nemzetkoziKuldemeny.Vamertek != vamertek)
             {
                 _nemzetkoziKuldemeny.Vamertek = vamertek;
-                _nemzetkoziKuldemenyAdatStepViewModel.Vamertek = vamertek.ToString(System.Globalization.CultureInfo.InvariantCulture);
-                _nemzetkoziKuldemenyAdatStepViewModel.VamInfoMessage = ErrorMessageProvider.GetErrorMessages().ARogzitettVamadatokErtekeModositvaLettAzOsszErtekre;
-                _nemzetkoziKuldemenyAdatStepViewModel.OnPropertyChanged("VamInfoMessage");
+                if (_nemzetkoziKuldemenyAdatStepViewModel != null)
+                {
+                    _nemzetkoziKuldemenyAdatStepViewModel.Vamertek = vamertek.ToString(System.Globalization.CultureInfo.InvariantCulture);
+                    _nemzetkoziKuldemenyAdatStepViewModel.VamInfoMessage = ErrorMessageProvider.GetErrorMessages().ARogzitettVamadatokErtekeModositvaLettAzOsszErtekre;
+                    _nemzetkoziKuldemenyAdatStepViewModel.OnPropertyChanged("VamInfoMessage");
+                }
             }
-            else
+            else if (_nemzetkoziKuldemenyAdatStepViewModel != null)
             {
                 _nemzetkoziKuldemenyAdatStepViewModel.VamInfoMessage = string.Empty;
                 _nemzetkoziKuldemenyAdatStepViewModel.OnPropertyChanged("VamInfoMessage");
@@ -243,9 +258,12 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard.Model
 
             // The step is validated again before raising change notifications, so the UI shows
             // errors for the new totals.
-            _nemzetkoziKuldemenyAdatStepViewModel.IsValid();
-            _nemzetkoziKuldemenyAdatStepViewModel.OnPropertyChanged("Vamertek");
-            _nemzetkoziKuldemenyAdatStepViewModel.OnPropertyChanged("Tomeg");
+            if (_nemzetkoziKuldemenyAdatStepViewModel != null)
+            {
+                _nemzetkoziKuldemenyAdatStepViewModel.IsValid();
+                _nemzetkoziKuldemenyAdatStepViewModel.OnPropertyChanged("Vamertek");
+                _nemzetkoziKuldemenyAdatStepViewModel.OnPropertyChanged("Tomeg");
+            }
             // Hiding the editor must come before the sheet and fee refresh, which reads the
             // updated line count.
             VamadatSzerkesztesPanelVisibility = Visibility.Hidden;
@@ -262,24 +280,33 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard.Model
             base.DeleteCommandHandler();
             // An empty list sums to zero, so deleting the last line sets the value to 0.
             var vamertek = _nemzetkoziKuldemeny.NemzetkoziKuldemenyVamadatok.Sum(v => v.AruErtek);
-            _nemzetkoziKuldemenyAdatStepViewModel.TomegInfoMessage = string.Empty;
-            _nemzetkoziKuldemenyAdatStepViewModel.OnPropertyChanged("TomegInfoMessage");
+            if (_nemzetkoziKuldemenyAdatStepViewModel != null)
+            {
+                _nemzetkoziKuldemenyAdatStepViewModel.TomegInfoMessage = string.Empty;
+                _nemzetkoziKuldemenyAdatStepViewModel.OnPropertyChanged("TomegInfoMessage");
+            }
             if (_nemzetkoziKuldemeny.Vamertek != vamertek)
             {
                 _nemzetkoziKuldemeny.Vamertek = vamertek;
-                _nemzetkoziKuldemenyAdatStepViewModel.Vamertek = vamertek.ToString(System.Globalization.CultureInfo.InvariantCulture);
-                _nemzetkoziKuldemenyAdatStepViewModel.VamInfoMessage = ErrorMessageProvider.GetErrorMessages().ARogzitettVamadatokErtekeModositvaLettAzOsszErtekre;
-                _nemzetkoziKuldemenyAdatStepViewModel.OnPropertyChanged("VamInfoMessage");
+                if (_nemzetkoziKuldemenyAdatStepViewModel != null)
+                {
+                    _nemzetkoziKuldemenyAdatStepViewModel.Vamertek = vamertek.ToString(System.Globalization.CultureInfo.InvariantCulture);
+                    _nemzetkoziKuldemenyAdatStepViewModel.VamInfoMessage = ErrorMessageProvider.GetErrorMessages().ARogzitettVamadatokErtekeModositvaLettAzOsszErtekre;
+                    _nemzetkoziKuldemenyAdatStepViewModel.OnPropertyChanged("VamInfoMessage");
+                }
             }
-            else
+            else if (_nemzetkoziKuldemenyAdatStepViewModel != null)
             {
                 _nemzetkoziKuldemenyAdatStepViewModel.VamInfoMessage = string.Empty;
                 _nemzetkoziKuldemenyAdatStepViewModel.OnPropertyChanged("VamInfoMessage");
             }
 
-            _nemzetkoziKuldemenyAdatStepViewModel.IsValid();
-            _nemzetkoziKuldemenyAdatStepViewModel.OnPropertyChanged("Vamertek");
-            _nemzetkoziKuldemenyAdatStepViewModel.OnPropertyChanged("Tomeg");
+            if (_nemzetkoziKuldemenyAdatStepViewModel != null)
+            {
+                _nemzetkoziKuldemenyAdatStepViewModel.IsValid();
+                _nemzetkoziKuldemenyAdatStepViewModel.OnPropertyChanged("Vamertek");
+                _nemzetkoziKuldemenyAdatStepViewModel.OnPropertyChanged("Tomeg");
+            }
             KulonszolgaltatasFrissites();
             Dijszamitas();
         }
@@ -290,35 +317,35 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard.Model
         /// </summary>
         private void KulonszolgaltatasFrissites()
         {
-            if (_nemzetkoziKuldemenyAdatStepViewModel.BusinessObject.Kuldemeny.Kulonszolgaltatasok.Contains("K_VNY"))
+            if (_nemzetkoziKuldemeny.Kulonszolgaltatasok.Contains("K_VNY"))
             {
                 // With two or more lines, "K_POT" is added once and no duplicate is created.
-                if (_nemzetkoziKuldemenyAdatStepViewModel.BusinessObject.Kuldemeny.NemzetkoziKuldemenyVamadatok.Count >= 2)
+                if (_nemzetkoziKuldemeny.NemzetkoziKuldemenyVamadatok.Count >= 2)
                 {
-                    if (!_nemzetkoziKuldemenyAdatStepViewModel.BusinessObject.Kuldemeny.Kulonszolgaltatasok.Contains("K_POT"))
+                    if (!_nemzetkoziKuldemeny.Kulonszolgaltatasok.Contains("K_POT"))
                     {
-                        _nemzetkoziKuldemenyAdatStepViewModel.BusinessObject.Kuldemeny.Kulonszolgaltatasok.Add("K_POT");
+                        _nemzetkoziKuldemeny.Kulonszolgaltatasok.Add("K_POT");
                     }
                     // Integer division: 2 lines give (2+1)/3 = 1 sheet, 4 give 1, 5 give 2, 8 give
                     // 3.
-                    int potlapszam = (_nemzetkoziKuldemenyAdatStepViewModel.BusinessObject.Kuldemeny.NemzetkoziKuldemenyVamadatok.Count + 1) / 3;
+                    int potlapszam = (_nemzetkoziKuldemeny.NemzetkoziKuldemenyVamadatok.Count + 1) / 3;
                     // Assigned only on change, so an unchanged count does not trigger a setter.
-                    if (_nemzetkoziKuldemenyAdatStepViewModel.BusinessObject.Kuldemeny.Potlapszam != potlapszam)
+                    if (_nemzetkoziKuldemeny.Potlapszam != potlapszam)
                     {
-                        _nemzetkoziKuldemenyAdatStepViewModel.BusinessObject.Kuldemeny.Potlapszam = potlapszam;
+                        _nemzetkoziKuldemeny.Potlapszam = potlapszam;
                     }
                 }
                 else
                 {
                     // Below two lines the extra sheets are dropped and their count is reset to
                     // zero.
-                    if (_nemzetkoziKuldemenyAdatStepViewModel.BusinessObject.Kuldemeny.Kulonszolgaltatasok.Contains("K_POT"))
+                    if (_nemzetkoziKuldemeny.Kulonszolgaltatasok.Contains("K_POT"))
                     {
-                        _nemzetkoziKuldemenyAdatStepViewModel.BusinessObject.Kuldemeny.Kulonszolgaltatasok.Remove("K_POT");
+                        _nemzetkoziKuldemeny.Kulonszolgaltatasok.Remove("K_POT");
                     }
-                    if (_nemzetkoziKuldemenyAdatStepViewModel.BusinessObject.Kuldemeny.Potlapszam != 0)
+                    if (_nemzetkoziKuldemeny.Potlapszam != 0)
                     {
-                        _nemzetkoziKuldemenyAdatStepViewModel.BusinessObject.Kuldemeny.Potlapszam = 0;
+                        _nemzetkoziKuldemeny.Potlapszam = 0;
                     }
                 }
             }
@@ -331,7 +358,7 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard.Model
         private void Dijszamitas()
         {
             var utalvanykodAnullalva = 0;
-            _nemzetkoziKuldemenyAdatStepViewModel.BusinessObject.Kuldemeny.Dijszamitas(ref utalvanykodAnullalva, false);
+            _nemzetkoziKuldemeny.Dijszamitas(ref utalvanykodAnullalva, false);
         }
     }
 }
