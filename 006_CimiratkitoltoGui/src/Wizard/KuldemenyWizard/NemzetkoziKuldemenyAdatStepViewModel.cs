@@ -1465,7 +1465,8 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard
                             value = value.Replace(" ", "");
                             decimal decVamerto;
 
-                            if (Decimal.TryParse(value, NumberStyles.AllowDecimalPoint, CultureInfo.CurrentCulture, out decVamerto))
+                            if (Decimal.TryParse(value, NumberStyles.AllowDecimalPoint, CultureInfo.InvariantCulture, out decVamerto) ||
+                                Decimal.TryParse(value, NumberStyles.AllowDecimalPoint, CultureInfo.CurrentCulture, out decVamerto))
                             {
                                 // Ha vannak vámadatok és a megadott érték eltér az áruértékek összegétől, akkor az összeg lesz beállítva
                                 if (decVamerto != decAruErtekOsszesen && iVamadatDb != 0)
