@@ -305,6 +305,17 @@ namespace Cimiratkitolto.Gui.Wizard.SzallitasRendelesWizard.Model
                 return result;
             });
 
+            Validator.AddRule(() => ExtraKezb, () =>
+            {
+                var result = new MvvmValidation.RuleResult();
+                int x;
+                if (!int.TryParse(ExtraKezb, out x) || x > 999)
+                {
+                    result.AddError(Lokalizacio.Instance.GetUIString("INTVALIDATIONRES1"));
+                }
+                return result;
+            });
+
 
             BusinessToViewModel();
         }
