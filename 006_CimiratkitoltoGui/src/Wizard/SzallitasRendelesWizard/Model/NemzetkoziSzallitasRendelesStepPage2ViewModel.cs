@@ -151,6 +151,7 @@ namespace Cimiratkitolto.Gui.Wizard.SzallitasRendelesWizard.Model
                     _colRendben.Add("FeladoNev");
                     IsRendben = false;
                 }
+                else IsRendben = true;
             }
         }
 
@@ -167,6 +168,7 @@ namespace Cimiratkitolto.Gui.Wizard.SzallitasRendelesWizard.Model
                     _colRendben.Add("FeladoCim");
                     IsRendben = false;
                 }
+                else IsRendben = true;
             }
         }
 
@@ -183,6 +185,7 @@ namespace Cimiratkitolto.Gui.Wizard.SzallitasRendelesWizard.Model
                     _colRendben.Add("FeladoEMail");
                     IsRendben = false;
                 }
+                else IsRendben = true;
             }
         }
 
@@ -209,6 +212,7 @@ namespace Cimiratkitolto.Gui.Wizard.SzallitasRendelesWizard.Model
                     _colRendben.Add("KapcsolattartoNev");
                     IsRendben = false;
                 }
+                else IsRendben = true;
             }
         }
 
@@ -227,6 +231,7 @@ namespace Cimiratkitolto.Gui.Wizard.SzallitasRendelesWizard.Model
                     _colRendben.Add("KapcsolattartoTelefon");
                     IsRendben = false;
                 }
+                else IsRendben = true;
             }
         }
 
@@ -245,6 +250,7 @@ namespace Cimiratkitolto.Gui.Wizard.SzallitasRendelesWizard.Model
                     _colRendben.Add("KapcsolattartoMobiltelefon");
                     IsRendben = false;
                 }
+                else IsRendben = true;
             }
         }
 
@@ -262,6 +268,7 @@ namespace Cimiratkitolto.Gui.Wizard.SzallitasRendelesWizard.Model
                     _colRendben.Add("EmailFelado");
                     IsRendben = false;
                 }
+                else IsRendben = true;
             }
         }
 
@@ -278,6 +285,7 @@ namespace Cimiratkitolto.Gui.Wizard.SzallitasRendelesWizard.Model
                     _colRendben.Add("EmailEmail");
                     IsRendben = false;
                 }
+                else IsRendben = true;
             }
         }
 
@@ -294,6 +302,7 @@ namespace Cimiratkitolto.Gui.Wizard.SzallitasRendelesWizard.Model
                     _colRendben.Add("EmailMasolat");
                     IsRendben = false;
                 }
+                else IsRendben = true;
             }
         }
 
