@@ -130,9 +130,12 @@ namespace SetupHelper
                         {
                             // A leftover _RESTORE from an earlier run is removed first, because
                             // Directory.Move fails when the target exists.
-                            if (Directory.Exists(this._inputPath + "_RESTORE"))
-                                Directory.Delete(this._inputPath + "_RESTORE", true);
-                            Directory.Move(_inputPath, _inputPath + "_RESTORE");
+                            if (Directory.Exists(_inputPath))
+                            {
+                                if (Directory.Exists(this._inputPath + "_RESTORE"))
+                                    Directory.Delete(this._inputPath + "_RESTORE", true);
+                                Directory.Move(_inputPath, _inputPath + "_RESTORE");
+                            }
                             var di2 = new DirectoryInfo(this._inputPath + "_RESTORE");
                             SetAccessControl(di2, security);
                             isMoveFailed = false;
@@ -370,7 +373,7 @@ namespace SetupHelper
                         if (item.GetDirectories().Any() || item.GetFiles().Any())
                         {
                             var targetSub = String.Format(@"{0}\{1}", diTarget.FullName, item.Name);
-                            if (!CopyDirectory(item.FullName, targetSub))
+                            if (!CopyDirectory(item.FullName, targetSub, pExclodesDirs))
                             {
                                 return false;
                             }
