@@ -60,7 +60,7 @@ namespace SetupHelper
                         NyitottFeladojegyzekek = null;
                     }
                 }
-                catch { }
+                catch { conn.Close(); }
                 try
                 {
                     DataTable NyitottFeladojegyzekek2 = ExecuteLiteStringQuery("SELECT * FROM nemzetkozifeladojegyzekek WHERE Allapot=0", conn);
@@ -153,6 +153,8 @@ namespace SetupHelper
                     catch(Exception err)
                     {
                         Log(logPath, "A régi metódus szerinti ragszám szinkronizálás nem sikerült!", err);
+                        dbOrigin.Close();
+                        dbTarget.Close();
                     }
 
                     try
@@ -923,6 +925,11 @@ namespace SetupHelper
                         {
                             command.Parameters["@KulfoldiAdoAlany"].Value = _felhasznalok[row.Field<String>("azonosito")].Value;
                             command.Parameters["@UgyfelKod"].Value = _felhasznalok[row.Field<String>("azonosito")].Key;
+                        }
+                        else
+                        {
+                            command.Parameters["@KulfoldiAdoAlany"].Value = false;
+                            command.Parameters["@UgyfelKod"].Value = null;
                         }
                         // Flags each migrated user for a client-file import.
                         command.Parameters["@UgyfelfajlImportKell"].Value = 1;
