@@ -81,9 +81,9 @@ namespace SetupHelper
             execSqliteCommand("INSERT INTO sclsTipusXSzolg (sKuldTipus,iHossz,sOrszKod,bCsakKezb,sSzolg,iKezelesiMod,sPTermek,sErtRelacio,sSzolgViszony,sAlapertKSz,sKotKSz,sErtPosta,sNev,sEgysRakTip,sFormat,sMVKO,sFormatOld,bAlapszValaszt,sValKSz) " +
                 "VALUES ('JJH30',20,'SK',0,'A_125_HAR',2,'P_HAR', 'K',   '',  '',  '',  '',  'DALVORIX Europe Standard', '',  'JJH30#00#00#15#00#00#'	,'JJH30#00#00#15#00#00#',	'',	0	,'')");
             // The HU row is the only one with bCsakKezb=1. It points at product P_HAI and the
-            // Inverz name, while sSzolg stays A_125_HAR.
+            // Inverz name, and sSzolg is A_125_HAI.
             execSqliteCommand("INSERT INTO sclsTipusXSzolg (sKuldTipus,iHossz,sOrszKod,bCsakKezb,sSzolg,iKezelesiMod,sPTermek,sErtRelacio,sSzolgViszony,sAlapertKSz,sKotKSz,sErtPosta,sNev,sEgysRakTip,sFormat,sMVKO,sFormatOld,bAlapszValaszt,sValKSz) " +
-                "VALUES ('JJH30',20,'HU',1,'A_125_HAR',2,'P_HAI', 'K',   '',  '',  '',  '',  'Inverz DALVORIX Europe Standard', '',  'JJH30#00#00#15#00#00#'	,'JJH30#00#00#15#00#00#',	'',	0	,'')");
+                "VALUES ('JJH30',20,'HU',1,'A_125_HAI',2,'P_HAI', 'K',   '',  '',  '',  '',  'Inverz DALVORIX Europe Standard', '',  'JJH30#00#00#15#00#00#'	,'JJH30#00#00#15#00#00#',	'',	0	,'')");
 
 
             //Különszolgáltatások felvétele: A_125_HAI, A_125_HAR
