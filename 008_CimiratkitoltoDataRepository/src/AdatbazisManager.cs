@@ -163,15 +163,21 @@ namespace Cimiratkitolto.DataRepository
                 // caller-supplied connection must already be open and stays open, which lets
                 // several calls share one transaction.
                 if(conn == null) {_conn.Open();}
-                var dr = cmd.ExecuteReader(CommandBehavior.Default);
-                // Loading into a DataTable reads the whole result set, so the reader is fully
-                // consumed before the connection is closed.
-                dt.Load(dr, LoadOption.OverwriteChanges);
-                if (conn == null) { _conn.Close(); }
+                using (var dr = cmd.ExecuteReader(CommandBehavior.Default))
+                {
+                    // Loading into a DataTable reads the whole result set, so the reader is fully
+                    // consumed before the connection is closed.
+                    dt.Load(dr, LoadOption.OverwriteChanges);
+                }
             }
             catch (Exception ex)
             {
                 throw ex;
+            }
+            finally
+            {
+                cmd.Dispose();
+                if (conn == null) { _conn.Close(); }
             }
             return dt;
         }
@@ -194,8 +200,15 @@ namespace Cimiratkitolto.DataRepository
             // Unlike ExecuteStringQuery, this always opens and closes the connection, so the
             // connection passed in must be closed beforehand.
             objCommand.Connection.Open();
-            objCommand.ExecuteNonQuery();
-            objCommand.Connection.Close();
+            try
+            {
+                objCommand.ExecuteNonQuery();
+            }
+            finally
+            {
+                objCommand.Connection.Close();
+                objCommand.Dispose();
+            }
         }
 
 
