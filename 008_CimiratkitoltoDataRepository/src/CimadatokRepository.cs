@@ -229,11 +229,11 @@ namespace Cimiratkitolto.DataRepository
             }
             else
             {
-                // A postcode substring OR a settlement substring matches. If one argument is null
-                // while the other is given, Contains or ToUpper throws.
+                // A postcode substring OR a settlement substring matches. An argument that is null
+                // or empty takes no part in the match.
                 return (_cimekRepo.Find(c => (c.CimTipus == CimadatTipus)
-                                     && ((c.Irszam.Contains(Iranyitoszam)
-                                     || c.Telepules.ToUpper().Contains(Telepules.ToUpper())))));
+                                     && (((!String.IsNullOrEmpty(Iranyitoszam) && c.Irszam.Contains(Iranyitoszam))
+                                     || (!String.IsNullOrEmpty(Telepules) && c.Telepules.ToUpper().Contains(Telepules.ToUpper()))))));
             }
         }
 
@@ -271,10 +271,9 @@ namespace Cimiratkitolto.DataRepository
             }
             else
             {
-                // Related settlement rows are loaded through the include selector. A null postcode
-                // or a null settlement throws here when the record does not match on the street
-                // name and the other condition.
-                return (_kozterRepo.Find(k => k.KozteruletNev.ToUpper().Contains(Kozterulet.ToUpper()) && (k.Telepules.Irsz.StartsWith(Iranyitoszam) || k.Telepules.Telepules.Contains(Telepules)),x=>x.Telepules));
+                // Related settlement rows are loaded through the include selector. A postcode or
+                // settlement that is null or empty takes no part in the match.
+                return (_kozterRepo.Find(k => k.KozteruletNev.ToUpper().Contains(Kozterulet.ToUpper()) && ((!String.IsNullOrEmpty(Iranyitoszam) && k.Telepules.Irsz.StartsWith(Iranyitoszam)) || (!String.IsNullOrEmpty(Telepules) && k.Telepules.Telepules.Contains(Telepules))),x=>x.Telepules));
             }
         }
 
