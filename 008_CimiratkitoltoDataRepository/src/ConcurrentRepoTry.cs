@@ -149,14 +149,28 @@ namespace Cimiratkitolto.DataRepository
                     throw;
                 }
 
+                // mentési hiba (zárolt adatbázis esetén újrapróbálja)
+                catch (DbUpdateException x)
+                {
+                    Logolas.Instance.Error("Adatbázis hiba!", x);
+
+                    var y = x.GetBaseException() as SQLiteException;
+                    if (y != null && y.ErrorCode == 5)
+                    {
+                        Thread.Sleep(new Random().Next(200, 500));
+                        continue;
+                    }
+                    throw;
+                }
+
                 // egyéb hiba (kimehet felsőbb szintre)
                 catch (Exception x)
                 {
                     // adatbazis hiba
                     Logolas.Instance.Error("Adatbázis hiba!", x);
 
-                    // Any exception other than EntityException goes straight to the caller after
-                    // logging.
+                    // Any exception other than EntityException or DbUpdateException goes straight
+                    // to the caller after logging.
                     throw x;
                 }
             }
