@@ -133,8 +133,9 @@ namespace Cimiratkitolto.DataRepository
                 var sf = stackFrames[i];
 
                 var method = sf.GetMethod();
-                // Frames of dynamic methods can have a null DeclaringType, which would throw here.
-                if (method.DeclaringType.FullName.StartsWith("Cimiratkitolto") && i > 0)
+                // Frames of dynamic methods can have a null DeclaringType; those are skipped.
+                if (method != null && method.DeclaringType != null && method.DeclaringType.FullName != null
+                    && method.DeclaringType.FullName.StartsWith("Cimiratkitolto") && i > 0)
                 {
                     msg.Append(method.DeclaringType.FullName);
                     msg.Append(".");
