@@ -108,7 +108,9 @@ namespace Cimiratkitolto.DataRepository
 
             using (var uow = new UnitOfWorkLocalDb())
             {
-                return uow.LockRepo.RemoveLockByTipus(el);
+                bool result = uow.LockRepo.RemoveLockByTipus(el);
+                uow.Commit();
+                return result;
             }
         }
 
