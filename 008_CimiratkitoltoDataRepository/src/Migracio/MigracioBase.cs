@@ -22,7 +22,7 @@ namespace Cimiratkitolto.DataRepository.Migracio
             {
                 MigracioElokeszulet();
 
-                if (CelVerzio.CompareTo(erreAVerziora) < 0)
+                if (VerzioOsszehasonlit(CelVerzio, erreAVerziora) < 0)
                     return "";                  //A cél verzió kisebb mint, ami erre a gépre vonatkozik nem kér migrálást
 
                 //ellenőrizzük, hogy eddig elkészült-e vagy sem a migráció
@@ -60,6 +60,14 @@ namespace Cimiratkitolto.DataRepository.Migracio
         /// a failed attempt.
         /// </summary>
         abstract protected string Migralj(); 
+
+        private static int VerzioOsszehasonlit(string a, string b)
+        {
+            Version va, vb;
+            if (Version.TryParse(a, out va) && Version.TryParse(b, out vb))
+                return va.CompareTo(vb);
+            return a.CompareTo(b);
+        }
 
         /// <summary>
         /// Runs on every call, even when the step is later skipped, so the status table exists
