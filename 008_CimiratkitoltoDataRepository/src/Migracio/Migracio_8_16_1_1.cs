@@ -29,7 +29,7 @@ namespace Cimiratkitolto.DataRepository.Migracio
             execSqliteCommand(false, @"CREATE UNIQUE INDEX NemzetkoziCimek_uc_NemzetkoziCimek ON NemzetkoziCimek_temp ( PartnerId DESC, Irsz DESC, Telepules DESC, Cim DESC, KezbesitesiMod DESC, Megnevezes DESC, OrszagKod DESC )");
             // The street, type and house number are joined into Cim and cut to 64 characters; if
             // any of these is null, the || result is null and the insert fails on Cim NOT NULL.
-            execSqliteCommand(false, @"insert into NemzetkoziCimek_temp (Id, Irsz, Telepules, Cim, PartnerId, KezbesitesiMod, Megnevezes, OrszagKod, PartnerId ) select Id, Irsz, Telepules, substr(KozteruletNev || ' ' || Jelleg || ' ' || Hazszam,1,64), PartnerId, KezbesitesiMod, Megnevezes, OrszagKod, PartnerId from NemzetkoziCimek");
+            execSqliteCommand(false, @"insert into NemzetkoziCimek_temp (Id, Irsz, Telepules, Cim, PartnerId, KezbesitesiMod, Megnevezes, OrszagKod, Megjegyzes ) select Id, Irsz, Telepules, substr(KozteruletNev || ' ' || Jelleg || ' ' || Hazszam,1,64), PartnerId, KezbesitesiMod, Megnevezes, OrszagKod, Megjegyzes from NemzetkoziCimek");
             execSqliteCommand(false, @"drop table NemzetkoziCimek");
             // This step has no existence checks, so a second run fails when the temp table is
             // created.
