@@ -331,7 +331,7 @@ namespace Cimiratkitolto.DataRepository.Nemzetkozi
             // Duplicates are judged by partner, country code, postcode, town and street only; a
             // second address differing just in delivery mode, Megnevezes or Megjegyzes is silently
             // not inserted.
-            var IroditekAdatai = _nemzetkoziCimekRepo.SingleOrDefault(c => c.PartnerId == Cim.PartnerId &&
+            var IroditekAdatai = _nemzetkoziCimekRepo.FirstOrDefault(c => c.PartnerId == Cim.PartnerId &&
                                                                            c.OrszagKod == Cim.OrszagKod &&
                                                                          c.Irsz == Cim.Irsz &&
                                                                          c.Telepules == Cim.Telepules &&
