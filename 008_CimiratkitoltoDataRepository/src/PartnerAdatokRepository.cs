@@ -230,7 +230,7 @@ namespace Cimiratkitolto.DataRepository
             // The duplicate check uses only PartnerId, house number, postcode and street type. Two
             // addresses differing only in town or street name count as the same, and the second is
             // not inserted.
-            CimekEntity c = _cimekRepo.SingleOrDefault(ce => ce.PartnerId == Cim.PartnerId && ce.Hazszam == Cim.Hazszam && ce.Irsz == Cim.Irsz && ce.Jelleg == Cim.Jelleg);
+            CimekEntity c = _cimekRepo.FirstOrDefault(ce => ce.PartnerId == Cim.PartnerId && ce.Hazszam == Cim.Hazszam && ce.Irsz == Cim.Irsz && ce.Jelleg == Cim.Jelleg);
             if (c == null) 
                 _cimekRepo.Insert(Cim); //ha nincs ilyen cím akkor beszúrjuk
         }
