@@ -109,9 +109,10 @@ namespace Cimiratkitolto.DataRepository
             foreach (RagszamEntity iRagszamTartomany in iRagszamTartomanyok)
             {
                 // Overlap is tested by checking whether the new start or the new end falls inside
-                // an existing range, with both bounds inclusive.
+                // an existing range, or the new range encloses it, with all bounds inclusive.
                 if (((Kezdo >= iRagszamTartomany.Kezdo) && (Kezdo <= iRagszamTartomany.Zaro)) ||
-                    ((Zaro >= iRagszamTartomany.Kezdo) && (Zaro <= iRagszamTartomany.Zaro))
+                    ((Zaro >= iRagszamTartomany.Kezdo) && (Zaro <= iRagszamTartomany.Zaro)) ||
+                    ((Kezdo <= iRagszamTartomany.Kezdo) && (Zaro >= iRagszamTartomany.Zaro))
                     )
                 {
                     bUtkozik = true;
