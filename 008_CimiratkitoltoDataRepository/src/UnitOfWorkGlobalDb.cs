@@ -247,6 +247,11 @@ namespace Cimiratkitolto.DataRepository
         /// </summary>
         public void ReloadCimadatok()
         {
+            if (_outer != null)
+            {
+                _outer.ReloadCimadatok();
+                return;
+            }
             // Holds the same lock as the Cimadatok getter, so the reload cannot run while the
             // repository is being created.
             lock (_cimadatLock)
