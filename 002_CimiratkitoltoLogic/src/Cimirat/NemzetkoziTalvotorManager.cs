@@ -95,10 +95,11 @@ namespace Cimiratkitolto.Logic.Cimirat
 										nemzetkoziKuldemeny.CimzettOrszag;
 
 				// The printed country name is the upper-cased name looked up from the same code
-				// that goes into CimzettOrszagkod, so the two always name one country.
+				// that goes into CimzettOrszagkod, so the two always name one country. A code
+				// missing from the country list is printed as given.
 				item.CimzettOrszag = nemzetkoziKuldemeny.IsInverz ?
-										GetOrszagByOrszagKod(nemzetkoziKuldemeny.Feladojegyzek.FeladoOrszagKod).sNevA.ToUpper() :
-										GetOrszagByOrszagKod(nemzetkoziKuldemeny.CimzettOrszag).sNevA.ToUpper();
+										(GetOrszagByOrszagKod(nemzetkoziKuldemeny.Feladojegyzek.FeladoOrszagKod)?.sNevA ?? nemzetkoziKuldemeny.Feladojegyzek.FeladoOrszagKod ?? string.Empty).ToUpper() :
+										(GetOrszagByOrszagKod(nemzetkoziKuldemeny.CimzettOrszag)?.sNevA ?? nemzetkoziKuldemeny.CimzettOrszag ?? string.Empty).ToUpper();
 
 				item.Erteknyilvantartas = nemzetkoziKuldemeny.Ertek.ToString();
 
