@@ -181,8 +181,9 @@ namespace Cimiratkitolto.Logic.Efj
           EmailManager.Instance.AddEmail(log);
         }
       }
-      catch
+      catch (Exception ex)
       {
+        Logolas.Instance.Error("Váratlan hiba történt az EFJ e-mailek összeállítása közben!", ex);
       }
     }
 
