@@ -191,5 +191,24 @@ namespace Cimiratkitolto.Tests.Logic
             Assert.Contains("John Smith", lista);
             Assert.Contains("9000", lista);
         }
+
+        /// <summary>
+        /// PDFWorker for a shipment whose country a later master-data load dropped from the country list: the label
+        /// is made, with the country code as given.
+        /// </summary>
+        [Fact]
+        public void C6_NemzetkoziCimiratPdf_AzOrszagListabolHianyzoOrszaggal()
+        {
+            KuldemenyVarazslo(JegyzekNyitas(), PartnerMentes("John Smith", "RS", "11000", "Beograd", "Knez Mihailova 1"), 800);
+            var kuldemenyek = NyitottLista().Kuldemenyek.ToList();
+            TesztCeg.Sql(_ceg.Global, "DELETE FROM Orszagok WHERE sOrszId = 'RS'");
+
+            string mappa = Path.Combine(_ceg.Mappa, "cimiratok");
+            new NemzetkoziCimiratManager(new QrKodManager(null)).PDFKeszites(string.Format("{0}\\{1}", mappa, DateTime.Now.ToString("yyyyMMdd_HHmmss")), FelhasznaloEntity.AktualisFelhasznalo.Azonosito, kuldemenyek);
+            string fajl = Directory.GetFiles(mappa, "*.pdf", SearchOption.AllDirectories).Single();
+            string cimirat = NyomtatasTests.PdfSzoveg(fajl);
+            Assert.Contains("John Smith", cimirat);
+            Assert.Contains("RS", cimirat);
+        }
     }
 }
