@@ -4,6 +4,8 @@ using System.Data;
 using System.IO;
 using System.Linq;
 using System.Windows.Threading;
+using DocumentFormat.OpenXml.Packaging;
+using DocumentFormat.OpenXml.Spreadsheet;
 using Cimiratkitolto.Gui;
 using Cimiratkitolto.Logic;
 using Cimiratkitolto.Logic.Common;
@@ -184,6 +186,22 @@ namespace Cimiratkitolto.Tests.Jobs9b
             Assert.Equal((2, "HIBASCIMADAT"), (sorok[1].Sorszam, sorok[1].ImportHibauzenet));
             Assert.Equal((3, "HIANYZOCSERECSOMAG"), (sorok[2].Sorszam, sorok[2].ImportHibauzenet));
             Assert.True(sorok[2].CsereCsomagHianyImportSoran);
+        }
+
+        /// <summary>An XLSX whose header row has a blank cell inside the used range loads; the nameless column gets a default name.</summary>
+        [Fact]
+        public void C13_XlsxFejlecUresCellaval()
+        {
+            var jegyzek = BelfoldiJegyzekTests.JegyzekNyitas(false);
+            BelfoldiJegyzekTests.KuldemenyRogzites(jegyzek, BelfoldiJegyzekTests.PartnerMentes("Kovács Éva", "1011", "Budapest", "Fő", "utca", "2"), 3000, "K_TER");
+            var fajl = Path.Combine(_ceg.Mappa, "kuldemenyek.xlsx");
+            Assert.Null(Export(new Feladojegyzek(jegyzek.Id).Kuldemenyek.ToList(), fajl));
+            using (var xlsx = SpreadsheetDocument.Open(fajl, true))
+                xlsx.WorkbookPart.WorksheetParts.Single().Worksheet.Descendants<Cell>().First(c => c.InnerText == "alapdij").InlineString = new InlineString(new Text(""));
+
+            Assert.True(FejlecEllenorzes(fajl));
+            Assert.Null(Betoltes(fajl, out var adatok));
+            Assert.Equal("Kovács Éva", adatok.Rows.Cast<DataRow>().Single()["nev"].ToString());
         }
     }
 }
