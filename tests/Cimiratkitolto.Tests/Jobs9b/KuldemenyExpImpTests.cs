@@ -203,5 +203,35 @@ namespace Cimiratkitolto.Tests.Jobs9b
             Assert.Null(Betoltes(fajl, out var adatok));
             Assert.Equal("Kovács Éva", adatok.Rows.Cast<DataRow>().Single()["nev"].ToString());
         }
+
+        /// <summary>
+        /// With the import default services on (the first list call then only tests the row), a valid row goes onto the
+        /// list with the default service marked "1".
+        /// </summary>
+        [Fact]
+        public void C13_AlapertelmezettKulonszolgaltatasokkal()
+        {
+            var alapbeallitasok = new BeallitasokManager().GetAlapbeallitasok();
+            var (import0, kulonszolgaltatasok) = (alapbeallitasok.AlapertelmezettKulonszolgaltatasokImport, alapbeallitasok.Kulonszolgaltatasok);
+            alapbeallitasok.AlapertelmezettKulonszolgaltatasokImport = true;
+            alapbeallitasok.Kulonszolgaltatasok = new List<string> { "K_TER;1" };
+            try
+            {
+                var jegyzek = BelfoldiJegyzekTests.JegyzekNyitas(false);
+                var fajl = Path.Combine(_ceg.Mappa, "import.csv");
+                File.WriteAllText(fajl, "\"nev\";\"iranyitoszam\";\"telepules\";\"tomeg\";\"szolgaltatasok\";\"cimzett_kozterulet_nev\";\"cimzett_kozterulet_jelleg\";\"cimzett_kozterulet_hsz\";\"kezbesito_hely\"\n"
+                    + "\"Kiss Anna\";\"1011\";\"Budapest\";\"500\";\"\";\"Fő\";\"utca\";\"2\";\"HA\"\n");
+                Assert.Null(Betoltes(fajl, out var adatok));
+
+                var import = Feldolgozas(adatok, jegyzek);
+                Assert.NotEqual("FALSE", import.GetImportKuldemenyek().Single().ImportStatusz);
+                Assert.Null(import.Lezar());
+                Assert.Contains("K_TER", new Feladojegyzek(jegyzek.Id).Kuldemenyek.Single(k => k.CimzettNev == "Kiss Anna").Kulonszolgaltatasok);
+            }
+            finally
+            {
+                (alapbeallitasok.AlapertelmezettKulonszolgaltatasokImport, alapbeallitasok.Kulonszolgaltatasok) = (import0, kulonszolgaltatasok);
+            }
+        }
     }
 }
