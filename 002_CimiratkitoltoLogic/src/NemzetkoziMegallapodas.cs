@@ -283,14 +283,14 @@ namespace Cimiratkitolto.Logic
         {
             get
             {
-                if (!_isLehivasosIgenbeveheto.HasValue)
+                if (!_isLehivasosIgenbeveheto.HasValue && KulonszolgDijak != null)
                 {
-                    // Throws if KulonszolgDijak is null. True only when a K_LEH row has 0 or 1 in
-                    // sMegallFuggo; the Any check adds nothing beyond that.
+                    // True only when a K_LEH row has 0 or 1 in sMegallFuggo; the Any check adds
+                    // nothing beyond that.
                     var lehivas = KulonszolgDijak.Where(x => x.sSzolg.ToUpper().Equals("K_LEH"));
                     _isLehivasosIgenbeveheto = lehivas.Any() && lehivas.FirstOrDefault(d => d.sMegallFuggo.Contains('0') || d.sMegallFuggo.Contains('1')) != null;
                 }
-                return _isLehivasosIgenbeveheto.Value;
+                return _isLehivasosIgenbeveheto ?? false;
             }
         }
 
@@ -298,14 +298,14 @@ namespace Cimiratkitolto.Logic
         {
             get
             {
-                if (!_isInverzIgenybeVeheto.HasValue)
+                if (!_isInverzIgenybeVeheto.HasValue && KulonszolgDijak != null)
                 {
                     // Same rule as IsLehivasIgenybeveheto, for K_INV.
                     var inverz = KulonszolgDijak.Where(x => x.sSzolg.ToUpper().Equals("K_INV"));
 
                     _isInverzIgenybeVeheto = inverz.Any() && inverz.FirstOrDefault(d => d.sMegallFuggo.Contains('0') || d.sMegallFuggo.Contains('1')) != null;
                 }
-                return _isInverzIgenybeVeheto.Value;
+                return _isInverzIgenybeVeheto ?? false;
             }
         }
 
