@@ -1476,7 +1476,7 @@ namespace Cimiratkitolto.Logic
 			string mentesHibauzenet = string.Empty;
 
 			if (Kulonszolgaltatasok != null)
-				_kuldemenyEntity.Szolgaltatasok = TobbletSzolgaltatasok;
+				_kuldemenyEntity.Szolgaltatasok = GetKulonszolgString();
 
 			if (_isBriteviaLoaded)
 			{
