@@ -56,6 +56,9 @@ namespace Cimiratkitolto.Tests.Jobs9c
                 Assert.Null(SessionManager.Instance.StartSession());
                 SessionManager.Instance.EndSession();
                 Assert.False(SessionManager.Instance.VanMasBejelentkezettFelhasznalo());
+                // Once ended, a new session starts in the same process.
+                Assert.NotNull(SessionManager.Instance.StartSession());
+                SessionManager.Instance.EndSession();
             }
             finally
             {
