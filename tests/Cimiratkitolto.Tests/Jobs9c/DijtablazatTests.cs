@@ -101,6 +101,11 @@ namespace Cimiratkitolto.Tests.Jobs9c
             Assert.Empty(new UnitOfWorkLocalDb().NemzetkoziJegyzekRepo.ListAktivMegallapodasok(DateTime.Today.AddDays(-10)));
             // An agreement wrapped with a date that has no fee version has no fee data (NINCS_DIJADAT).
             Assert.False(new Megallapodas(new UnitOfWorkLocalDb().JegyzekRepo.ListAktivMegallapodasok(DateTime.Today).Single(), DateTime.Today.AddYears(2)).VanDijAdat);
+            // Without fee data no call-off, inverse or exchange service is usable.
+            var dijNelkul = new Megallapodas(new UnitOfWorkLocalDb().JegyzekRepo.ListAktivMegallapodasok(DateTime.Today).Single(), DateTime.Today.AddYears(2));
+            Assert.Equal((false, false, false), (dijNelkul.IsLehivasIgenybeveheto, dijNelkul.IsInverzIgenybeveheto, dijNelkul.IsCsereIgenybeveheto));
+            var nemzetkoziDijNelkul = new NemzetkoziMegallapodas(new UnitOfWorkLocalDb().NemzetkoziJegyzekRepo.ListAktivMegallapodasok(DateTime.Today).Single(), DateTime.Today.AddYears(2));
+            Assert.Equal((false, false), (nemzetkoziDijNelkul.IsLehivasIgenybeveheto, nemzetkoziDijNelkul.IsInverzIgenybeveheto));
         }
     }
 }
