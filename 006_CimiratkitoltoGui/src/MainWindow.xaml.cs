@@ -1461,13 +1461,16 @@ namespace Cimiratkitolto.Gui
                                 // correctly set to true just before coming into this routine).  
                             }));
                             var process = App.Current.StartHelper(1, ApplicationInstallPath, $@"{ApplicationInstallPath}\USER\BACKUP", Path.GetTempPath());
-                            // The date is stored only when the backup process actually started;
-                            // this code waits for it but does not look at its exit code.
+                            // The date is stored only when the backup process started and exited
+                            // with code 0.
                             if (process != null)
                             {
                                 process.WaitForExit();
-                                alapBeallitasok.UtolsoAutomatikusBiztonsagimentesIdopontja = DateTime.Now;
-                                BeallitasokManager.SavAlapbeallitasok(alapBeallitasok);
+                                if (process.ExitCode == 0)
+                                {
+                                    alapBeallitasok.UtolsoAutomatikusBiztonsagimentesIdopontja = DateTime.Now;
+                                    BeallitasokManager.SavAlapbeallitasok(alapBeallitasok);
+                                }
                             }
 
                             IsBusy = false;
