@@ -239,8 +239,11 @@ namespace Cimiratkitolto.Gui.ViewModel.JegyzekNyitas
             { return _megallapodasSelector.KivalasztottMegallapodas; }
             set
             {
-                // The account list depends on the agreement, so the view is told to read it again.
+                // The account list depends on the agreement, so it is cleared with the selection
+                // and the view is told to read it again.
                 _megallapodasSelector.KivalasztottMegallapodas = value;
+                _valszthatoSzamlaszamok = null;
+                _kivalasztottSzamlaszam = null;
                 OnPropertyChanged("ValaszthatoSzamlaszamok");
             }
         }
@@ -438,7 +441,7 @@ namespace Cimiratkitolto.Gui.ViewModel.JegyzekNyitas
                 {
                     cim = new CimekEntity();
                 }
-                _partnerAdatokView = new ucPartnerAdatokViewModel(ucPartnerAdatokViewModel.Partner.CimadatTipus.Felado, ucPartnerAdatokViewModel.Uzemmod.Altalanos, partner, cim, false, false, false, true);
+                PartnerAdatokView = new ucPartnerAdatokViewModel(ucPartnerAdatokViewModel.Partner.CimadatTipus.Felado, ucPartnerAdatokViewModel.Uzemmod.Altalanos, partner, cim, false, false, false, true);
                 // International senders may only use home delivery.
                 this._partnerAdatokView.SzukitValaszthatoSzallitasiModok(new ucPartnerAdatokViewModel.Partner.SzallitasiModok[] { ucPartnerAdatokViewModel.Partner.SzallitasiModok.Hazhozkezbesites });
                 if (this._partnerAdatokView.GetPartner() != null)
@@ -449,7 +452,7 @@ namespace Cimiratkitolto.Gui.ViewModel.JegyzekNyitas
             }
             else
             {
-                _partnerAdatokView = new ucPartnerAdatokViewModel(ucPartnerAdatokViewModel.Partner.CimadatTipus.Felado, ucPartnerAdatokViewModel.Uzemmod.Altalanos, null, null, false, false, false, true);
+                PartnerAdatokView = new ucPartnerAdatokViewModel(ucPartnerAdatokViewModel.Partner.CimadatTipus.Felado, ucPartnerAdatokViewModel.Uzemmod.Altalanos, null, null, false, false, false, true);
             }
             // Each call builds a fresh sender view model and subscribes to it, so the handler
             // follows the current form.
@@ -477,8 +480,7 @@ namespace Cimiratkitolto.Gui.ViewModel.JegyzekNyitas
         {
             get
             {
-                // Rebuilt only while empty; once filled, it is not rebuilt for a later agreement
-                // change.
+                // Rebuilt only while empty; an agreement change clears it.
                 if (_valszthatoSzamlaszamok == null || (_valszthatoSzamlaszamok != null && _valszthatoSzamlaszamok.Count <= 0))
                 {
                     _valszthatoSzamlaszamok = new List<SzamlaszamokComboItem>();
