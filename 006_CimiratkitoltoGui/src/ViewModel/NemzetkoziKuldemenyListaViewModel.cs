@@ -391,7 +391,12 @@ namespace Cimiratkitolto.Gui.ViewModel
                 // Ids are captured before the reload because the reload replaces the item
                 // instances; deletion then uses the fresh instances.
                 List<long> TorlendoIds = GetSelectedItems().Select(k => k.Id).ToList();
-                LoadKuldemenyek();
+                if (!LoadKuldemenyek())
+                {
+                    App.Current.IsBusy = false;
+                    torlesLock.release();
+                    return;
+                }
                 List<NemzetkoziKuldemeny> Torlendo = Kuldemenyek.Where(k => TorlendoIds.Contains(k.Id)).ToList(); ;
                 if (CheckJegyzekAndKuldemenyAfterReload(Torlendo))
                 {
