@@ -2550,8 +2550,8 @@ namespace Cimiratkitolto.Gui.ViewModel
 
                                 });
                                 // The chosen folder is remembered for next time. A cancelled
-                                // dialog stores the empty path.
-                                if (!dir.Equals(selectedPath))
+                                // dialog stores nothing.
+                                if (!string.IsNullOrEmpty(selectedPath) && !dir.Equals(selectedPath))
                                 {
                                     reps.InsertOrUpdate("LEZARAS_PDF_MENTESIUTVONAL", selectedPath);
                                     uow.Commit();
@@ -2563,7 +2563,7 @@ namespace Cimiratkitolto.Gui.ViewModel
                             {
                                 // The PDF goes into a timestamped subfolder of the chosen path,
                                 // named after the list id.
-                                JegyzekNyomtatasa(true, string.Format("{0}\\{1}\\Nemzetközi_Jegyzék_{2}.pdf", selectedPath, cimDateTime.ToString("yyyyMMdd_HHmmss"), feladoJegyzek.Id));
+                                JegyzekNyomtatasa(true, string.IsNullOrEmpty(selectedPath) ? null : string.Format("{0}\\{1}\\Nemzetközi_Jegyzék_{2}.pdf", selectedPath, cimDateTime.ToString("yyyyMMdd_HHmmss"), feladoJegyzek.Id));
                             }
 
                             EfjGenerator gen = new NemzetkoziGenerator(feladoJegyzek);
