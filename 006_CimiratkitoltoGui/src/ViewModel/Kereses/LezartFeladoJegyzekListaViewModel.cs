@@ -364,9 +364,9 @@ namespace Cimiratkitolto.Gui.ViewModel.Kereses
 
                     });
 
-                    // Stores the new choice only when it differs, so an unchanged folder causes no
-                    // write or commit.
-                    if (!cachedPath.Equals(selectedPath))
+                    // Stores the new choice only when one was made and it differs, so a cancel or an
+                    // unchanged folder causes no write or commit.
+                    if (!string.IsNullOrEmpty(selectedPath) && !cachedPath.Equals(selectedPath))
                     {
                         iBeallitasokRepository.InsertOrUpdate("LEZARAS_PDF_MENTESIUTVONAL", selectedPath);
                         uow.Commit();
