@@ -264,9 +264,9 @@ namespace Cimiratkitolto.Gui.ViewModel.Kereses
                     }
                 });
 
-                // The chosen folder is stored as the next default only when it differs from the
-                // saved one, so an unchanged choice skips the commit.
-                if (!pdfPath.Equals(selectedPath))
+                // The chosen folder is stored as the next default only when one was chosen and it
+                // differs from the saved one, so a cancel or an unchanged choice skips the commit.
+                if (!string.IsNullOrEmpty(selectedPath) && !pdfPath.Equals(selectedPath))
                 {
                     repository.InsertOrUpdate("LEZARAS_PDF_MENTESIUTVONAL", selectedPath);
                     uow.Commit();
