@@ -128,8 +128,8 @@ namespace Cimiratkitolto.Gui.ViewModel.Kereses
             {
                 String newValue = value;
                 // Keeps only digits, so a search by "+36 (1) 234" becomes "361234"; a null value
-                // throws here.
-                newValue = new String(value.Where(x => Char.IsDigit(x)).ToArray());
+                // clears the field.
+                newValue = value == null ? null : new String(value.Where(x => Char.IsDigit(x)).ToArray());
                 if (_telefonszam != newValue)
                 {
                     _telefonszam = newValue;
