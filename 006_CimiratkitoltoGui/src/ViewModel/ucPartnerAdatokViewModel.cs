@@ -376,7 +376,7 @@ namespace Cimiratkitolto.Gui.ViewModel
             }
 
             // Runs without waiting for the dialog, so the Ids copied back are those known at this
-            // point.
+            // point; CimadatMentesAnswerProcess copies them back again after its save.
             if (partnerVM.PartnerId == 0 || partnerVM.PartnerId != savePartner.Id)
                 partnerVM.PartnerId = savePartner.Id;
             if (partnerVM.Cimadat != null && (partnerVM.Cimadat.Id == 0 || partnerVM.Cimadat.Id != saveCimadat.Id))
@@ -403,6 +403,13 @@ namespace Cimiratkitolto.Gui.ViewModel
             else if (CimadatMentesAnswerProcess_SaveAsNew)
             {
                 pManager.SavePartnerEsCimadat(CimadatMentesAnswerProcess_PartnerEntity, CimadatMentesAnswerProcess_CimekEntity, false, CimadatMentesAnswerProcess_Ugyfeladat1Update, CimadatMentesAnswerProcess_Ugyfeladat2Update, CimadatMentesAnswerProcess_CimadatMegjegyzesUpdate);
+            }
+            Partner partnerVM = GetValue(PartnerProperty) as Partner;
+            if (partnerVM != null)
+            {
+                partnerVM.PartnerId = CimadatMentesAnswerProcess_PartnerEntity.Id;
+                if (partnerVM.Cimadat != null)
+                    partnerVM.Cimadat.Id = CimadatMentesAnswerProcess_CimekEntity.Id;
             }
         }
 
