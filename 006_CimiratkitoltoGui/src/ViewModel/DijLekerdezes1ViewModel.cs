@@ -141,6 +141,7 @@ namespace Cimiratkitolto.Gui.ViewModel
                 {
                     megallapodasokLista = value;
                     OnPropertyChanged("MegallapodasokLista");
+                    SelectedMegallapodas = null;
                     Validate();
                 }
                 // Runs even when the same list is set again, so a single agreement is reselected
