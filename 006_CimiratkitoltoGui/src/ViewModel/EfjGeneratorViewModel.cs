@@ -92,6 +92,7 @@ namespace Cimiratkitolto.Gui.ViewModel
 
             _targy = GetTargy();
             _celMappa = EfjBeallitasok.CelMappa;
+            InitValidator();
             App.Current.ActiveTileHeader = Lokalizacio.Instance.GetUIString("ELEKTRONIKUS_FELADOJEGYZEK_KESSZETESE");
         }
         void InitValidator()
