@@ -1287,13 +1287,13 @@ namespace Cimiratkitolto.Gui.ViewModel
                 ImpSzerkezet oKuldImpSzerkUl = new ImpSzerkezet(ImportTipus.Kuldemeny, importSzerkezetOszlopLista, false);
                 // Finds the first row whose copy count is above maxValue and returns its
                 // zero-based index, or -1. If the named column is missing, the column mapped to
-                // masolatok_szama in the saved structure is used. Values that are not numbers are
+                // that name in the saved structure is used. Values that are not numbers are
                 // ignored.
                 Func<string, int, int> findMasolatSzamColumnNameIndex1 = (column, maxValue) =>
                 {
                     if (!mdtAdatokBg.Columns.Contains(column))
                     {
-                        column = oKuldImpSzerkUl.GetOszlopAzonosito("masolatok_szama");
+                        column = oKuldImpSzerkUl.GetOszlopAzonosito(column);
                     }
                     if (!string.IsNullOrEmpty(column) && mdtAdatokBg.Columns.Contains(column))
                     {
