@@ -1058,7 +1058,7 @@ namespace Cimiratkitolto.Gui.ViewModel
 
         private void ImportExportBackgroundWorkerBefejezve(object sender, RunWorkerCompletedEventArgs e)
         {
-            List<object> a = (List<object>)e.Result;
+            List<object> a = e.Error == null ? (List<object>)e.Result : new List<object> { e.Error, null };
             CommandManager.InvalidateRequerySuggested();
             // A null or empty result list, or a pending cancel, is handled as cancel: OnMegsem
             // runs and nothing is imported.
