@@ -946,7 +946,7 @@ namespace Cimiratkitolto.Gui.ViewModel
 
         private void ImportExportBackgroundWorkerBefejezve(object sender, RunWorkerCompletedEventArgs e)
         {
-            List<object> results = (List<object>)e.Result;
+            List<object> results = e.Error == null ? (List<object>)e.Result : new List<object> { e.Error, null };
             CommandManager.InvalidateRequerySuggested();
             // A null or empty result, or a pending cancel, is treated as cancelled and raises
             // Megsem. The early returns in ImportExportVegrehajtasa leave e.Result null for
