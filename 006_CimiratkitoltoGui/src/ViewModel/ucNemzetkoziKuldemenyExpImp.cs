@@ -974,6 +974,12 @@ namespace Cimiratkitolto.Gui.ViewModel
                             OnProcessEnd();
                         }
                     }
+                    else if (AutoImportFolyamatban)
+                    {
+                        this.CurrentProgress = 0;
+                        Logolas.Instance.Error("AutoImport fájl betöltési hiba!", exception);
+                        AutomatikusImportVege(false, 0, 0, 0);
+                    }
                     else
                     {
                         App.Current.ActivateMainWindow();
