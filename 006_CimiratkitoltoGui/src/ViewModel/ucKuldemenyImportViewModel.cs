@@ -418,8 +418,9 @@ namespace Cimiratkitolto.Gui.ViewModel
 
         /// <summary>
         /// Rebuilds the list in the order given by the dictionary values, looking rows up by their
-        /// Sorszam keys. A key with no matching row adds a null entry. The collection is replaced
-        /// rather than changed in place, and the faulty-row positions are recomputed afterwards.
+        /// Sorszam keys. A key with no matching row adds a null entry. The collection is changed in
+        /// place, so it stays the processor's list, and the faulty-row positions are recomputed
+        /// afterwards.
         /// </summary>
         public void OrderKuldemenyList(Dictionary<int, int> pDicOrder)
         {
@@ -429,7 +430,11 @@ namespace Cimiratkitolto.Gui.ViewModel
                 var sKuldemeny = importKuldemenyek.FirstOrDefault(x => x.Sorszam == sorszam.Key);
                 iImportKuldemenyek.Add(sKuldemeny);
             }
-            importKuldemenyek = new ObservableCollection<Kuldemeny>(iImportKuldemenyek);
+            importKuldemenyek.Clear();
+            foreach (var kuldemeny in iImportKuldemenyek)
+            {
+                importKuldemenyek.Add(kuldemeny);
+            }
             HibasDbBeallit();
         }
 
