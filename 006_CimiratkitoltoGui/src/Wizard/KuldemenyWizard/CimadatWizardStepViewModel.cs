@@ -669,11 +669,12 @@ namespace Cimiratkitolto.Gui.Wizard.KuldemenyWizard
                         BusinessObject.Kuldemeny.Megsem();
                         BusinessObject.feladojegyzek.Reset();
                         // A saved shipment (Id above zero) is replaced by the reloaded instance
-                        // from the list. A new shipment keeps its object and is only re-attached
-                        // to the reset list.
-                        if (BusinessObject.Kuldemeny.Id > 0)
+                        // from the list. A new shipment, or one the reloaded list no longer holds,
+                        // keeps its object and is only re-attached to the reset list.
+                        var ujraToltott = BusinessObject.Kuldemeny.Id > 0 ? BusinessObject.feladojegyzek.Kuldemenyek.FirstOrDefault(x => x.Id == BusinessObject.Kuldemeny.Id) : null;
+                        if (ujraToltott != null)
                         {
-                            BusinessObject.Kuldemeny = BusinessObject.feladojegyzek.Kuldemenyek.FirstOrDefault(x => x.Id == BusinessObject.Kuldemeny.Id);
+                            BusinessObject.Kuldemeny = ujraToltott;
                         }
                         else
                         {
