@@ -352,6 +352,15 @@ namespace Cimiratkitolto.Gui.Wizard.SzallitasRendelesWizard.Model
                 }
                 return result;
             });
+            Validator.AddRule(() => ExtraKezb, () =>
+            {
+                var result = new MvvmValidation.RuleResult();
+                if (!int.TryParse(ExtraKezb, out var eredmeny) || eredmeny > 999)
+                {
+                    result.AddError(Lokalizacio.Instance.GetUIString("INTVALIDATIONRES1"));
+                }
+                return result;
+            });
 
             #endregion ValidationRules
 
