@@ -2235,7 +2235,7 @@ namespace Cimiratkitolto.Logic
                 }
 
                 decimal vamErtek;
-                if (!decimal.TryParse(vamertek, out vamErtek)) return ErrorMessageProvider.GetErrorMessages().AVamertekNemMegfelelo;
+                if (!decimal.TryParse(vamertek, NumberStyles.Number, CultureInfo.InvariantCulture, out vamErtek)) return ErrorMessageProvider.GetErrorMessages().AVamertekNemMegfelelo;
 
                 // Zero is accepted; only a negative value is rejected.
                 if (vamErtek < 0) return ErrorMessageProvider.GetErrorMessages().AVamertekNemMegfelelo;
