@@ -151,6 +151,20 @@ namespace Cimiratkitolto.Tests.Logic
             var modositott = NyitottLista().Kuldemenyek.Single();
             Assert.Equal((12000m, 3000m, 5000), (modositott.FizDij, modositott.Tomeg, modositott.Ragszam));
             Assert.Single(modositott.GetEntity().Vamadatok);
+
+            // The data step's customs value rule gets the value as the step shows it, with a point,
+            // also on a machine whose culture uses a decimal comma.
+            var kultura = System.Threading.Thread.CurrentThread.CurrentCulture;
+            System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("hu-HU");
+            try
+            {
+                var vamadatok = new System.Collections.ObjectModel.ObservableCollection<NemzetkoziKuldemenyVamadat> { new NemzetkoziKuldemenyVamadat(new NemzetkoziKuldemenyVamadatEntity { AruErtek = 40.5m }) };
+                Assert.Equal("", NemzetkoziKuldemeny.VamertekEllenorzes(modositott, "40.5", vamadatok, false));
+            }
+            finally
+            {
+                System.Threading.Thread.CurrentThread.CurrentCulture = kultura;
+            }
         }
             /// <summary>
         /// NemzetkoziKuldemenyListaViewModel: PDFWorker (NemzetkoziCimiratManager.PDFKeszites), then the
