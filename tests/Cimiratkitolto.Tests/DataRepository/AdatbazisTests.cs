@@ -349,6 +349,10 @@ namespace Cimiratkitolto.Tests.DataRepository
             using (var uow = new UnitOfWorkLocalDb())
                 uow.Ragszamok.CheckNewRagszamTartomany(ref uj, ref hibas, ref frissitett, 5003, 5100, DateTime.Today, DateTime.Today.AddYears(1), 1);
             Assert.True(hibas);
+            // A new range that encloses the stored one overlaps it as well.
+            using (var uow = new UnitOfWorkLocalDb())
+                uow.Ragszamok.CheckNewRagszamTartomany(ref uj, ref hibas, ref frissitett, 5000, 5100, DateTime.Today, DateTime.Today.AddYears(1), 1);
+            Assert.True(hibas);
         }
 
         [Fact]
