@@ -150,6 +150,9 @@ namespace Cimiratkitolto.Tests.DataRepository
             Assert.Equal("", migracio.LokalisAdatbazisMigralasa(false));
             Assert.Equal("1", AdatbazisFixture.Sql(regi, "SELECT rendben FROM Migracio WHERE cel_verzio = '8.19.4.6'"));
             Assert.Equal("", migracio.LokalisAdatbazisMigralasa(true));
+            // Versions compare by number: a database at 8.9 still needs the 8.14 and later steps.
+            AdatbazisFixture.Sql(regi, "UPDATE Beallitasok SET Ertek = '8.9.0.0' WHERE Kulcs = 'Verzio'");
+            Assert.Equal("needUpdate", migracio.LokalisAdatbazisMigralasa(true));
         }
 
         [Fact]
