@@ -87,6 +87,23 @@ namespace Cimiratkitolto.Tests.Jobs9b
         }
 
         [Fact]
+        public void D2_UjCimAKetKezbesitesiModbanMeglevoCimmel()
+        {
+            var manager = new NemzetkoziPartnerAdatokManager(true);
+            var partner = NemzetkoziPartner("Anna Huber");
+            manager.SavePartnerEsCimadat(partner, NemzetkoziCim("AT", "1010"), false, true, true, true);
+            var raktarba = NemzetkoziCim("AT", "1010");
+            raktarba.KezbesitesiMod = "RA";
+            manager.SavePartnerEsCimadat(NemzetkoziPartner("Anna Huber"), raktarba, false, true, true, true);
+
+            var ujCim = NemzetkoziCim("AT", "1010");
+            ujCim.PartnerId = partner.Id;
+            manager.SaveCimadat(ujCim);
+
+            Assert.Equal(2, manager.Cimadatok(true).Count);
+        }
+
+        [Fact]
         public void D2_Ellenorzes_IsmeretlenOrszagEsHianyzoNevElutasitva()
         {
             Assert.False(NemzetkoziErvenyes(NemzetkoziPartner("Anna Huber"), NemzetkoziCim("XX", "1010")));
