@@ -65,6 +65,8 @@ namespace Cimiratkitolto.Tests.SetupHelper
         public void Mode1_Backup_ZipsTheInstallFolder()
         {
             var install = Install();
+            // The downloaded updates are left out of the backup.
+            File.WriteAllText(Path.Combine(Dir("install/updates"), "frissites.zip"), "update");
 
             var zipFile = Backup(install, Dir("temp"));
 
