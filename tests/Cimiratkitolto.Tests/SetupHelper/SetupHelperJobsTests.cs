@@ -107,6 +107,12 @@ namespace Cimiratkitolto.Tests.SetupHelper
             // A closed list and no international table: the check gives exit code 0.
             Assert.False(DatabaseManager.HasNyitottJegyzek(db));
 
+            // No domestic table: the international one is still checked.
+            var nemzetkozi = Path.Combine(Dir("nemzetkozi"), "124.dat");
+            Sql(nemzetkozi, "CREATE TABLE nemzetkozifeladojegyzekek (Id INTEGER PRIMARY KEY, Allapot INTEGER)");
+            Sql(nemzetkozi, "INSERT INTO nemzetkozifeladojegyzekek (Allapot) VALUES (0)");
+            Assert.True(DatabaseManager.HasNyitottJegyzek(nemzetkozi));
+
             Sql(db, "CREATE TABLE nemzetkozifeladojegyzekek (Id INTEGER PRIMARY KEY, Allapot INTEGER)");
             Sql(db, "INSERT INTO nemzetkozifeladojegyzekek (Allapot) VALUES (0)");
             Assert.True(DatabaseManager.HasNyitottJegyzek(db));
