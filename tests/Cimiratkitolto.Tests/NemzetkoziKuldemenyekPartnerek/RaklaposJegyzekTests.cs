@@ -7,7 +7,7 @@ using Cimiratkitolto.Model;
 using Cimiratkitolto.Tests.Logic;
 using Xunit;
 
-namespace Cimiratkitolto.Tests.Jobs9d
+namespace Cimiratkitolto.Tests.NemzetkoziKuldemenyekPartnerek
 {
     /// <summary>
     /// C8 pallet list: KuldemenyListaViewModel.JegyzekLezarasPDFExecute makes it after the close when an item is

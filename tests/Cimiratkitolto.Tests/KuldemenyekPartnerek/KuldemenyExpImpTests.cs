@@ -14,7 +14,7 @@ using Xunit;
 using static Cimiratkitolto.Logic.ImportHelper;
 using static Cimiratkitolto.Logic.ImpSzerkezet;
 
-namespace Cimiratkitolto.Tests.Jobs9b
+namespace Cimiratkitolto.Tests.KuldemenyekPartnerek
 {
     /// <summary>
     /// C12/C13 domestic: export as ucKuldemenyExpImp (export mode) runs it, import as ucKuldemenyExpImp

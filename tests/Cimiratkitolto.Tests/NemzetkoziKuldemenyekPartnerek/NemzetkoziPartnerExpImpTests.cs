@@ -12,7 +12,7 @@ using Cimiratkitolto.Model.Nemzetkozi;
 using Cimiratkitolto.Tests.Logic;
 using Xunit;
 
-namespace Cimiratkitolto.Tests.Jobs9d
+namespace Cimiratkitolto.Tests.NemzetkoziKuldemenyekPartnerek
 {
     /// <summary>
     /// D3 international: export as ucNemzetkoziPartnerTorzsExpImpViewModel runs it (DoWork: column order and file

@@ -4,11 +4,11 @@ using System.Linq;
 using Cimiratkitolto.Logic;
 using Cimiratkitolto.Logic.Efj;
 using Cimiratkitolto.Model;
-using Cimiratkitolto.Tests.Jobs9b;
+using Cimiratkitolto.Tests.KuldemenyekPartnerek;
 using Cimiratkitolto.Tests.Logic;
 using Xunit;
 
-namespace Cimiratkitolto.Tests.Jobs9d
+namespace Cimiratkitolto.Tests.NemzetkoziKuldemenyekPartnerek
 {
     /// <summary>
     /// C9 international: NemzetkoziKuldemenyListaViewModel.JegyzekLezarasExecute (IsLezarhato, Lezar, then

@@ -6,7 +6,7 @@ using Cimiratkitolto.Model;
 using Cimiratkitolto.Tests.Logic;
 using Xunit;
 
-namespace Cimiratkitolto.Tests.Jobs9c
+namespace Cimiratkitolto.Tests.BelepesBeallitasokKereses
 {
     /// <summary>
     /// G1–G6: the settings pages save through BeallitasokManager as their view models do (AlapbeallitasokWizardModel,

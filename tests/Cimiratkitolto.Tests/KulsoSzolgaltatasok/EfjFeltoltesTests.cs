@@ -11,7 +11,7 @@ using Cimiratkitolto.Model;
 using Cimiratkitolto.Tests.Logic;
 using Xunit;
 
-namespace Cimiratkitolto.Tests.Jobs10
+namespace Cimiratkitolto.Tests.KulsoSzolgaltatasok
 {
     public class EfjFeltoltesTests : System.IDisposable
     {

@@ -11,7 +11,7 @@ using Cimiratkitolto.Tests.Logic;
 using Xunit;
 using static Cimiratkitolto.Logic.ImportHelper;
 
-namespace Cimiratkitolto.Tests.Jobs9d
+namespace Cimiratkitolto.Tests.NemzetkoziKuldemenyekPartnerek
 {
     /// <summary>
     /// C12/C13 international: export as ucNemzetkoziKuldemenyExpImp (export mode) runs it (a row per item,

@@ -9,7 +9,7 @@ using Cimiratkitolto.Model;
 using Cimiratkitolto.Tests.Logic;
 using Xunit;
 
-namespace Cimiratkitolto.Tests.Jobs9b
+namespace Cimiratkitolto.Tests.KuldemenyekPartnerek
 {
     /// <summary>
     /// C9 with the "Adathordozo" channel: the list is closed as KuldemenyListaViewModel.JegyzekLezarasExecute

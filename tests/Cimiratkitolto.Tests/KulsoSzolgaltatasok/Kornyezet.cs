@@ -1,4 +1,4 @@
-// Shared by the issue-10 job tests: the SMTP receiver (on a free loopback port) and the update web service replacement
+// Shared by the tests against the outside-service replacements: the SMTP receiver (on a free loopback port) and the update web service replacement
 // (where the test app.config's appSettings point the program), each started once per test run, and the SMTP settings
 // rows written as the settings view model writes them.
 using System;
@@ -14,14 +14,14 @@ using MimeKit;
 using SmtpReceiver;
 using UpdateService;
 
-namespace Cimiratkitolto.Tests.Jobs10
+namespace Cimiratkitolto.Tests.KulsoSzolgaltatasok
 {
     internal static class Kornyezet
     {
         public const string SmtpFelhasznalo = "cik@ceg.test";
         public const string SmtpJelszo = "smtp-titok";
 
-        public static readonly string Mappa = Path.Combine(Path.GetTempPath(), "jobs10_" + Guid.NewGuid().ToString("N"));
+        public static readonly string Mappa = Path.Combine(Path.GetTempPath(), "kornyezet_" + Guid.NewGuid().ToString("N"));
         public static readonly string LevelMappa = Path.Combine(Mappa, "levelek");
         public static readonly string FrissitoMappa = Path.Combine(Mappa, "frissito");
         public static readonly string FeltoltesMappa = Path.Combine(Mappa, "frissito", "efj");

@@ -10,7 +10,7 @@ using Cimiratkitolto.Model;
 using Cimiratkitolto.Tests.Logic;
 using Xunit;
 
-namespace Cimiratkitolto.Tests.Jobs9b
+namespace Cimiratkitolto.Tests.KuldemenyekPartnerek
 {
     /// <summary>
     /// D3 domestic: export as ucPartnerTorzsExpImpViewModel runs it (column order saved, PartnerAdatok,

@@ -11,7 +11,7 @@ using Cimiratkitolto.Model;
 using Cimiratkitolto.Tests.Logic;
 using Xunit;
 
-namespace Cimiratkitolto.Tests.Jobs9c
+namespace Cimiratkitolto.Tests.BelepesBeallitasokKereses
 {
     /// <summary>
     /// E1 (KeresesViewModel.Kereses with the simple and the detailed panel's condition), E2 (LezartFeladoJegyzekListaViewModel:

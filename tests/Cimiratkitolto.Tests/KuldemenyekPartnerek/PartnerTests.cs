@@ -9,7 +9,7 @@ using Cimiratkitolto.Tests.Logic;
 using Xunit;
 using GuiEllenorzes = Cimiratkitolto.Gui.PartnerEllenorzes;
 
-namespace Cimiratkitolto.Tests.Jobs9b
+namespace Cimiratkitolto.Tests.KuldemenyekPartnerek
 {
     /// <summary>
     /// D1/D2: partners and addresses as ucPartnerekViewModel / ucNemzetkoziPartnerekViewModel save them

@@ -8,7 +8,7 @@ using Cimiratkitolto.Tests.Logic;
 using ClsStr1;
 using Xunit;
 
-namespace Cimiratkitolto.Tests.Jobs9c
+namespace Cimiratkitolto.Tests.BelepesBeallitasokKereses
 {
     /// <summary>
     /// F1: Dijlekerdezes1ViewModel / NemzetkoziDijlekerdezesViewModel list the agreements of the chosen date, wrap

@@ -10,7 +10,7 @@ using Cimiratkitolto.Model;
 using Cimiratkitolto.Tests.Logic;
 using Xunit;
 
-namespace Cimiratkitolto.Tests.Jobs10
+namespace Cimiratkitolto.Tests.KulsoSzolgaltatasok
 {
     public class SmtpTesztLevelTests : System.IDisposable
     {

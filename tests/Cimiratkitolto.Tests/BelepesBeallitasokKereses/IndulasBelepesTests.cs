@@ -9,7 +9,7 @@ using Cimiratkitolto.Model;
 using Cimiratkitolto.Tests.Logic;
 using Xunit;
 
-namespace Cimiratkitolto.Tests.Jobs9c
+namespace Cimiratkitolto.Tests.BelepesBeallitasokKereses
 {
     /// <summary>
     /// A1 (App.OnStartup), A2 (LoginViewModel.Login, then App.LoginSuccessful) and A5 (ucJelszoViewModel,
