@@ -1142,7 +1142,7 @@ public class UpdateGlobalResponse
 }
 
 // The body wrappers and message contracts below complete the svcutil output above for the
-// operations of CIKOnlineUpdaterService (CIKOnlineUpdater0.cs) that had none.
+// operations of CIKOnlineUpdaterService (CIKOnlineUpdaterService.cs) that had none.
 
 [System.CodeDom.Compiler.GeneratedCodeAttribute("svcutil", "4.8.3928.0")]
 [System.SerializableAttribute()]

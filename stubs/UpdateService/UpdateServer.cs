@@ -1,5 +1,5 @@
 // Replacement for the outside update web service "CIKOnlineUpdaterService" (a stand-in), written from the Logic's client
-// contracts (CIKOnlineUpdater0.cs, Reference.cs). On 127.0.0.1 it answers the SOAP 1.2 / WS-Addressing 1.0 requests of
+// contracts (CIKOnlineUpdaterService.cs, Reference.cs). On 127.0.0.1 it answers the SOAP 1.2 / WS-Addressing 1.0 requests of
 // CIKOnlineUpdaterServiceClient (POST) and serves its folder's files over HTTP GET/HEAD for DownloadManager, both behind
 // HTTP Basic auth (wrong or missing → 401). The answers come from the folder:
 //   torzs/CIK_<SAPVevoKod>_*        shallUpdateTorzs, UpdateTorzs (TaskId = file name); its key in torzs/<file>.ckk is
