@@ -330,17 +330,17 @@ namespace Cimiratkitolto.Logic
         {
             // These codes map to fixed localization keys and do not depend on the database list.
             // Any other code gives an empty string.
-            switch (dokumentumTipus)
+            switch ((NemzetkoziKuldemenyDokumentumEntity.DokumentumTipusok)dokumentumTipus)
             {
-                case 325:
+                case NemzetkoziKuldemenyDokumentumEntity.DokumentumTipusok.ProformaSzamla:
                     return Lokalizacio.Instance.GetUIString("DOKUMENTUMTIPUS_PROFORMASZAMLA");
-                case 380:
+                case NemzetkoziKuldemenyDokumentumEntity.DokumentumTipusok.KereskedelmiSzamla:
                     return Lokalizacio.Instance.GetUIString("DOKUMENTUMTIPUS_KERESKEDELMISZAMLA");
-                case 811:
+                case NemzetkoziKuldemenyDokumentumEntity.DokumentumTipusok.KiviteliEngedely:
                     return Lokalizacio.Instance.GetUIString("DOKUMENTUMTIPUS_KIVITELIENGEDELY");
-                case 861:
+                case NemzetkoziKuldemenyDokumentumEntity.DokumentumTipusok.SzarmazasiTanusitvany:
                     return Lokalizacio.Instance.GetUIString("DOKUMENTUMTIPUS_SZARMAZASITANUSITVANY");
-                case 911:
+                case NemzetkoziKuldemenyDokumentumEntity.DokumentumTipusok.BehozataliEngedely:
                     return Lokalizacio.Instance.GetUIString("DOKUMENTUMTIPUS_BEHOZATALIENGEDELY");
                 default:
                     return "";

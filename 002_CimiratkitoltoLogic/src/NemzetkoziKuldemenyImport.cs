@@ -743,19 +743,19 @@ namespace Cimiratkitolto.Logic
                 switch (dokumentumNev)
                 {
                     case "325":
-                        kkd.DokumentumTipus = 325;
+                        kkd.DokumentumTipus = (int)NemzetkoziKuldemenyDokumentumEntity.DokumentumTipusok.ProformaSzamla;
                         break;
                     case "380":
-                        kkd.DokumentumTipus = 380;
+                        kkd.DokumentumTipus = (int)NemzetkoziKuldemenyDokumentumEntity.DokumentumTipusok.KereskedelmiSzamla;
                         break;
                     case "811":
-                        kkd.DokumentumTipus = 811;
+                        kkd.DokumentumTipus = (int)NemzetkoziKuldemenyDokumentumEntity.DokumentumTipusok.KiviteliEngedely;
                         break;
                     case "861":
-                        kkd.DokumentumTipus = 861;
+                        kkd.DokumentumTipus = (int)NemzetkoziKuldemenyDokumentumEntity.DokumentumTipusok.SzarmazasiTanusitvany;
                         break;
                     case "911":
-                        kkd.DokumentumTipus = 911;
+                        kkd.DokumentumTipus = (int)NemzetkoziKuldemenyDokumentumEntity.DokumentumTipusok.BehozataliEngedely;
                         break;
                 }
                 kkds.Add(kkd);

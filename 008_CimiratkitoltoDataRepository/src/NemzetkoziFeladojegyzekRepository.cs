@@ -42,7 +42,7 @@ namespace Cimiratkitolto.DataRepository
         /// </summary>
         public NemzetkoziFeladojegyzekEntity GetNyitottFeladojegyzek(bool pIsLehivasos)
         {
-            return _jegyzekRepo.FirstOrDefault(f => f.Allapot == 0 && f.IsLehivasos == pIsLehivasos, f => f.Megallapodas, f => f.Kuldemenyek);
+            return _jegyzekRepo.FirstOrDefault(f => f.Allapot == (int)FeladojegyzekAllapot.Nyitott && f.IsLehivasos == pIsLehivasos, f => f.Megallapodas, f => f.Kuldemenyek);
         }
 
         /// <summary>
@@ -50,7 +50,7 @@ namespace Cimiratkitolto.DataRepository
         /// </summary>
         public bool VanNyitottFeladojegyzek()
         {
-            return _jegyzekRepo.FirstOrDefault(f => f.Allapot == 0) != null;
+            return _jegyzekRepo.FirstOrDefault(f => f.Allapot == (int)FeladojegyzekAllapot.Nyitott) != null;
         }
 
         public IList<NemzetkoziFeladojegyzekEntity> GetJegyzekek(FeladojegyzekAllapot allapot)

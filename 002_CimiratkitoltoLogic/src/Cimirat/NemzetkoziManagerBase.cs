@@ -299,10 +299,10 @@ namespace Cimiratkitolto.Logic.Cimirat
 
                 foreach (NemzetkoziKuldemenyDokumentum kuldemenyDokumentum in nemzetkoziKuldemeny.NemzetkoziKuldemenyDokumentumok)
                 {
-                    switch (kuldemenyDokumentum.DokumentumTipus)
+                    switch ((NemzetkoziKuldemenyDokumentumEntity.DokumentumTipusok)kuldemenyDokumentum.DokumentumTipus)
                     {
-                        case 811: //engedélykérelem
-                        case 911: //egyéb
+                        case NemzetkoziKuldemenyDokumentumEntity.DokumentumTipusok.KiviteliEngedely: //engedélykérelem
+                        case NemzetkoziKuldemenyDokumentumEntity.DokumentumTipusok.BehozataliEngedely: //egyéb
                             nemzetkoziItem.DokumentumTipusEngedely = "X";
                             if (nemzetkoziItem.DokumentumEngedely1 == "")
                             {
@@ -313,7 +313,7 @@ namespace Cimiratkitolto.Logic.Cimirat
                                 nemzetkoziItem.DokumentumEngedely2 = kuldemenyDokumentum.DokumentumAzonositoSzam;
                             }
                             break;
-                        case 861:
+                        case NemzetkoziKuldemenyDokumentumEntity.DokumentumTipusok.SzarmazasiTanusitvany:
                             nemzetkoziItem.DokumentumTipusBizonyitvany = "X";
                             if (nemzetkoziItem.DokumentumBizonyitvany1 == "")
                             {
@@ -324,8 +324,8 @@ namespace Cimiratkitolto.Logic.Cimirat
                                 nemzetkoziItem.DokumentumBizonyitvany2 = kuldemenyDokumentum.DokumentumAzonositoSzam;
                             }
                             break;
-                        case 325:
-                        case 380:
+                        case NemzetkoziKuldemenyDokumentumEntity.DokumentumTipusok.ProformaSzamla:
+                        case NemzetkoziKuldemenyDokumentumEntity.DokumentumTipusok.KereskedelmiSzamla:
                             nemzetkoziItem.DokumentumTipusSzamla = "X";
                             if (nemzetkoziItem.DokumentumSzamla1 == "")
                             {

@@ -24,12 +24,12 @@ namespace ceTe.BelleTor.Printing
 			int x;
 			// Both offsets are subtracted from every position below, so alignment is measured
 			// against the paper edge rather than the printable area.
-			int offsetX = msvcrt.GetDeviceCaps(printJobPage.Hdc, 112);
-			int offsetY = msvcrt.GetDeviceCaps(printJobPage.Hdc, 113);
+			int offsetX = msvcrt.GetDeviceCaps(printJobPage.Hdc, (int)msvcrt.DeviceCapabilityIndex.PHYSICALOFFSETX);
+			int offsetY = msvcrt.GetDeviceCaps(printJobPage.Hdc, (int)msvcrt.DeviceCapabilityIndex.PHYSICALOFFSETY);
 			// PDF sizes are in points, 72 per inch. For example, a 612-point-wide page at 600
 			// pixels per inch gives 612 * 600 / 72 = 5100 pixels. The cast truncates any fraction.
-			int width = (int)(printJobPage.InputPdfPage.Width * (double)msvcrt.GetDeviceCaps(printJobPage.Hdc, 88) / (double)72);
-			int height = (int)(printJobPage.InputPdfPage.Height * (double)msvcrt.GetDeviceCaps(printJobPage.Hdc, 90) / (double)72);
+			int width = (int)(printJobPage.InputPdfPage.Width * (double)msvcrt.GetDeviceCaps(printJobPage.Hdc, (int)msvcrt.DeviceCapabilityIndex.LOGPIXELSX) / (double)72);
+			int height = (int)(printJobPage.InputPdfPage.Height * (double)msvcrt.GetDeviceCaps(printJobPage.Hdc, (int)msvcrt.DeviceCapabilityIndex.LOGPIXELSY) / (double)72);
 			switch (printJobPage.InheritedHorizontalAlign)
 			{
 				case HorizontalAlign.Left:
@@ -96,10 +96,10 @@ namespace ceTe.BelleTor.Printing
 			int x;
 			int height;
 			int width;
-			int offsetX = msvcrt.GetDeviceCaps(printJobPage.Hdc, 112);
-			int offsetY = msvcrt.GetDeviceCaps(printJobPage.Hdc, 113);
-			width = (int)(printJobPage.InputPdfPage.Height * (double)msvcrt.GetDeviceCaps(printJobPage.Hdc, 88) / (double)72);
-			height = (int)(printJobPage.InputPdfPage.Width * (double)msvcrt.GetDeviceCaps(printJobPage.Hdc, 90) / (double)72);
+			int offsetX = msvcrt.GetDeviceCaps(printJobPage.Hdc, (int)msvcrt.DeviceCapabilityIndex.PHYSICALOFFSETX);
+			int offsetY = msvcrt.GetDeviceCaps(printJobPage.Hdc, (int)msvcrt.DeviceCapabilityIndex.PHYSICALOFFSETY);
+			width = (int)(printJobPage.InputPdfPage.Height * (double)msvcrt.GetDeviceCaps(printJobPage.Hdc, (int)msvcrt.DeviceCapabilityIndex.LOGPIXELSX) / (double)72);
+			height = (int)(printJobPage.InputPdfPage.Width * (double)msvcrt.GetDeviceCaps(printJobPage.Hdc, (int)msvcrt.DeviceCapabilityIndex.LOGPIXELSY) / (double)72);
 			switch (printJobPage.InheritedHorizontalAlign)
 			{
 				case HorizontalAlign.Left:
@@ -157,8 +157,8 @@ namespace ceTe.BelleTor.Printing
 		internal override unsafe void Print(PrintJobPage printJobPage)
 		{
 			int paperHeight;
-			int paperWidth = msvcrt.GetDeviceCaps(printJobPage.Hdc, 110);
-			paperHeight = msvcrt.GetDeviceCaps(printJobPage.Hdc, 111);
+			int paperWidth = msvcrt.GetDeviceCaps(printJobPage.Hdc, (int)msvcrt.DeviceCapabilityIndex.PHYSICALWIDTH);
+			paperHeight = msvcrt.GetDeviceCaps(printJobPage.Hdc, (int)msvcrt.DeviceCapabilityIndex.PHYSICALHEIGHT);
 			switch (printJobPage.InheritedOrientation.Type)
 			{
 				// Any orientation type not listed is handled as Portrait.

@@ -67,11 +67,10 @@ namespace ceTe.BelleTor.Printing
         /// </summary>
         unsafe internal override void Print(PrintJobPage printJobPage)
         {
-            // GetDeviceCaps is called with raw index values; both results are device units, and
-            // only their relative size is used below to tell whether the printable area is taller
-            // or wider.
-            Int32 printableHeight = msvcrt.GetDeviceCaps(printJobPage.Hdc, 110);
-            Int32 printableWidth = msvcrt.GetDeviceCaps(printJobPage.Hdc, 111);
+            // Both results (the physical page width and height) are device units, and only their
+            // relative size is used below to tell whether the printable area is taller or wider.
+            Int32 printableHeight = msvcrt.GetDeviceCaps(printJobPage.Hdc, (int)msvcrt.DeviceCapabilityIndex.PHYSICALWIDTH);
+            Int32 printableWidth = msvcrt.GetDeviceCaps(printJobPage.Hdc, (int)msvcrt.DeviceCapabilityIndex.PHYSICALHEIGHT);
 
             OrientationType o = printJobPage.InheritedOrientation.Type;
 
