@@ -110,8 +110,7 @@ internal static unsafe class NativeMethods
     /// <summary>A value of the document's information dictionary, such as "Title".</summary>
     internal static string GetMetaText(void* document, string tag)
     {
-        string value = SpoolDevice.FromHandle<SpoolDevice.Document>(document).Pdf.Info.Elements.GetString("/" + tag);
-        return value;
+        return SpoolDevice.FromHandle<SpoolDevice.Document>(document).Pdf.Info.Elements.GetString("/" + tag);
     }
 
     internal static string GetDefaultPrinterName()

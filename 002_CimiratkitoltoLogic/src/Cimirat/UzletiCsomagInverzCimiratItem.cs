@@ -17,19 +17,19 @@ namespace Cimiratkitolto.Logic.Cimirat
         public string Ertek
         {
             get => GetProperty(nameof(Ertek)) as string;
-            set => SetProperty(nameof(Ertek), (object)value);
+            set => SetProperty(nameof(Ertek), value);
         }
 
         public string FeOsszeg
         {
             get => GetProperty(nameof(FeOsszeg)) as string;
-            set => SetProperty(nameof(FeOsszeg), (object)value);
+            set => SetProperty(nameof(FeOsszeg), value);
         }
 
         public string FeladoSzamlaszam
         {
             get => GetProperty(nameof(FeladoSzamlaszam)) as string;
-            set => SetProperty(nameof(FeladoSzamlaszam), (object)value);
+            set => SetProperty(nameof(FeladoSzamlaszam), value);
         }
 
         /// <summary>
@@ -39,31 +39,31 @@ namespace Cimiratkitolto.Logic.Cimirat
         public bool IsInverz
         {
             get => (bool)GetProperty(nameof(IsInverz));
-            set => SetProperty(nameof(IsInverz), (object)value);
+            set => SetProperty(nameof(IsInverz), value);
         }
 
         public bool IsNetCsomag
         {
             get => (bool)GetProperty(nameof(IsNetCsomag));
-            set => SetProperty(nameof(IsNetCsomag), (object)value);
+            set => SetProperty(nameof(IsNetCsomag), value);
         }
 
         public string MeretX
         {
             get => GetProperty(nameof(MeretX)) as string;
-            set => SetProperty(nameof(MeretX), (object)value);
+            set => SetProperty(nameof(MeretX), value);
         }
 
         public string MeretY
         {
             get => GetProperty(nameof(MeretY)) as string;
-            set => SetProperty(nameof(MeretY), (object)value);
+            set => SetProperty(nameof(MeretY), value);
         }
 
         public string MeretZ
         {
             get => GetProperty(nameof(MeretZ)) as string;
-            set => SetProperty(nameof(MeretZ), (object)value);
+            set => SetProperty(nameof(MeretZ), value);
         }
 
         /// <summary>
@@ -73,19 +73,19 @@ namespace Cimiratkitolto.Logic.Cimirat
         public string MeretStr
         {
             get => GetProperty(nameof(MeretStr)) as string;
-            set => SetProperty(nameof(MeretStr), (object)value);
+            set => SetProperty(nameof(MeretStr), value);
         }
 
         public string HtmlTajekoztato
         {
             get => GetProperty(nameof(HtmlTajekoztato)) as string;
-            set => SetProperty(nameof(HtmlTajekoztato), (object)value);
+            set => SetProperty(nameof(HtmlTajekoztato), value);
         }
 
         public string Hulladek
         {
             get => GetProperty(nameof(Hulladek)) as string;
-            set => SetProperty(nameof(Hulladek), (object)value);
+            set => SetProperty(nameof(Hulladek), value);
         }
     }
 }

@@ -183,7 +183,6 @@ namespace Cimiratkitolto.Logic.Cimirat
             pItem.CimzettTelepulesNev = pKuldemeny.IsInverz ? pKuldemeny.Feladojegyzek.FeladoTelepules : pKuldemeny.CimzettTelepules;
             pItem.FeladoCimhely = pKuldemeny.IsInverz ? pKuldemeny.CimzettCimMegjegyzesNelkul : pKuldemeny.Feladojegyzek.FeladoTeljeKozelebbiCim;
 
-            var pItem1 = pItem;
             string str1;
             if (!pKuldemeny.IsInverz)
             {
@@ -191,14 +190,12 @@ namespace Cimiratkitolto.Logic.Cimirat
             }
             else
             {
-                string str2 = "{0} - {1}";
-
                 // An inverse label shows a validity range running 90 days from the posting date,
                 // for example "<posting date> - <posting date + 90 days>" in short date form.
-                str1 = string.Format(str2, (object)pKuldemeny.Feladojegyzek.Feladas.ToShortDateString(), (object)new DateTime(pKuldemeny.Feladojegyzek.Feladas.AddDays(90.0).Ticks).ToShortDateString());
+                str1 = string.Format("{0} - {1}", pKuldemeny.Feladojegyzek.Feladas.ToShortDateString(), pKuldemeny.Feladojegyzek.Feladas.AddDays(90.0).ToShortDateString());
             }
 
-            pItem1.FeladasDatuma = str1;
+            pItem.FeladasDatuma = str1;
             pItem.Ertek = pKuldemeny.Ertek.ToString();
             pItem.FeOsszeg = "";
             pItem.FeladoEmail = this._cimiratBeallitasok.bEmail ? (pKuldemeny.IsInverz ? pKuldemeny.CimzettEmail : pKuldemeny.Feladojegyzek.FeladoEmail) : string.Empty;
@@ -211,7 +208,7 @@ namespace Cimiratkitolto.Logic.Cimirat
             pItem.FelvevoHely = string.Equals(pKuldemeny.Feladojegyzek.FelvevoHelyIrsz, "0000") ? "Bárhol felvehető" : pKuldemeny.Feladojegyzek.FelvevoHelyMegnevezes;
             // Fixnap is expected as yyyyMMdd, for example "20240315" becomes "2024.03.15". A
             // shorter non-empty value throws ArgumentOutOfRangeException.
-            pItem.Fixnap = string.IsNullOrEmpty(pKuldemeny.Fixnap) ? "" : string.Format("Kézbesítés dátuma: {0}.{1}.{2}", (object)pKuldemeny.Fixnap.Substring(0, 4), (object)pKuldemeny.Fixnap.Substring(4, 2), (object)pKuldemeny.Fixnap.Substring(6, 2));
+            pItem.Fixnap = string.IsNullOrEmpty(pKuldemeny.Fixnap) ? "" : string.Format("Kézbesítés dátuma: {0}.{1}.{2}", pKuldemeny.Fixnap.Substring(0, 4), pKuldemeny.Fixnap.Substring(4, 2), pKuldemeny.Fixnap.Substring(6, 2));
             pItem.ImagesPath = "";
             pItem.QrKod = QrKodGenerator.GetQrCodeImage(pKuldemeny);
             pItem.Megjegyzes = pKuldemeny.IsInverz ? string.Empty : pKuldemeny.Megjegyzes;
@@ -225,12 +222,12 @@ namespace Cimiratkitolto.Logic.Cimirat
             // The value mark is set when either the cash-on-delivery amount (or the fee-increased
             // amount, when that applies) exceeds its limit, or the declared value exceeds its
             // limit. Equal to the limit does not count.
-            pItem.IsV = ((pKuldemeny.IsFizDijalNoveltUv ? pKuldemeny.FizDijjalNoveltUv : pKuldemeny.Utanvetel) > (Decimal)num4 || pKuldemeny.Ertek > (Decimal)num3);
+            pItem.IsV = ((pKuldemeny.IsFizDijalNoveltUv ? pKuldemeny.FizDijjalNoveltUv : pKuldemeny.Utanvetel) > num4 || pKuldemeny.Ertek > num3);
             pItem.IsSzallitmany = pKuldemeny.IsSzallitmanyKezelet;
             pItem.KezbHely = pKuldemeny.KezbHely;
             // The total to collect is the recipient-pays fee plus the cash-on-delivery amount.
             // Example: a fee of 1200 and cash on delivery of 5000 gives "6200".
-            pItem.KfOsszeg = string.Format("{0}", (object)(num1 + (pKuldemeny.IsFizDijalNoveltUv ? pKuldemeny.FizDijjalNoveltUv : pKuldemeny.Utanvetel)));
+            pItem.KfOsszeg = string.Format("{0}", num1 + (pKuldemeny.IsFizDijalNoveltUv ? pKuldemeny.FizDijjalNoveltUv : pKuldemeny.Utanvetel));
             pItem.KuldAzon = pKuldemeny.Azonosito;
             // IDs longer than 13 characters are split for printing. The first 13 characters get
             // spaces at positions 2 and 6, for example "AB1234567890H" becomes "AB 123 4567890H".
@@ -246,12 +243,12 @@ namespace Cimiratkitolto.Logic.Cimirat
             // This prints "<consignment ID> <counter>/<total>" using the counter as it stands
             // before it is advanced further down. The VezerId must be present in the table built
             // from the list.
-            pItem.SzallitmanyText = pKuldemeny.VezerId > 0L ? string.Format("{0} {1}/{2}", (object)this._szallitmanyAdatok[pKuldemeny.VezerId].VezerAzon, (object)this._szallitmanyAdatok[pKuldemeny.VezerId].Szamlalo, (object)this._szallitmanyAdatok[pKuldemeny.VezerId].KuldemenyekSzama) : string.Empty;
+            pItem.SzallitmanyText = pKuldemeny.VezerId > 0L ? string.Format("{0} {1}/{2}", this._szallitmanyAdatok[pKuldemeny.VezerId].VezerAzon, this._szallitmanyAdatok[pKuldemeny.VezerId].Szamlalo, this._szallitmanyAdatok[pKuldemeny.VezerId].KuldemenyekSzama) : string.Empty;
             pItem.Tomeg = pKuldemeny.IsInverz ? string.Empty : pKuldemeny.Tomeg.ToString();
             pItem.UgyfelAdat1 = this._cimiratBeallitasok.bUgyfeladat1 ? pKuldemeny.UgyfelAdat1 : string.Empty;
             pItem.UgyfelAdat2 = this._cimiratBeallitasok.bUgyfeladat2 ? pKuldemeny.UgyfelAdat2 : string.Empty;
             pItem.UvOsszeg = pKuldemeny.IsFizDijalNoveltUv ? pKuldemeny.FizDijjalNoveltUv.ToString() : pKuldemeny.Utanvetel.ToString();
-            pItem.VevoKod = string.Format("{0} Vevőkód: {1}", (object)FelhasznaloEntity.AktualisFelhasznalo.FelhasznaloNev, (object)FelhasznaloEntity.AktualisFelhasznalo.Azonosito);
+            pItem.VevoKod = string.Format("{0} Vevőkód: {1}", FelhasznaloEntity.AktualisFelhasznalo.FelhasznaloNev, FelhasznaloEntity.AktualisFelhasznalo.Azonosito);
             pItem.IdoAblak = pKuldemeny.Idoablak ?? string.Empty;
             pItem.FeladoSzamlaszam = pKuldemeny.IsInverz ? string.Empty : pKuldemeny.Feladojegyzek.Szamlaszam;
             pItem.MeretX = pKuldemeny.MeretX.ToString();

@@ -16,127 +16,127 @@ namespace Cimiratkitolto.Logic.Cimirat
         public string FelvevoHely
         {
             get => GetProperty(nameof(FelvevoHely)) as string;
-            set => SetProperty(nameof(FelvevoHely), (object)value);
+            set => SetProperty(nameof(FelvevoHely), value);
         }
 
         public string Fixnap
         {
             get => GetProperty(nameof(Fixnap)) as string;
-            set => SetProperty(nameof(Fixnap), (object)value);
+            set => SetProperty(nameof(Fixnap), value);
         }
 
         public string IdoablakKezd
         {
             get => GetProperty(nameof(IdoablakKezd)) as string;
-            set => SetProperty(nameof(IdoablakKezd), (object)value);
+            set => SetProperty(nameof(IdoablakKezd), value);
         }
 
         public string IdoablakVeg
         {
             get => GetProperty(nameof(IdoablakVeg)) as string;
-            set => SetProperty(nameof(IdoablakVeg), (object)value);
+            set => SetProperty(nameof(IdoablakVeg), value);
         }
 
         public string FeladasDatuma
         {
             get => GetProperty(nameof(FeladasDatuma)) as string;
-            set => SetProperty(nameof(FeladasDatuma), (object)value);
+            set => SetProperty(nameof(FeladasDatuma), value);
         }
 
         public string VevoKod
         {
             get => GetProperty(nameof(VevoKod)) as string;
-            set => SetProperty(nameof(VevoKod), (object)value);
+            set => SetProperty(nameof(VevoKod), value);
         }
 
         public string UvOsszeg
         {
             get => GetProperty(nameof(UvOsszeg)) as string;
-            set => SetProperty(nameof(UvOsszeg), (object)value);
+            set => SetProperty(nameof(UvOsszeg), value);
         }
 
         public string KezbHely
         {
             get => GetProperty(nameof(KezbHely)) as string;
-            set => SetProperty(nameof(KezbHely), (object)value);
+            set => SetProperty(nameof(KezbHely), value);
         }
 
         public string CimzettFizet
         {
             get => GetProperty(nameof(CimzettFizet)) as string;
-            set => SetProperty(nameof(CimzettFizet), (object)value);
+            set => SetProperty(nameof(CimzettFizet), value);
         }
 
         public string Tomeg
         {
             get => GetProperty(nameof(Tomeg)) as string;
-            set => SetProperty(nameof(Tomeg), (object)value);
+            set => SetProperty(nameof(Tomeg), value);
         }
 
         public string KfOsszeg
         {
             get => GetProperty(nameof(KfOsszeg)) as string;
-            set => SetProperty(nameof(KfOsszeg), (object)value);
+            set => SetProperty(nameof(KfOsszeg), value);
         }
 
         public string PartnerKod
         {
             get => GetProperty(nameof(PartnerKod)) as string;
-            set => SetProperty(nameof(PartnerKod), (object)value);
+            set => SetProperty(nameof(PartnerKod), value);
         }
 
         public string DokAzon
         {
             get => GetProperty(nameof(DokAzon)) as string;
-            set => SetProperty(nameof(DokAzon), (object)value);
+            set => SetProperty(nameof(DokAzon), value);
         }
 
         public string DokAzonBontott
         {
             get => GetProperty(nameof(DokAzonBontott)) as string;
-            set => SetProperty(nameof(DokAzonBontott), (object)value);
+            set => SetProperty(nameof(DokAzonBontott), value);
         }
 
         public string KuldAzon
         {
             get => GetProperty(nameof(KuldAzon)) as string;
-            set => SetProperty(nameof(KuldAzon), (object)value);
+            set => SetProperty(nameof(KuldAzon), value);
         }
 
         public string KuldAzonBontott1
         {
             get => GetProperty(nameof(KuldAzonBontott1)) as string;
-            set => SetProperty(nameof(KuldAzonBontott1), (object)value);
+            set => SetProperty(nameof(KuldAzonBontott1), value);
         }
 
         public string KuldAzonBontott2
         {
             get => GetProperty(nameof(KuldAzonBontott2)) as string;
-            set => SetProperty(nameof(KuldAzonBontott2), (object)value);
+            set => SetProperty(nameof(KuldAzonBontott2), value);
         }
 
         public string CimzettNev
         {
             get => GetProperty(nameof(CimzettNev)) as string;
-            set => SetProperty(nameof(CimzettNev), (object)value);
+            set => SetProperty(nameof(CimzettNev), value);
         }
 
         public string CimzettTelepulesNev
         {
             get => GetProperty(nameof(CimzettTelepulesNev)) as string;
-            set => SetProperty(nameof(CimzettTelepulesNev), (object)value);
+            set => SetProperty(nameof(CimzettTelepulesNev), value);
         }
 
         public string CimzettCim
         {
             get => GetProperty(nameof(CimzettCim)) as string;
-            set => SetProperty(nameof(CimzettCim), (object)value);
+            set => SetProperty(nameof(CimzettCim), value);
         }
 
         public string CimzettIrsz
         {
             get => GetProperty(nameof(CimzettIrsz)) as string;
-            set => SetProperty(nameof(CimzettIrsz), (object)value);
+            set => SetProperty(nameof(CimzettIrsz), value);
         }
 
         /// <summary>
@@ -152,25 +152,25 @@ namespace Cimiratkitolto.Logic.Cimirat
         public string CimzettEmail
         {
             get => GetProperty(nameof(CimzettEmail)) as string;
-            set => SetProperty(nameof(CimzettEmail), (object)value);
+            set => SetProperty(nameof(CimzettEmail), value);
         }
 
         public string Alapcsomag
         {
             get => GetProperty(nameof(Alapcsomag)) as string;
-            set => SetProperty(nameof(Alapcsomag), (object)value);
+            set => SetProperty(nameof(Alapcsomag), value);
         }
 
         public string UgyfelAdat1
         {
             get => GetProperty(nameof(UgyfelAdat1)) as string;
-            set => SetProperty(nameof(UgyfelAdat1), (object)value);
+            set => SetProperty(nameof(UgyfelAdat1), value);
         }
 
         public string UgyfelAdat2
         {
             get => GetProperty(nameof(UgyfelAdat2)) as string;
-            set => SetProperty(nameof(UgyfelAdat2), (object)value);
+            set => SetProperty(nameof(UgyfelAdat2), value);
         }
 
         /// <summary>
@@ -180,37 +180,37 @@ namespace Cimiratkitolto.Logic.Cimirat
         public bool IsPostaSzolgalati
         {
             get => (bool)GetProperty(nameof(IsPostaSzolgalati));
-            set => SetProperty(nameof(IsPostaSzolgalati), (object)value);
+            set => SetProperty(nameof(IsPostaSzolgalati), value);
         }
 
         public bool IsSzallitmany
         {
             get => (bool)GetProperty(nameof(IsSzallitmany));
-            set => SetProperty(nameof(IsSzallitmany), (object)value);
+            set => SetProperty(nameof(IsSzallitmany), value);
         }
 
         public string SzallitmanyText
         {
             get => GetProperty(nameof(SzallitmanyText)) as string;
-            set => SetProperty(nameof(SzallitmanyText), (object)value);
+            set => SetProperty(nameof(SzallitmanyText), value);
         }
 
         public bool IsExtra
         {
             get => (bool)GetProperty(nameof(IsExtra));
-            set => SetProperty(nameof(IsExtra), (object)value);
+            set => SetProperty(nameof(IsExtra), value);
         }
 
         public string FeladoNev
         {
             get => GetProperty(nameof(FeladoNev)) as string;
-            set => SetProperty(nameof(FeladoNev), (object)value);
+            set => SetProperty(nameof(FeladoNev), value);
         }
 
         public string FeladoTelepules
         {
             get => GetProperty(nameof(FeladoTelepules)) as string;
-            set => SetProperty(nameof(FeladoTelepules), (object)value);
+            set => SetProperty(nameof(FeladoTelepules), value);
         }
 
         /// <summary>
@@ -220,37 +220,37 @@ namespace Cimiratkitolto.Logic.Cimirat
         public int BalEtikett
         {
             get => (int)GetProperty(nameof(BalEtikett));
-            set => SetProperty(nameof(BalEtikett), (object)value);
+            set => SetProperty(nameof(BalEtikett), value);
         }
 
         public string BalEtikettText
         {
             get => (string)GetProperty(nameof(BalEtikettText));
-            set => SetProperty(nameof(BalEtikettText), (object)value);
+            set => SetProperty(nameof(BalEtikettText), value);
         }
 
         public int JobbEtikett
         {
             get => (int)GetProperty(nameof(JobbEtikett));
-            set => SetProperty(nameof(JobbEtikett), (object)value);
+            set => SetProperty(nameof(JobbEtikett), value);
         }
 
         public string JobbEtikettText
         {
             get => (string)GetProperty(nameof(JobbEtikettText));
-            set => SetProperty(nameof(JobbEtikettText), (object)value);
+            set => SetProperty(nameof(JobbEtikettText), value);
         }
 
         public string FeladoCimhely
         {
             get => GetProperty(nameof(FeladoCimhely)) as string;
-            set => SetProperty(nameof(FeladoCimhely), (object)value);
+            set => SetProperty(nameof(FeladoCimhely), value);
         }
 
         public string FeladoIrsz
         {
             get => GetProperty(nameof(FeladoIrsz)) as string;
-            set => SetProperty(nameof(FeladoIrsz), (object)value);
+            set => SetProperty(nameof(FeladoIrsz), value);
         }
 
         public string FeladoTelefon
@@ -262,67 +262,67 @@ namespace Cimiratkitolto.Logic.Cimirat
         public string FeladoEmail
         {
             get => GetProperty(nameof(FeladoEmail)) as string;
-            set => SetProperty(nameof(FeladoEmail), (object)value);
+            set => SetProperty(nameof(FeladoEmail), value);
         }
 
         public string EnyText
         {
             get => GetProperty(nameof(EnyText)) as string;
-            set => SetProperty(nameof(EnyText), (object)value);
+            set => SetProperty(nameof(EnyText), value);
         }
 
         public string EnyTextOsszeg
         {
             get => GetProperty(nameof(EnyTextOsszeg)) as string;
-            set => SetProperty(nameof(EnyTextOsszeg), (object)value);
+            set => SetProperty(nameof(EnyTextOsszeg), value);
         }
 
         public string Kulonszolgaltatasok
         {
             get => GetProperty(nameof(Kulonszolgaltatasok)) as string;
-            set => SetProperty(nameof(Kulonszolgaltatasok), (object)value);
+            set => SetProperty(nameof(Kulonszolgaltatasok), value);
         }
 
         public string ImagesPath
         {
             get => GetProperty(nameof(ImagesPath)) as string;
-            set => SetProperty(nameof(ImagesPath), (object)value);
+            set => SetProperty(nameof(ImagesPath), value);
         }
 
         public bool IsV
         {
             get => (bool)GetProperty(nameof(IsV));
-            set => SetProperty(nameof(IsV), (object)value);
+            set => SetProperty(nameof(IsV), value);
         }
 
         public string OrzIdo
         {
             get => GetProperty(nameof(OrzIdo)) as string;
-            set => SetProperty(nameof(OrzIdo), (object)value);
+            set => SetProperty(nameof(OrzIdo), value);
         }
 
         public string IdoAblak
         {
             get => GetProperty(nameof(IdoAblak)) as string;
-            set => SetProperty(nameof(IdoAblak), (object)value);
+            set => SetProperty(nameof(IdoAblak), value);
         }
 
         public string Cserecsomag
         {
             get => GetProperty(nameof(Cserecsomag)) as string;
-            set => SetProperty(nameof(Cserecsomag), (object)value);
+            set => SetProperty(nameof(Cserecsomag), value);
         }
 
         public string QrKod
         {
             get => GetProperty(nameof(QrKod)) as string;
-            set => SetProperty(nameof(QrKod), (object)value);
+            set => SetProperty(nameof(QrKod), value);
         }
 
         public bool IsQrKodAktiv
         {
             get => (bool)GetProperty(nameof(IsQrKodAktiv));
-            set => SetProperty(nameof(IsQrKodAktiv), (object)value);
+            set => SetProperty(nameof(IsQrKodAktiv), value);
         }
 
         /// <summary>
@@ -332,7 +332,7 @@ namespace Cimiratkitolto.Logic.Cimirat
         public string Megjegyzes
         {
             get => (string)GetProperty(nameof(Megjegyzes));
-            set => SetProperty(nameof(Megjegyzes), (object)value);
+            set => SetProperty(nameof(Megjegyzes), value);
         }
 
         /// <summary>
@@ -345,7 +345,7 @@ namespace Cimiratkitolto.Logic.Cimirat
             string pValue = val;
             PartnerEllenorzes.FormazottTelefonszam telefonszamFormazas = PartnerEllenorzes.TelefonszamFormazas(pValue);
             pValue = telefonszamFormazas.isValid ? telefonszamFormazas.CimiratFormatumErtek : string.Empty;
-            this.SetProperty(prop, (object)pValue);
+            this.SetProperty(prop, pValue);
         }
     }
 }

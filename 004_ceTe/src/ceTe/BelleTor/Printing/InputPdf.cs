@@ -88,7 +88,7 @@ namespace ceTe.BelleTor.Printing
 			IntPtr fileNameUni = Marshal.StringToHGlobalUni(Path.GetFileName(filePath));
 			char* fileName = (char*)((void*)fileNameUni);
 			DocumentInfo* info = (DocumentInfo*)Module1.a((uint)20);
-			this.docInfo = (DocumentInfo*)((void*)info);
+			this.docInfo = info;
 			*(int*)info = 20;
 			IntPtr* fileNameSlot = (IntPtr*)((void*)((long)this.docInfo + (long)4));
 			*fileNameSlot = (IntPtr)fileName;
@@ -132,7 +132,7 @@ namespace ceTe.BelleTor.Printing
 			IntPtr fileNameUni = Marshal.StringToHGlobalUni(Path.GetFileName(filePath));
 			char* fileName = (char*)((void*)fileNameUni);
 			DocumentInfo* info = (DocumentInfo*)Module1.a((uint)20);
-			this.docInfo = (DocumentInfo*)((void*)info);
+			this.docInfo = info;
 			*(int*)info = 20;
 			IntPtr* fileNameSlot = (IntPtr*)((void*)((long)this.docInfo + (long)4));
 			*fileNameSlot = (IntPtr)fileName;
