@@ -8,71 +8,71 @@ using System.Runtime.InteropServices;
 internal static unsafe class Module1
 {
     /// <summary>Allocates a native block.</summary>
-    internal static void* a(uint size)
+    internal static void* AllocNative(uint size)
     {
         return (void*)Marshal.AllocHGlobal((int)size);
     }
 
-    /// <summary>Loads a PDF file; null on failure, with the reason in d().</summary>
-    internal static void* c(sbyte* filePath, sbyte* password)
+    /// <summary>Loads a PDF file; null on failure, with the reason in GetLastLoadError().</summary>
+    internal static void* LoadDocument(sbyte* filePath, sbyte* password)
     {
         string path = new string(filePath);
         return SpoolDevice.Load(File.Exists(path) ? File.ReadAllBytes(path) : null, password == null ? null : new string(password));
     }
 
     /// <summary>The last load error.</summary>
-    internal static uint d()
+    internal static uint GetLastLoadError()
     {
         return (uint)SpoolDevice.LastError;
     }
 
     /// <summary>Loads one page of a document.</summary>
-    internal static void* a(void* document, int pageIndex)
+    internal static void* LoadPage(void* document, int pageIndex)
     {
         return SpoolDevice.ToHandle(new SpoolDevice.Page { Document = SpoolDevice.FromHandle<SpoolDevice.Document>(document), Index = pageIndex });
     }
 
     /// <summary>Closes a page.</summary>
-    internal static void d(void* page)
+    internal static void ClosePage(void* page)
     {
         SpoolDevice.FreeHandle(page);
     }
 
     /// <summary>Page height in points.</summary>
-    internal static double e(void* page)
+    internal static double GetPageHeight(void* page)
     {
         SpoolDevice.Page p = SpoolDevice.FromHandle<SpoolDevice.Page>(page);
         return p.Document.Pdf.Pages[p.Index].Height.Point;
     }
 
     /// <summary>Page width in points.</summary>
-    internal static double f(void* page)
+    internal static double GetPageWidth(void* page)
     {
         SpoolDevice.Page p = SpoolDevice.FromHandle<SpoolDevice.Page>(page);
         return p.Document.Pdf.Pages[p.Index].Width.Point;
     }
 
     /// <summary>Deletes a device context.</summary>
-    internal static void d(DeviceContext* hdc)
+    internal static void DeleteDC(DeviceContext* hdc)
     {
         SpoolDevice.FreeHandle(hdc);
     }
 
     /// <summary>Resets a device context to a new device mode.</summary>
-    internal static int a(DeviceContext* hdc, DevMode* devMode)
+    internal static int ResetDC(DeviceContext* hdc, DevMode* devMode)
     {
         SpoolDevice.FromHandle<SpoolDevice.Context>(hdc).DevMode = *devMode;
         return 1;
     }
 
     /// <summary>Starts a page.</summary>
-    internal static int a(DeviceContext* hdc)
+    internal static int StartPage(DeviceContext* hdc)
     {
         return 1;
     }
 
     /// <summary>Ends a page.</summary>
-    internal static int b(DeviceContext* hdc)
+    internal static int EndPage(DeviceContext* hdc)
     {
         return 1;
     }

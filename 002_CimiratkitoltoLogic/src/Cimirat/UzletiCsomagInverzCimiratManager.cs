@@ -120,7 +120,7 @@ namespace Cimiratkitolto.Logic.Cimirat
         {
             // The recipient-pays fee counts only when the extra services include "K_BER".
             // Otherwise it is zero, which also feeds into KfOsszeg below.
-            decimal num1 = pKuldemeny.Kulonszolgaltatasok != null && pKuldemeny.Kulonszolgaltatasok.Contains("K_BER") ? pKuldemeny.FizDij : Decimal.Zero;
+            decimal cimzettFizetDij = pKuldemeny.Kulonszolgaltatasok != null && pKuldemeny.Kulonszolgaltatasok.Contains("K_BER") ? pKuldemeny.FizDij : Decimal.Zero;
 
             // The consignment table is built once, from the first parcel's list. Parcels from a
             // different list reuse it, and their VezerId lookups can throw KeyNotFoundException.
@@ -129,8 +129,8 @@ namespace Cimiratkitolto.Logic.Cimirat
 
             // Value and cash-on-delivery limits are chosen by service type, with separate
             // thresholds for the online and business services. They decide IsV below.
-            var num3 = pKuldemeny.Alapszolgaltatas == "A_176_NET" ? this._tetelesErtekHatarNet : this._tetelesErtekHatarUzleti;
-            var num4 = pKuldemeny.Alapszolgaltatas == "A_176_NET" ? this._tetelesUVHatarNet : this._tetelesUVHatarUzleti;
+            var tetelesErtekHatar = pKuldemeny.Alapszolgaltatas == "A_176_NET" ? this._tetelesErtekHatarNet : this._tetelesErtekHatarUzleti;
+            var tetelesUvHatar = pKuldemeny.Alapszolgaltatas == "A_176_NET" ? this._tetelesUVHatarNet : this._tetelesUVHatarUzleti;
 
             string s = string.Empty;
             // S, M and L are spelled out. Any other non-empty category is printed as given, and an
@@ -176,26 +176,26 @@ namespace Cimiratkitolto.Logic.Cimirat
             pItem.CimzettCim = pKuldemeny.IsInverz ? pKuldemeny.Feladojegyzek.FeladoTeljeKozelebbiCim : pKuldemeny.CimzettCimMegjegyzesNelkul;
             pItem.CimzettEmail = this._cimiratBeallitasok.bEmailCimzett ? (pKuldemeny.IsInverz ? pKuldemeny.Feladojegyzek.FeladoEmail : pKuldemeny.CimzettEmail) : string.Empty;
             pItem.Alapcsomag = pKuldemeny.IsCsereInverz ? ("ALAPCSOMAG: " + (pKuldemeny.KapcsolodoAlapKuldemeny == null ? "" : pKuldemeny.KapcsolodoAlapKuldemeny.RagszamRovid)) : string.Empty;
-            pItem.CimzettFizet = num1.ToString();
+            pItem.CimzettFizet = cimzettFizetDij.ToString();
             pItem.CimzettIrsz = pKuldemeny.IsInverz ? pKuldemeny.Feladojegyzek.FeladoIranyitoszam : pKuldemeny.CimzettIranyitoszam;
             pItem.CimzettNev = pKuldemeny.IsInverz ? pKuldemeny.Feladojegyzek.FeladoNev : pKuldemeny.CimzettNev;
             pItem.CimzettTelefon = this._cimiratBeallitasok.bTelefonCimzett ? (pKuldemeny.IsInverz ? pKuldemeny.Feladojegyzek.FeladoTelefonszam : pKuldemeny.Telefonszam) : string.Empty;
             pItem.CimzettTelepulesNev = pKuldemeny.IsInverz ? pKuldemeny.Feladojegyzek.FeladoTelepules : pKuldemeny.CimzettTelepules;
             pItem.FeladoCimhely = pKuldemeny.IsInverz ? pKuldemeny.CimzettCimMegjegyzesNelkul : pKuldemeny.Feladojegyzek.FeladoTeljeKozelebbiCim;
 
-            string str1;
+            string feladasDatuma;
             if (!pKuldemeny.IsInverz)
             {
-                str1 = pKuldemeny.Feladojegyzek.Feladas.ToShortDateString();
+                feladasDatuma = pKuldemeny.Feladojegyzek.Feladas.ToShortDateString();
             }
             else
             {
                 // An inverse label shows a validity range running 90 days from the posting date,
                 // for example "<posting date> - <posting date + 90 days>" in short date form.
-                str1 = string.Format("{0} - {1}", pKuldemeny.Feladojegyzek.Feladas.ToShortDateString(), pKuldemeny.Feladojegyzek.Feladas.AddDays(90.0).ToShortDateString());
+                feladasDatuma = string.Format("{0} - {1}", pKuldemeny.Feladojegyzek.Feladas.ToShortDateString(), pKuldemeny.Feladojegyzek.Feladas.AddDays(90.0).ToShortDateString());
             }
 
-            pItem.FeladasDatuma = str1;
+            pItem.FeladasDatuma = feladasDatuma;
             pItem.Ertek = pKuldemeny.Ertek.ToString();
             pItem.FeOsszeg = "";
             pItem.FeladoEmail = this._cimiratBeallitasok.bEmail ? (pKuldemeny.IsInverz ? pKuldemeny.CimzettEmail : pKuldemeny.Feladojegyzek.FeladoEmail) : string.Empty;
@@ -222,12 +222,12 @@ namespace Cimiratkitolto.Logic.Cimirat
             // The value mark is set when either the cash-on-delivery amount (or the fee-increased
             // amount, when that applies) exceeds its limit, or the declared value exceeds its
             // limit. Equal to the limit does not count.
-            pItem.IsV = ((pKuldemeny.IsFizDijalNoveltUv ? pKuldemeny.FizDijjalNoveltUv : pKuldemeny.Utanvetel) > num4 || pKuldemeny.Ertek > num3);
+            pItem.IsV = ((pKuldemeny.IsFizDijalNoveltUv ? pKuldemeny.FizDijjalNoveltUv : pKuldemeny.Utanvetel) > tetelesUvHatar || pKuldemeny.Ertek > tetelesErtekHatar);
             pItem.IsSzallitmany = pKuldemeny.IsSzallitmanyKezelet;
             pItem.KezbHely = pKuldemeny.KezbHely;
             // The total to collect is the recipient-pays fee plus the cash-on-delivery amount.
             // Example: a fee of 1200 and cash on delivery of 5000 gives "6200".
-            pItem.KfOsszeg = string.Format("{0}", num1 + (pKuldemeny.IsFizDijalNoveltUv ? pKuldemeny.FizDijjalNoveltUv : pKuldemeny.Utanvetel));
+            pItem.KfOsszeg = string.Format("{0}", cimzettFizetDij + (pKuldemeny.IsFizDijalNoveltUv ? pKuldemeny.FizDijjalNoveltUv : pKuldemeny.Utanvetel));
             pItem.KuldAzon = pKuldemeny.Azonosito;
             // IDs longer than 13 characters are split for printing. The first 13 characters get
             // spaces at positions 2 and 6, for example "AB1234567890H" becomes "AB 123 4567890H".

@@ -14,14 +14,14 @@ namespace ceTe.BelleTor.Printing
 			this.docInfo = (DocumentInfo*)0;
 			this.document = null;
 			this.isOpen = true;
-			InputPdf.a();
+			InputPdf.InitLibrary();
 			this.dataBuffer = (byte*)Marshal.AllocHGlobal(data.Length);
 			Marshal.Copy(data, 0, (IntPtr)this.dataBuffer, data.Length);
 			void* loadedDocument = NativeMethods.LoadMemDocument(this.dataBuffer, data.Length, (sbyte*)0);
 			this.document = loadedDocument;
 			if (loadedDocument == null)
 			{
-				throw this.CreateLoadException((int)Module1.d());
+				throw this.CreateLoadException((int)Module1.GetLastLoadError());
 			}
 			this.pages = new InputPdfPageList(this);
 		}
@@ -44,7 +44,7 @@ namespace ceTe.BelleTor.Printing
 		/// <summary>
 		/// Initialises the native PDF library; repeated calls do nothing more.
 		/// </summary>
-		private static void a()
+		private static void InitLibrary()
 		{
 			NativeMethods.InitLibrary();
 		}
@@ -52,7 +52,7 @@ namespace ceTe.BelleTor.Printing
 		/// <summary>
 		/// Releases the pages, the native document, the document block and the memory buffer. A second call finds nothing open and returns.
 		/// </summary>
-		private unsafe void b()
+		private unsafe void ReleaseDocument()
 		{
 			if (!this.isOpen)
 			{

@@ -66,7 +66,7 @@ namespace ceTe.BelleTor.Printing
 		static InputPdf()
 		{
 			InputPdf.staticInitialized = true;
-			InputPdf.a();
+			InputPdf.InitLibrary();
 		}
 
 		/// <summary>
@@ -82,12 +82,12 @@ namespace ceTe.BelleTor.Printing
 			this.dataBuffer = null;
 			this.document = null;
 			this.isOpen = true;
-			InputPdf.a();
+			InputPdf.InitLibrary();
 			// Only the filename, without its directory, is stored in docInfo. The pointer is
 			// written into the block, so that memory must outlive docInfo.
 			IntPtr fileNameUni = Marshal.StringToHGlobalUni(Path.GetFileName(filePath));
 			char* fileName = (char*)((void*)fileNameUni);
-			DocumentInfo* info = (DocumentInfo*)Module1.a((uint)20);
+			DocumentInfo* info = (DocumentInfo*)Module1.AllocNative((uint)20);
 			this.docInfo = info;
 			*(int*)info = 20;
 			IntPtr* fileNameSlot = (IntPtr*)((void*)((long)this.docInfo + (long)4));
@@ -99,13 +99,13 @@ namespace ceTe.BelleTor.Printing
 			// current code page are replaced during conversion.
 			filePathAnsi = Marshal.StringToHGlobalAnsi(filePath);
 			passwordAnsi = Marshal.StringToHGlobalAnsi(password);
-			void* loadedDocument = Module1.c((sbyte*)((void*)filePathAnsi), (sbyte*)((void*)passwordAnsi));
+			void* loadedDocument = Module1.LoadDocument((sbyte*)((void*)filePathAnsi), (sbyte*)((void*)passwordAnsi));
 			this.document = loadedDocument;
 			if (loadedDocument == null)
 			{
 				// The error code is read before the buffers are freed, so the freeing cannot
 				// disturb the last error.
-				int errorCode = (int)Module1.d();
+				int errorCode = (int)Module1.GetLastLoadError();
 				Marshal.FreeHGlobal(filePathAnsi);
 				Marshal.FreeHGlobal(passwordAnsi);
 				throw this.CreateLoadException(errorCode);
@@ -128,10 +128,10 @@ namespace ceTe.BelleTor.Printing
 			this.dataBuffer = null;
 			this.document = null;
 			this.isOpen = true;
-			InputPdf.a();
+			InputPdf.InitLibrary();
 			IntPtr fileNameUni = Marshal.StringToHGlobalUni(Path.GetFileName(filePath));
 			char* fileName = (char*)((void*)fileNameUni);
-			DocumentInfo* info = (DocumentInfo*)Module1.a((uint)20);
+			DocumentInfo* info = (DocumentInfo*)Module1.AllocNative((uint)20);
 			this.docInfo = info;
 			*(int*)info = 20;
 			IntPtr* fileNameSlot = (IntPtr*)((void*)((long)this.docInfo + (long)4));
@@ -141,11 +141,11 @@ namespace ceTe.BelleTor.Printing
 			*(int*)((void*)((long)this.docInfo + (long)8)) = 0;
 			filePathAnsi = Marshal.StringToHGlobalAnsi(filePath);
 			// This overload passes a null password pointer, unlike an empty string.
-			void* loadedDocument = Module1.c((sbyte*)((void*)filePathAnsi), (sbyte*)0);
+			void* loadedDocument = Module1.LoadDocument((sbyte*)((void*)filePathAnsi), (sbyte*)0);
 			this.document = loadedDocument;
 			if (loadedDocument == null)
 			{
-				int errorCode = (int)Module1.d();
+				int errorCode = (int)Module1.GetLastLoadError();
 				Marshal.FreeHGlobal(filePathAnsi);
 				throw this.CreateLoadException(errorCode);
 			}
@@ -193,7 +193,7 @@ namespace ceTe.BelleTor.Printing
 
 		private void DisposeManaged()
 		{
-			this.b();
+			this.ReleaseDocument();
 		}
 
 		/// <summary>
@@ -210,7 +210,7 @@ namespace ceTe.BelleTor.Printing
 			}
 			else
 			{
-				this.b();
+				this.ReleaseDocument();
 				return;
 			}
 		}

@@ -30,7 +30,7 @@ namespace ceTe.BelleTor.Printing
 				// handle.
 				if (!this.height.HasValue)
 				{
-					double? nullable1 = Module1.e(this.FpdfPage);
+					double? nullable1 = Module1.GetPageHeight(this.FpdfPage);
 					this.height = nullable1;
 					nullable = nullable1;
 				}
@@ -49,7 +49,7 @@ namespace ceTe.BelleTor.Printing
 				double? nullable;
 				if (!this.width.HasValue)
 				{
-					double? nullable1 = Module1.f(this.FpdfPage);
+					double? nullable1 = Module1.GetPageWidth(this.FpdfPage);
 					this.width = nullable1;
 					nullable = nullable1;
 				}
@@ -70,7 +70,7 @@ namespace ceTe.BelleTor.Printing
 				// null, so a reload throws.
 				if (this.page == null)
 				{
-					this.page = Module1.a(this.pageList.Document.DocumentPtr, this.pageIndex);
+					this.page = Module1.LoadPage(this.pageList.Document.DocumentPtr, this.pageIndex);
 				}
 				return this.page;
 			}
@@ -87,7 +87,7 @@ namespace ceTe.BelleTor.Printing
 			void* fpdfPage = this.page;
 			if (fpdfPage != null)
 			{
-				Module1.d(fpdfPage);
+				Module1.ClosePage(fpdfPage);
 				this.page = null;
 			}
 			this.pageList = null;
@@ -98,7 +98,7 @@ namespace ceTe.BelleTor.Printing
 			void* fpdfPage = this.page;
 			if (fpdfPage != null)
 			{
-				Module1.d(fpdfPage);
+				Module1.ClosePage(fpdfPage);
 				this.page = null;
 			}
 			this.pageList = null;
@@ -112,7 +112,7 @@ namespace ceTe.BelleTor.Printing
 			void* fpdfPage = this.page;
 			if (fpdfPage != null)
 			{
-				Module1.d(fpdfPage);
+				Module1.ClosePage(fpdfPage);
 				this.page = null;
 			}
 		}

@@ -73,7 +73,7 @@ namespace ceTe.BelleTor.Printing
 		/// <summary>
 		/// The disposing path: the owned documents and the DC, then the device mode.
 		/// </summary>
-		private void c()
+		private void DisposeManaged()
 		{
 			this.Cleanup();
 			this.printOptions.Dispose();

@@ -534,7 +534,7 @@ namespace ceTe.BelleTor.Printing
 			DeviceContext* hdc = this.printerHdc;
 			if (hdc != null && (IntPtr)hdc != new IntPtr(unchecked(-1)))
 			{
-				Module1.d(this.printerHdc);
+				Module1.DeleteDC(this.printerHdc);
 				this.printerHdc = (DeviceContext*)0;
 			}
 		}
@@ -547,7 +547,7 @@ namespace ceTe.BelleTor.Printing
 		{
 			if (disposing)
 			{
-				this.c();
+				this.DisposeManaged();
 				return;
 			}
 			else

@@ -171,13 +171,13 @@ namespace ceTe.BelleTor.Printing
 				paperSize.ApplyToDeviceMode((DevMode*)this.printJob.PrintOptions.DevMode);
 				paperSource.AddToDevMode((DevMode*)this.printJob.PrintOptions.DevMode);
 				mediaType.AddToDevMode((DevMode*)this.printJob.PrintOptions.DevMode);
-				Module1.a(this.printJob.PrinterHdc, (DevMode*)this.printJob.PrintOptions.DevMode);
+				Module1.ResetDC(this.printJob.PrinterHdc, (DevMode*)this.printJob.PrintOptions.DevMode);
 			}
 			// Starts the page, draws it, and ends the page. The scaling must draw between these
 			// two calls.
-			Module1.a(this.printJob.PrinterHdc);
+			Module1.StartPage(this.printJob.PrinterHdc);
 			scaling.Print(this);
-			Module1.b(this.printJob.PrinterHdc);
+			Module1.EndPage(this.printJob.PrinterHdc);
 		}
 	}
 }
