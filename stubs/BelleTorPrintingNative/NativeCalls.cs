@@ -4,7 +4,7 @@ using System;
 using System.IO;
 using System.Runtime.InteropServices;
 
-/// <summary>The PDF engine and device-context calls, under the names 004 calls them by.</summary>
+/// <summary>The PDF engine and device-context calls, under the names ceTe.BelleTor.Printing calls them by.</summary>
 internal static unsafe class Module1
 {
     /// <summary>Allocates a native block.</summary>

@@ -1,5 +1,5 @@
 // Stand-in for the native layer of ceTe.BelleTor.Printing (PDF engine, printer device context, spooler); not the maker's code.
-// It is compiled into 004's assembly, as the native module was. Documents are read with PDFsharp; every printer name is a
+// It is compiled into ceTe.BelleTor.Printing's assembly, as the native module was. Documents are read with PDFsharp; every printer name is a
 // spool printer that writes each finished job, the PDF of its pages and its options, into the folder that the appSettings
 // key "PrinterSpoolFolder" names (default: BelleTorSpool under the temp folder).
 using System;

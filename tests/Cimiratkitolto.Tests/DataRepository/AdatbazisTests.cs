@@ -89,7 +89,7 @@ namespace Cimiratkitolto.Tests.DataRepository
         public void Sablonok_ASemaFajlokbolKeszultek_ANeveketNemIrjakFelul()
         {
             var src = new DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory);
-            while (!Directory.Exists(Path.Combine(src.FullName, "008_CimiratkitoltoDataRepository")))
+            while (!Directory.Exists(Path.Combine(src.FullName, "Cimiratkitolto.DataRepository")))
                 src = src.Parent;
             var manager = new AdatbazisManager();
             var letrehozok = new (string Sql, Action<string> Letrehoz)[]
@@ -108,7 +108,7 @@ namespace Cimiratkitolto.Tests.DataRepository
                 {
                     vart.Open();
                     kapott.Open();
-                    new SQLiteCommand(File.ReadAllText(Path.Combine(src.FullName, "008_CimiratkitoltoDataRepository", "src", "DatabaseTemplates", sql)), vart).ExecuteNonQuery();
+                    new SQLiteCommand(File.ReadAllText(Path.Combine(src.FullName, "Cimiratkitolto.DataRepository", "DatabaseTemplates", sql)), vart).ExecuteNonQuery();
                     Assert.Equal(Sema(vart), Sema(kapott));
                 }
             }

@@ -136,9 +136,9 @@ namespace Cimiratkitolto.Tests.KuldemenyekPartnerek
         public void C13_MintafajlokImportalhatok()
         {
             var mappa = new DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory);
-            while (!Directory.Exists(Path.Combine(mappa.FullName, "006_CimiratkitoltoGui")))
+            while (!Directory.Exists(Path.Combine(mappa.FullName, "Cimiratkitolto.Gui")))
                 mappa = mappa.Parent;
-            var fajlok = Directory.GetFiles(Path.Combine(mappa.FullName, "006_CimiratkitoltoGui", "src", "import"));
+            var fajlok = Directory.GetFiles(Path.Combine(mappa.FullName, "Cimiratkitolto.Gui", "import"));
             Assert.Equal(new[] { ".CSV", ".XLS", ".XLSX", ".XML" }, fajlok.Select(f => Path.GetExtension(f).ToUpper()).OrderBy(x => x));
             var jegyzek = BelfoldiJegyzekTests.JegyzekNyitas(false);
             foreach (var fajl in fajlok)

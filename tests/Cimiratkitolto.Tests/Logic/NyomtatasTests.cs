@@ -16,7 +16,7 @@ namespace Cimiratkitolto.Tests.Logic
     /// <summary>
     /// Labels (C6), return receipts (C7) and closing a list with its forms (C8), called as
     /// KuldemenyListaViewModel (its PDF and print workers, TertivevenyDialogModel, the close command
-    /// and its form printing) calls the Logic; the printer device is 004's spool stand-in.
+    /// and its form printing) calls the Logic; the printer device is ceTe.BelleTor.Printing's spool stand-in.
     /// The printer tests need cupsd with the printer "Teszt" (.ci/run starts and adds them).
     /// </summary>
     [Collection("Logic")]

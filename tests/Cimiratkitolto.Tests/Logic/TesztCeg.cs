@@ -1,6 +1,6 @@
 // TesztCeg: a company set up the way the program does it, behind the activation gate, for the tests
 // that run the jobs through the Logic. Each instance is its own install: a temp folder that
-// |DataDirectory| points at, with adatbazisok\Global.dat and adatbazisok\Teszt.dat made from 008's
+// |DataDirectory| points at, with adatbazisok\Global.dat and adatbazisok\Teszt.dat made from Cimiratkitolto.DataRepository's
 // templates (AdatbazisManager), the local file name set as App.LoginSuccessful sets it, a user row
 // (Global.dat Felhasznalok) that is also FelhasznaloEntity.AktualisFelhasznalo, and a session for the
 // locks (the repository calls SessionManager.StartSession makes). What the activation (customer

@@ -8,7 +8,7 @@ namespace Cimiratkitolto.Tests.SetupHelper
 {
     /// <summary>
     /// The install-time migration of Global.dat (MainWindow.WpfMigracio → DatabaseManager.UjVerzioMigracio) over a
-    /// database made from the global template schema (008 DatabaseTemplates/Global.sql).
+    /// database made from the global template schema (Cimiratkitolto.DataRepository/DatabaseTemplates/Global.sql).
     /// </summary>
     public class SetupHelperMigracioTests : IDisposable
     {
@@ -17,9 +17,9 @@ namespace Cimiratkitolto.Tests.SetupHelper
         public SetupHelperMigracioTests()
         {
             var dir = new DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory);
-            while (!Directory.Exists(Path.Combine(dir.FullName, "008_CimiratkitoltoDataRepository")))
+            while (!Directory.Exists(Path.Combine(dir.FullName, "Cimiratkitolto.DataRepository")))
                 dir = dir.Parent;
-            Sql(File.ReadAllText(Path.Combine(dir.FullName, "008_CimiratkitoltoDataRepository", "src", "DatabaseTemplates", "Global.sql")));
+            Sql(File.ReadAllText(Path.Combine(dir.FullName, "Cimiratkitolto.DataRepository", "DatabaseTemplates", "Global.sql")));
         }
 
         public void Dispose()

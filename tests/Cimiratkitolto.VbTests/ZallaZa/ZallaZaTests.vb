@@ -7,7 +7,7 @@ Imports ZallaZa.DralaTo
 Imports ZallaZa.ImpErt
 
 ''' <summary>
-''' Global.dat and the company's database (Teszt.dat), made from 008's templates under the folder
+''' Global.dat and the company's database (Teszt.dat), made from Cimiratkitolto.DataRepository's templates under the folder
 ''' that |DataDirectory| points at (adatbazisok), as the program keeps them.
 ''' </summary>
 Public Class ZallaZaAdatbazis
