@@ -27,6 +27,14 @@ namespace Cimiratkitolto.Logic.Cimirat
 
 
         /// <summary>
+        /// The country's upper-cased name; a code missing from the country list is given back as it is, upper-cased.
+        /// </summary>
+        protected string GetOrszagNev(string orszagKod)
+        {
+            return (GetOrszagByOrszagKod(orszagKod)?.sNevA ?? orszagKod ?? string.Empty).ToUpper();
+        }
+
+        /// <summary>
         /// Returns null when the code is not found in the country list.
         /// </summary>
         protected sclsOrszag GetOrszagByOrszagKod(string orszagKod)
@@ -239,8 +247,7 @@ namespace Cimiratkitolto.Logic.Cimirat
             nemzetkoziItem.CimzettKozelebbiCim = nemzetkoziKuldemeny.CimzettCim;
             nemzetkoziItem.CimzettIrsz = nemzetkoziKuldemeny.CimzettIranyitoszam;
             nemzetkoziItem.CimzettHelyseg = nemzetkoziKuldemeny.CimzettTelepules;
-            sclsOrszag cimzettOrszag = GetOrszagByOrszagKod(nemzetkoziKuldemeny.CimzettOrszag);
-            nemzetkoziItem.CimzettOrszag = cimzettOrszag != null ? cimzettOrszag.sNevA.ToUpper() : (nemzetkoziKuldemeny.CimzettOrszag ?? string.Empty).ToUpper();
+            nemzetkoziItem.CimzettOrszag = GetOrszagNev(nemzetkoziKuldemeny.CimzettOrszag);
             nemzetkoziItem.FeladoVamHiv = string.Empty;
             nemzetkoziItem.BruttoOsszeg = string.Empty;
             nemzetkoziItem.OsszErtek = nemzetkoziKuldemeny.Vamertek.ToString("N2") + " " + nemzetkoziKuldemeny.Valutanem;

@@ -98,8 +98,8 @@ namespace Cimiratkitolto.Logic.Cimirat
 				// that goes into CimzettOrszagkod, so the two always name one country. A code
 				// missing from the country list is printed as given.
 				item.CimzettOrszag = nemzetkoziKuldemeny.IsInverz ?
-										(GetOrszagByOrszagKod(nemzetkoziKuldemeny.Feladojegyzek.FeladoOrszagKod)?.sNevA ?? nemzetkoziKuldemeny.Feladojegyzek.FeladoOrszagKod ?? string.Empty).ToUpper() :
-										(GetOrszagByOrszagKod(nemzetkoziKuldemeny.CimzettOrszag)?.sNevA ?? nemzetkoziKuldemeny.CimzettOrszag ?? string.Empty).ToUpper();
+										GetOrszagNev(nemzetkoziKuldemeny.Feladojegyzek.FeladoOrszagKod) :
+										GetOrszagNev(nemzetkoziKuldemeny.CimzettOrszag);
 
 				item.Erteknyilvantartas = nemzetkoziKuldemeny.Ertek.ToString();
 
