@@ -31,9 +31,9 @@ namespace Cimiratkitolto.Gui.Controls
 
                     sb.Append(string.Format("{0}={1}", column.UniqueName, column.DisplayIndex));
 
-                    // Auto widths are left out so they stay auto. Other widths are truncated to
-                    // whole units.
-                    if(!column.Width.IsAuto)
+                    // Only absolute widths are saved; others are left out so they keep their mode.
+                    // Saved widths are truncated to whole units.
+                    if(column.Width.IsAbsolute)
                         sb.Append(string.Format(";{0}", (int)column.Width.Value));
                 }
             }

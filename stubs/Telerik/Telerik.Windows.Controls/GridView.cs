@@ -47,6 +47,7 @@ namespace Telerik.Windows.Controls
         }
 
         public bool IsAuto { get { return _value == null; } }
+        public bool IsAbsolute { get { return _value != null; } }
         public double Value { get { return _value ?? 1.0; } }
     }
 
