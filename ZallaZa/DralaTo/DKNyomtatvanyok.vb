@@ -217,6 +217,7 @@ L0:
             moAlapSzolg = clsPBFGlobal.gcolAlapSzolgok(vsSzolgId)
             If Err.Number <> 0 Then
                 Err.Clear()
+                On Error GoTo L0
                 Throw New Exception(String.Format(clsResManager.GetString(15), vsSzolgId))
             End If
             On Error GoTo L0
@@ -469,8 +470,11 @@ L0:
         Dim dHaladasiErtek As Decimal = 0
         Dim dSuly As Decimal = 0
 
-        ' Checks with zero value and zero weight. Needs IgSzolg and its Feltetel to be set, and
-        ' Init leaves Feltetel Nothing when no condition is required or the id is not accepted.
+        ' Checks with zero value and zero weight. Needs IgSzolg to be set. Init leaves Feltetel
+        ' Nothing when no condition is required or the id is not accepted; then nothing restricts it.
+        If moIgSzolg.Feltetel Is Nothing Then
+            Return True
+        End If
         Return moIgSzolg.Feltetel.Check(KulonSzolg.sKSzolgId, dHaladasiErtek, dSuly)
 
     End Function
