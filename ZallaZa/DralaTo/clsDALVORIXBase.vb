@@ -946,7 +946,7 @@ Namespace DralaTo
                 Me.msKezbesitesHelye <> moEntity.KezbHely OrElse
                 Me.OrzIdo <> moEntity.OrzIdo OrElse
                 Me.getDijTipus <> moEntity.DijTipus OrElse
-                mbSzallitmanyKezelt <> moEntity.IsSzallitmanyKezelt OrElse
+                (mbSzallitmanyKezelt AndAlso Me.getDijTipus <> "DARAB") <> moEntity.IsSzallitmanyKezelt OrElse
                 sFixNapiKezbesitesDatuma <> moEntity.DFixNapiKezb Then
                 Return True
             Else
