@@ -740,7 +740,7 @@ Namespace DralaTo
                 ' Saving is skipped when sorting reported an error, and that error is returned.
                 If bSave AndAlso String.IsNullOrEmpty(sError) Then
                     Dim oLock As ISorszamLock = New clsSorszamLock
-                    Call Save(oLock)
+                    sError = Save(oLock)
                 End If
 
             Catch
@@ -785,6 +785,7 @@ Namespace DralaTo
                 ' A refused lock throws before this group is touched. Groups handled earlier stay
                 ' removed in memory.
                 If ocsimadatlock Is Nothing Then
+                    mbBulkTorles = False
                     Throw New clsCimadatLockException(clsResManager.GetString(70))
                 End If
                 Try
