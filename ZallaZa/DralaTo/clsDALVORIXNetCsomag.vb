@@ -326,7 +326,7 @@ Hiba:
                 KulonszolgTorol = MyBase.KulonszolgTorol(oKulonszolg, sParam)
             End If
         Catch ex As Exception
-
+            Throw New Exception(Me.GetType().ToString() & "." & System.Reflection.MethodInfo.GetCurrentMethod.Name & "} " & ex.Message, ex.InnerException)
         End Try
     End Function
 
