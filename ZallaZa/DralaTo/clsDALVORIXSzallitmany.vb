@@ -176,8 +176,6 @@ Public Class clsDALVORIXSzallitmany
                 CType(oKuld, clsKuldemeny).FizdijSzamitas(False)
                 If TypeOf oKuld Is clsUzletiCsomag Then
                     bLocExtraSzallitmany = bLocExtraSzallitmany Or CType(oKuld, clsUzletiCsomag).IsExtraIgenybeveve
-                Else
-                    bLocExtraSzallitmany = False
                 End If
                 ''''egyutes kezbesites is
                 mbEgyutKezbesites = oKuld.bSzallitmanyKezelt
@@ -280,7 +278,7 @@ Public Class clsDALVORIXSzallitmany
     ''' </summary>
     Public Function getKuldemeny(xoKuldE As Cimiratkitolto.Model.KuldemenyEntity) As clsDALVORIXBase
         For Each oKuld As clsDALVORIXBase In moKuldemenyek
-            If oKuld.Entity.Equals(xoKuldE) Then
+            If oKuld.Entity IsNot Nothing AndAlso oKuld.Entity.Equals(xoKuldE) Then
                 oKuld.oSzallitmany = Me
                 oKuld.SetMegallapodasFuggoAdatok(moJegyzek.oMegallapodas)
                 Return (oKuld)
@@ -355,7 +353,7 @@ Public Class clsDALVORIXSzallitmany
                 Dim oVezer = oNemPureRa.FirstOrDefault
                 ' When no non-"RA" item exists, fall back to the lowest-EntityId item.
                 oLocFirst = If(oVezer, oLocFirst)
-                If oLocFirst.sKezbesitesHelye = "RA" AndAlso xoBase.sKezbesitesHelye <> "RA" Then
+                If oLocFirst.sKezbesitesHelye = "RA" AndAlso xoBase IsNot Nothing AndAlso xoBase.sKezbesitesHelye <> "RA" Then
                     moVezerCache = xoBase
                     Return xoBase
                 Else
