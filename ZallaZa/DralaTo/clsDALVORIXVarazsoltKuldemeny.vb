@@ -170,7 +170,7 @@ Public Class clsDALVORIXVarazsoltKuldemeny
             ThrowEx(moDALVORIXBase.CheckCsomagautomataCimzes(xoKuldemenyEntity.KezbHely), False)
 
             If Not moDALVORIXBase.ValaszthatoOrzIdok.Split(",").Contains(xoKuldemenyEntity.OrzIdo) Then
-                xoKuldemenyEntity.OrzIdo = (oKuldemeny.ValaszthatoOrzIdok.FirstOrDefault)
+                xoKuldemenyEntity.OrzIdo = (oKuldemeny.ValaszthatoOrzIdok.Split(",").FirstOrDefault)
                 moDALVORIXBase.SetOrzido(xoKuldemenyEntity.OrzIdo)
             End If
 
@@ -183,8 +183,8 @@ Public Class clsDALVORIXVarazsoltKuldemeny
             ' In import mode (iImport = 1), any change made to the entity sets iImport to 2.
             ' iImport is ByRef, so the caller sees that the imported data was altered.
             If (iImport = 1) Then
-                If (Not oKuldemeny.ValaszthatoOrzIdok.Contains(xoKuldemenyEntity.OrzIdo)) Then
-                    xoKuldemenyEntity.OrzIdo = oKuldemeny.ValaszthatoOrzIdok.FirstOrDefault
+                If (Not oKuldemeny.ValaszthatoOrzIdok.Split(",").Contains(xoKuldemenyEntity.OrzIdo)) Then
+                    xoKuldemenyEntity.OrzIdo = oKuldemeny.ValaszthatoOrzIdok.Split(",").FirstOrDefault
                     iImport = 2
                 End If
                 If (xoKuldemenyEntity.Kulonszolgaltatasok.Contains("K_EFF") And moDALVORIXBase.getDijTipus.Equals("CIMKIS")) Then
