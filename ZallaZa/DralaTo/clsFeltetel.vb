@@ -546,9 +546,13 @@ hiba:
     colFaInput1.Add(msOrszag)
     colFaInput1.Add(msKedvezm)
     colFaInput1.Add(msSzallmod)
-    ' This slot always gets VAK0 here. msVakValEll reaches the tree only through
+    ' The base check always gets VAK0 here. An extra service's check gets msVakValEll, as in
     ' KulonSzolgEllenorzes.
-    colFaInput1.Add("VAK0")
+    If vsSzolgId <> "" Then
+      colFaInput1.Add(msVakValEll)
+    Else
+      colFaInput1.Add("VAK0")
+    End If
     colFaInput1.Add(msSzlaTel)
     colFaInput1.Add(msKezbIdo)
     If vsSzolgId <> "" Then
@@ -765,25 +769,26 @@ hiba:
     oInput2 = New Dictionary(Of String, String)
     SetFaInput(oInput1, oInput2, "X")  ' Minden pontos..
     oMatch = New List(Of clsSzolgFeltetel)
-    ' With the id of another service the base tree is skipped, but the call below still collects
-    ' the matches of all extra services, not only sSzolgId.
+    ' With the id of another service the base tree is skipped, and the call below collects only
+    ' the matches of that extra service.
     If sSzolgId = "" Or msSzolgID = sSzolgId Then
       clsPBFGlobal.gsoSzolgFeltetelFa.Check(oInput1, oInput2, True, oMatch, 0, 0)
     End If
-    KulonSzolgEllenorzes(True, oMatch)
+    KulonSzolgEllenorzes(True, oMatch, sSzolgId)
 
     If oMatch.Count > 0 Then
       For Each oFeltetel In oMatch
         On Error Resume Next
-        ' A lookup that raises an error counts as not yet listed. The match's unit is then used as
-        ' a currency id and loaded with Retrieve.
-        oValuta = listValutanem(oFeltetel.sEgyseg)
-        If Err.Number <> 0 Then
+        ' A currency not yet in the list is loaded: the match's unit is used as a currency id and
+        ' loaded with Retrieve. A match without a unit names no currency and is skipped.
+        oValuta = ValutaKeres(listValutanem, oFeltetel.sEgyseg)
+        If oValuta Is Nothing Then
           oValuta = New sclsValuta
           oValuta.sValutanemId = oFeltetel.sEgyseg
           If oValuta.Retrieve(True) Then
             listValutanem.Add(oValuta)
-          Else
+          ElseIf oFeltetel.sEgyseg <> "" Then
+            On Error GoTo hiba
             Err.Raise(-2147191277, , " A szolgfeltétel törzsadat nem konzisztens a valutanem törzsadattal")
           End If
           Err.Clear()
@@ -803,6 +808,13 @@ hiba:
 hiba:
     Err.Raise(Err.Number, Err.Source, TypeName(Me) & ".ErtelmezettValutanem } " & Err.Description)
 
+  End Function
+
+  Private Function ValutaKeres(listValutanem As List(Of sclsValuta), sValutanemId As String) As sclsValuta
+    For Each oVal As sclsValuta In listValutanem
+      If oVal.sValutanemId = sValutanemId Then Return oVal
+    Next
+    Return Nothing
   End Function
   '
   '   Használatkor figyelemmel kell lenni a Deklarációtól való eltérésekre!!
@@ -882,11 +894,11 @@ hiba:
 
     For Each oSzlaFelt In oMatch
       If Not omaxsuly.ContainsKey(Trim("#" & oSzlaFelt.sSzolg & oSzlaFelt.sSzolgCsopKod)) Then
-        omaxsuly.Add("#" & oSzlaFelt.sSzolg & oSzlaFelt.sSzolgCsopKod, 0)
+        omaxsuly.Add(Trim("#" & oSzlaFelt.sSzolg & oSzlaFelt.sSzolgCsopKod), 0)
       End If
-      If omaxsuly.Item("#" & oSzlaFelt.sSzolg & oSzlaFelt.sSzolgCsopKod) < oSzlaFelt.dFelsoSulyhat Then
-        omaxsuly.Remove("#" & oSzlaFelt.sSzolg & oSzlaFelt.sSzolgCsopKod)
-        omaxsuly.Add("#" & oSzlaFelt.sSzolg & oSzlaFelt.sSzolgCsopKod, oSzlaFelt.dFelsoSulyhat)
+      If omaxsuly.Item(Trim("#" & oSzlaFelt.sSzolg & oSzlaFelt.sSzolgCsopKod)) < oSzlaFelt.dFelsoSulyhat Then
+        omaxsuly.Remove(Trim("#" & oSzlaFelt.sSzolg & oSzlaFelt.sSzolgCsopKod))
+        omaxsuly.Add(Trim("#" & oSzlaFelt.sSzolg & oSzlaFelt.sSzolgCsopKod), oSzlaFelt.dFelsoSulyhat)
       End If
     Next
     If omaxsuly.Count = 0 Then
@@ -950,7 +962,7 @@ hiba:
     If ominsuly.Count = 0 Then
       MinErtek = 0
     Else
-      MinErtek = Convert.ToInt32(ominsuly.Values(0))
+      MinErtek = Convert.ToDecimal(ominsuly.Values(0))
       For Each oMinsly In ominsuly.Values
         If MinErtek = 0 Or MinErtek < oMinsly Then
           MinErtek = oMinsly
