@@ -339,16 +339,22 @@ hiba:
     ''' </summary>
     Private Sub TorolValKsz(ByRef ocolValKSz As colboKulonszolg, ByVal sKSzolgId As String)
         Dim lAzon As String
+        Dim oHal As clsHalmaz = New clsHalmaz
+        oHal.Ismetleses = False
         For Each oKSz As clsKulonszolg In ocolValKSz.Values
             If oKSz.AlapErtKSz IsNot Nothing Then
                 lAzon = oKSz.sKSzolgId
                 If oKSz.AlapErtKSz.sKSzolgId = sKSzolgId Then
-                    ocolValKSz.Remove(lAzon)
-                    TorolValKsz(ocolValKSz, lAzon)
+                    oHal.HozzaAdStr(lAzon)
                 End If
             End If
 
         Next
+        For Each lAzon In oHal
+            ocolValKSz.Remove(lAzon)
+            TorolValKsz(ocolValKSz, lAzon)
+        Next
+        oHal = Nothing
     End Sub
 
 
@@ -832,6 +838,9 @@ hiba:
         Dim oKSzolg As clsKulonszolg
         For Each oKSzolg In MyBase.AlapSzolg.colAlapKszolgok.Values
             sHiba = UjKSzolg(oKSzolg, oKSZIgSzolg, clsIgKulonSzolg.EKSzIgTipus.itAzonosito)
+            If sHiba <> "" Then
+                Throw New Exception(sHiba)
+            End If
         Next
 
         Exit Sub
