@@ -263,9 +263,9 @@ Err_:
                     .sKedv = IIf(mbDokumentum, "1", "0")
                 End With
                 clsPBFGlobal.LepcsosDij(Me, udtDijTetelTmp, mdOsszeg, ldKedvDij, False, mdErtekHatar)
-
-                Dij = lDij + ldKedvDij
             End If
+
+            Dij = lDij + ldKedvDij
 
             DijSzamitas = True
 
