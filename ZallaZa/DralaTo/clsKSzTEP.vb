@@ -53,7 +53,7 @@ Namespace DralaTo
                     lsrSzolgReq.sVszlt = IgSzolg.DijTenyezo(clsIgenybevettSzolg.EDijTenyezo.dtViszonylat)
                     lsrSzolgReq.sRelacio = IgSzolg.DijTenyezo(clsIgenybevettSzolg.EDijTenyezo.dtRelacio)
 
-                    If clsPBFGlobal.KulonszolgDij(Me, lsrSzolgReq, liDij, 0, 0, 0) Then
+                    If Not clsPBFGlobal.KulonszolgDij(Me, lsrSzolgReq, liDij, 0, 0, 0) Then
                         liDij = 0@
                     End If
                     lsrSzolgReq = Nothing
