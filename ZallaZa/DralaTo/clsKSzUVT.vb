@@ -276,7 +276,7 @@ Setosszeghiba:
 
             Dij = liDij
 
-            Return True
+            Exit Function
 
 DijSzamHiba:
             With Err()
