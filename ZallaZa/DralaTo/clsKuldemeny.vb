@@ -648,11 +648,11 @@ CheckKezbPh_error:
 		SetIranyitoszam = ""
 
 		If Relacio = "K" Then
-			Call oCimzett.SetIranyitoszam(sIranyitoszam)
+			SetIranyitoszam = oCimzett.SetIranyitoszam(sIranyitoszam)
 			Exit Function
 		End If
 
-		Call oCimzett.SetIranyitoszam(sIranyitoszam)
+		SetIranyitoszam = oCimzett.SetIranyitoszam(sIranyitoszam)
 
 		If SetIranyitoszam <> "" Then Exit Function
 		' A domestic postcode always forces the domestic "T" relation.
@@ -688,7 +688,7 @@ SetIranyitoszam_error:
             Else
                 sTemp = ""
             End If
-            ElsobbsegiIgenybe = sTemp
+            sError = sTemp
         End If
 
 		ElsobbsegiIgenybe = sError
