@@ -877,7 +877,7 @@ Public MustInherit Class clsNemzetkoziBase
             .CimzettPartnerKod = GetCimzett().sPartnerKod
             .CimzettNev = GetCimzett().Nev
             .CimzettSzervezet = GetCimzett().Szervezet
-            .CimzettOrszag = GetCimzett().Orszag.sOrszId
+            .CimzettOrszag = GetCimzett().Orszag?.sOrszId
             .CimzettIrsz = GetCimzett().sIrsz
             .CimzettTelepules = GetCimzett().Telepules
             .CimzettCim = GetCimzett().Cim
