@@ -13,6 +13,7 @@ Partial Public Class clsNemzetkoziJegyzek
 
         Dim oEntityInv As NemzetkoziKuldemenyEntity = Nothing
         Dim oNKBaseInv As clsNemzetkoziBase = Nothing
+        Dim oInverzek As New List(Of clsNemzetkoziBase)
         For Each oEntity In xEntitiesToDelete
             Dim oNKBase = Me.getKuldemeny(oEntity)
             If oNKBase IsNot Nothing Then
@@ -24,8 +25,7 @@ Partial Public Class clsNemzetkoziJegyzek
                     'azt kell találni meg kitörölni
                     For Each oNemInvers In moKuldemenyek
                         If oNemInvers.oInverzKapcsolodoKuldemenye IsNot Nothing AndAlso oNemInvers.oInverzKapcsolodoKuldemenye.Equals(oNKBase) Then
-                            oEntityInv = oNemInvers.Entity
-                            oNKBaseInv = oNemInvers
+                            oInverzek.Add(oNemInvers)
                         End If
                     Next
 
@@ -35,17 +35,20 @@ Partial Public Class clsNemzetkoziJegyzek
             Me.moJegyzekRepository.DeleteVamadatokFromKuldmeny(oEntity, oEntity.Vamadatok)
             End If
         Next
-        If oEntityInv IsNot Nothing AndAlso oNKBaseInv IsNot Nothing Then
-            Me.moKuldemenyek.Remove(oNKBaseInv)
-            Me.moJegyzekRepository.DeleteDokumentumokFromKuldmeny(oEntityInv, oEntityInv.Dokumentumok)
-            Me.moJegyzekRepository.DeleteVamadatokFromKuldmeny(oEntityInv, oEntityInv.Vamadatok)
-            ' This adds to the caller's list, so a read-only or fixed-size IList throws here.
-            xEntitiesToDelete.Add(oEntityInv)
-        End If
+        For Each oNKBaseInv In oInverzek
+            oEntityInv = oNKBaseInv.Entity
+            If oEntityInv IsNot Nothing AndAlso oNKBaseInv IsNot Nothing Then
+                Me.moKuldemenyek.Remove(oNKBaseInv)
+                Me.moJegyzekRepository.DeleteDokumentumokFromKuldmeny(oEntityInv, oEntityInv.Dokumentumok)
+                Me.moJegyzekRepository.DeleteVamadatokFromKuldmeny(oEntityInv, oEntityInv.Vamadatok)
+                ' This adds to the caller's list, so a read-only or fixed-size IList throws here.
+                xEntitiesToDelete.Add(oEntityInv)
+            End If
+        Next
 
 
         ' A single repository call deletes all listed shipments, including the appended reverse
-        ' shipment.
+        ' shipments.
         Me.moJegyzekRepository.DeleteKuldmenyekFromJegyzek(Me.moFeladoJegyzekEntity, xEntitiesToDelete)
 
 
@@ -162,11 +165,12 @@ Partial Public Class clsNemzetkoziJegyzek
         If oVarazslo.eState = clsNemzetkoziVarazsoltKuldemeny.meNemzetkoziVarazsoltKuldemenyStatusz.eHelyes Then
             If Not Me.moKuldemenyek.Contains(oVarazslo.oKuldemeny) Then
                 Dim oSorszamLockDummy = New clsSorszamLockDummy()
-                ' The shipment is added before UpdateEntity and stays in the list even when
+                ' The shipment is added before UpdateEntity and is removed again when
                 ' UpdateEntity returns an error.
                 Me.AddKuldemeny(oVarazslo.oKuldemeny)
                 sHiba = oVarazslo.oKuldemeny.UpdateEntity(Me.moFeladoJegyzekEntity, oSorszamLockDummy, xoKuldImp.Dokumentumok, xoKuldImp.Vamadatok, True)
                 If sHiba <> "" Then
+                    Me.RemoveKuldemeny(oVarazslo.oKuldemeny)
                     sHibaUzenet = sHiba
                     lRetVal = 1
                 Else
@@ -218,13 +222,14 @@ Partial Public Class clsNemzetkoziJegyzek
 
                 oVarazslo.oKuldemeny.EmailStatus = xSourceEntity.CimiratEmailStatusz
 
-                oVarazslo.SetKuldemenyAdatok(xSourceEntity, Me.moFeladoJegyzekEntity, Nothing, 0, True)
+                sHiba = oVarazslo.SetKuldemenyAdatok(xSourceEntity, Me.moFeladoJegyzekEntity, Nothing, 0, True)
+                If Not String.IsNullOrEmpty(sHiba) Then Exit For
                 ' Clearing the entity keeps the copy from sharing the source's entity.
                 oVarazslo.oKuldemeny.Entity = Nothing
                 Me.AddKuldemeny(oVarazslo.oKuldemeny)
             Next
 
-            ' sHiba is still empty at this point, so only bSave decides whether to save.
+            ' Nothing is saved when a copy failed the wizard's validation.
             If bSave AndAlso String.IsNullOrEmpty(sHiba) Then
                 Dim oSorszamLock As New clsSorszamLock
                 sHiba = Me.Save(oSorszamLock, False)
@@ -264,11 +269,12 @@ Partial Public Class clsNemzetkoziJegyzek
                 ' calls.
                 Dim dokumentumok As New List(Of NemzetkoziKuldemenyDokumentumEntity)
                 Dim vamadatok As New List(Of NemzetkoziKuldemenyVamadatEntity)
-                oKuldemeny.UpdateEntity(Me.moFeladoJegyzekEntity, xoLock, dokumentumok, vamadatok, bImport)
+                Dim sKuldHiba As String = oKuldemeny.UpdateEntity(Me.moFeladoJegyzekEntity, xoLock, dokumentumok, vamadatok, bImport)
+                If sKuldHiba <> "" AndAlso sHiba = "" Then sHiba = sKuldHiba
                 Me.moJegyzekRepository.DeleteDokumentumokFromKuldmeny(oKuldemeny.Entity, dokumentumok)
                 Me.moJegyzekRepository.DeleteVamadatokFromKuldmeny(oKuldemeny.Entity, vamadatok)
             Next
-            Return ""
+            Return sHiba
         Catch ex As Exception
             ' The exception is rethrown unchanged, and Finally releases the lock in every case
             ' after a successful Lock.
