@@ -281,8 +281,8 @@ Private moKuldemenyek As List(Of clsNemzetkoziVarazsoltKuldemeny)
 
     ''' <summary>
     ''' Order matters. The old item is removed and its inverse link cleared before the new one is
-    ''' added. If AddKuldemeny returns an error, the method returns at once with no copies and no
-    ''' save, and the old item is already removed.
+    ''' added. If AddKuldemeny returns an error, the old item is put back in the register and the
+    ''' method returns at once with no copies and no save.
     ''' </summary>
     Public Function Lezar(xiDarab As Long, bUVMasol As Boolean, bImport As Boolean) As String
 
@@ -311,6 +311,7 @@ Private moKuldemenyek As List(Of clsNemzetkoziVarazsoltKuldemeny)
             sRet = moJegyzek.AddKuldemeny(xoNiceNewKuldemeny)
 
             If Not String.IsNullOrEmpty(sRet) Then
+                If moBaseToModify IsNot Nothing Then moJegyzek.AddKuldemeny(moBaseToModify)
                 Return sRet
             End If
 
