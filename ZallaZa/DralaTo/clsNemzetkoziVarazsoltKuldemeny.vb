@@ -510,7 +510,7 @@ M_Err:
 
         If mbLeaf Then ChildI = Nothing : Exit Function
 
-        ChildI = mExItem(CStr(iInd))
+        ChildI = mExItem("#" & CStr(iInd))
 
         Exit Function
 
