@@ -272,6 +272,7 @@ Namespace DralaTo
                     ' Second pass: every extra is already loaded, so default, excluded and swap
                     ' extras can be resolved against any of them.
                     For Each oSzoKSz In oInitData.listKulonSzolg
+                        If Not gIsKulonszolg(oSzoKSz.sKSzolgId) Then Continue For
                         If oSzoKSz.sAlapKSzolg <> "" Then
                             ' Any exception in this block is dropped without adding error text.
                             Try
@@ -411,7 +412,7 @@ Namespace DralaTo
                                         If StrComp(oKSzolg.sKSzolgId, oSzoSzolgValtozat.sAlapKSzolg) = 0 Then
                                             ' The extra's group code must be a prefix of the base
                                             ' service id, and the first such extra wins.
-                                            If InStr(1, .AlapSzolg.sSzolgId, oKSzolg.sSzolgCsopKod) = 1 Then
+                                            If .AlapSzolg IsNot Nothing AndAlso InStr(1, .AlapSzolg.sSzolgId, oKSzolg.sSzolgCsopKod) = 1 Then
                                                 Try
                                                     .AlapErtKSz = gcolKulonszolgok(oKSzolg.sKSzolgId & "#" & oKSzolg.sSzolgCsopKod)
                                                     Exit For
@@ -452,6 +453,7 @@ Namespace DralaTo
                                 Dim bTalalt As Boolean = False
                                 ' sAlapKSzolgok is a comma-separated list of extra ids.
                                 For Each sAlapKSz As String In oAlapSzolg.sAlapKSzolgok.Split(","c)
+                                    bTalalt = False
                                     For Each oKSzolg In gcolKulonszolgok.Values
                                         If oKSzolg.sKSzolgId = sAlapKSz Then
                                             If InStr(1, .sSzolgId, oKSzolg.sSzolgCsopKod) = 1 Then
