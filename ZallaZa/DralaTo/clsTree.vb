@@ -51,7 +51,7 @@ Public Class clsTree
                     Optional ByRef vbMind As Boolean = False, _
                  Optional ByRef vcolMatchingValues As List(Of clsSzolgFeltetel) = Nothing, _
                  Optional ByRef dAlsoHatar As Decimal = Nothing, _
-                 Optional ByVal dFelsoHatar As Decimal = Nothing) _
+                 Optional ByRef dFelsoHatar As Decimal = Nothing) _
                  As Boolean
         On Error GoTo hiba
         colInput = vcolInput
@@ -162,7 +162,7 @@ hiba:
     ''' A node that fails Match cuts off its whole subtree. Without bVegig the walk stops at the
     ''' first leaf that passes, in the order colChildren.Values gives.
     ''' </summary>
-    Public Function CheckN(ByRef oObj As clsNewLeaf, Optional ByRef bVegig As Boolean = False, Optional ByRef dAlsoHatar As Decimal = Nothing, Optional ByVal dFelsoHatar As Decimal = Nothing) As Boolean
+    Public Function CheckN(ByRef oObj As clsNewLeaf, Optional ByRef bVegig As Boolean = False, Optional ByRef dAlsoHatar As Decimal = Nothing, Optional ByRef dFelsoHatar As Decimal = Nothing) As Boolean
         Dim bRet As Boolean
         On Error GoTo hiba
         If Not Match(oObj) Then
@@ -181,7 +181,7 @@ hiba:
 
         Dim oLeaf_n As clsNewLeaf
         For Each oLeaf_n In oObj.colChildren.Values
-            bRet = CheckN(oLeaf_n, bVegig)
+            bRet = CheckN(oLeaf_n, bVegig, dAlsoHatar, dFelsoHatar)
             If bRet Then
                 Exit For
             End If
@@ -197,7 +197,7 @@ hiba:
     ''' input skips that check. CDec parses with the current culture and raises on text that is not
     ''' a number.
     ''' </summary>
-    Public Function CheckL(ByRef oL As clsNewLeaf, Optional ByRef dAlsoHatar As Decimal = Nothing, Optional ByVal dFelsoHatar As Decimal = Nothing) As Boolean
+    Public Function CheckL(ByRef oL As clsNewLeaf, Optional ByRef dAlsoHatar As Decimal = Nothing, Optional ByRef dFelsoHatar As Decimal = Nothing) As Boolean
         On Error GoTo hiba
         Dim bRet As Boolean = True
         Dim msErtek, msSuly, msFizetesiMod As String
