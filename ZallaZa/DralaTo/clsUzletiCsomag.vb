@@ -76,6 +76,7 @@ Partial Public Class clsUzletiCsomag
                         sResult = String.Format(ClsResManager.GetString(83), clsPBFGlobal.GetSzolgParam("K_ENY", "A_175", "sulytol_kotelezo").ToString())
                     End If
                 Catch ex As Exception
+                    sResult = ex.Message
                 End Try
             End If
         End If
@@ -135,6 +136,7 @@ Partial Public Class clsUzletiCsomag
 
     Public Overrides Function SetOrzido(ByVal newValue As String) As String
         Dim sErrorMessage As String = ""
+        Dim sVezerHiba As String = ""
         Dim oKSz As clsKulonszolg
 
         Try
@@ -191,7 +193,7 @@ Partial Public Class clsUzletiCsomag
                                             ' here. It gets an error message instead, while K_EKE,
                                             ' K_EXT and K_RLC are removed whether or not it is the
                                             ' leader.
-                                            sErrorMessage = ClsResManager.GetString(89)
+                                            sVezerHiba = ClsResManager.GetString(89)
                                         End If
                                     End If
                                 End If
@@ -203,7 +205,7 @@ Partial Public Class clsUzletiCsomag
                                                 sErrorMessage = EltavolitKSzolgot(oKSzolg)
                                             End If
                                         Else
-                                            sErrorMessage = ClsResManager.GetString(90)
+                                            sVezerHiba = ClsResManager.GetString(90)
                                         End If
                                     End If
                                 End If
@@ -215,7 +217,7 @@ Partial Public Class clsUzletiCsomag
                                                 sErrorMessage = EltavolitKSzolgot(oKSzolg)
                                             End If
                                         Else
-                                            sErrorMessage = ClsResManager.GetString(91)
+                                            sVezerHiba = ClsResManager.GetString(91)
                                         End If
                                     End If
                                 End If
@@ -267,6 +269,7 @@ Partial Public Class clsUzletiCsomag
             Throw New Exception(Me.GetType().ToString() & "." & System.Reflection.MethodBase.GetCurrentMethod().Name & "} " & ex.Message, ex.InnerException)
         End Try
 
+        If sErrorMessage = "" Then sErrorMessage = sVezerHiba
         Return sErrorMessage
     End Function
 
@@ -725,7 +728,8 @@ err_:
     Public Overrides Function SetMegallapodasFuggoAdatok(oMegallapodas As ClsStr1.sclsMegallapodas) As String
         Dim sHibauzenet As String = ""
         Try
-            MyBase.SetMegallapodasFuggoAdatok(oMegallapodas)
+            sHibauzenet = MyBase.SetMegallapodasFuggoAdatok(oMegallapodas)
+            If "" <> sHibauzenet Then Return sHibauzenet
 
             ' Any agreement value other than "1" turns extra handling off.
             If "1" = oMegallapodas.sExtra Then
@@ -770,8 +774,8 @@ err_:
     End Function
 
     Public Overrides Function Porto() As Decimal
-        ' Porto stays 0 without K_BER, when the porto calculation reports a message, or on any
-        ' exception.
+        ' Porto stays 0 without K_BER or when the porto calculation reports a message. An
+        ' exception is passed on to the caller.
         Porto = 0
         Try
             If Not Me("K_BER") Is Nothing Then
@@ -795,6 +799,8 @@ err_:
                 End If
             End If
         Catch ex As Exception
+            FizdijSzamitas(False)
+            Throw New Exception(Me.GetType().ToString() & "." & System.Reflection.MethodBase.GetCurrentMethod().Name & "} " & ex.Message, ex)
 
         End Try
     End Function
