@@ -181,8 +181,8 @@ Vege:
 
             sAzonosito = sAzonosito.Replace(" ", "")
 
-            ' The lookup is made on the first two characters only.
-            Dim oTipusXSzolg As sclsTipusXSzolg = GetTipusXSzolg(Left(sAzonosito, 2))
+            ' The lookup is made on the whole identifier.
+            Dim oTipusXSzolg As sclsTipusXSzolg = GetTipusXSzolg(sAzonosito)
 
             If Not oTipusXSzolg Is Nothing Then
                 iKezMod = oTipusXSzolg.iKezelesiMod
@@ -251,7 +251,7 @@ Vege:
             ' Ha tartalmazza a - jelet, akkor a megfelelő helyeken kell hogy legyen a - jel!
             If InStr(sSzam, "-") > 0 Then
                 ' A - jel csak a 9 pozíciókban van
-                If (InStr(sSzam, "-") = 9 And InStrRev(sSzam, "-") = 9) Or (InStrRev(sSzam, "-") = 18) Then
+                If (InStr(sSzam, "-") = 9 And InStrRev(sSzam, "-") = 9) Or (InStr(sSzam, "-") = 9 And InStrRev(sSzam, "-") = 18) Then
                     sSzam = sSzam.Replace("-", "")
                     ' jó
                 Else
