@@ -31,7 +31,7 @@ namespace ceTe.BelleTor.Printing
 			// Set only once every check has passed; while it stays false the finally block
 			// disposes the base job, so a printer without fax support does not leave the file or
 			// document the base constructor opened still held.
-			bool flag = false;
+			bool completed = false;
 			try
 			{
 				// Fax support is checked after the base constructor has run, because the printer
@@ -41,11 +41,11 @@ namespace ceTe.BelleTor.Printing
 					throw new PrintingException("This printer (" + this.Printer.Name + ") does not support faxing.");
 				}
 				this._faxOptions = new FaxOptions(recipientNumber);
-				flag = true;
+				completed = true;
 			}
 			finally
 			{
-				if (!flag)
+				if (!completed)
 				{
 					// Runs only on failure: the exception still propagates, and the half-built job
 					// has already released its base resources.
@@ -66,7 +66,7 @@ namespace ceTe.BelleTor.Printing
 		{
 			// Same rule as the other overloads: the base job is disposed unless the fax check and
 			// options setup both complete.
-			bool flag = false;
+			bool completed = false;
 			try
 			{
 				if (!this.Printer.Fax)//printer dosen't support fax
@@ -74,11 +74,11 @@ namespace ceTe.BelleTor.Printing
 					throw new PrintingException("This printer (" + this.Printer.Name + ") does not support faxing.");
 				}
 				this._faxOptions = new FaxOptions(recipientNumber);
-				flag = true;
+				completed = true;
 			}
 			finally
 			{
-				if (!flag)
+				if (!completed)
 				{
 					base.Dispose(true);
 				}
@@ -99,7 +99,7 @@ namespace ceTe.BelleTor.Printing
 		{
 			// Same rule as the other overloads: the base job is disposed unless the fax check and
 			// options setup both complete.
-			bool flag = false;
+			bool completed = false;
 			try
 			{
 				if (!this.Printer.Fax)//printer dosen't support fax
@@ -107,11 +107,11 @@ namespace ceTe.BelleTor.Printing
 					throw new PrintingException("This printer (" + this.Printer.Name + ") does not support faxing.");
 				}
 				this._faxOptions = new FaxOptions(recipientNumber);
-				flag = true;
+				completed = true;
 			}
 			finally
 			{
-				if (!flag)
+				if (!completed)
 				{
 					base.Dispose(true);
 				}
@@ -129,7 +129,7 @@ namespace ceTe.BelleTor.Printing
 		{
 			// Same rule as the other overloads: the base job is disposed unless the fax check and
 			// options setup both complete.
-			bool flag = false;
+			bool completed = false;
 			try
 			{
 				if (!this.Printer.Fax)//printer dosen't support fax
@@ -137,11 +137,11 @@ namespace ceTe.BelleTor.Printing
 					throw new PrintingException("This printer (" + this.Printer.Name + ") does not support faxing.");
 				}
 				this._faxOptions = new FaxOptions(recipientNumber);
-				flag = true;
+				completed = true;
 			}
 			finally
 			{
-				if (!flag)
+				if (!completed)
 				{
 					base.Dispose(true);
 				}
@@ -160,7 +160,7 @@ namespace ceTe.BelleTor.Printing
 		{
 			// With no pages given, only the printer is checked here; pages are added later through
 			// Pages.
-			bool flag = false;
+			bool completed = false;
 			try
 			{
 				if (!this.Printer.Fax)//printer dosen't support fax
@@ -168,11 +168,11 @@ namespace ceTe.BelleTor.Printing
 					throw new PrintingException("This printer (" + this.Printer.Name + ") does not support faxing.");
 				}
 				this._faxOptions = new FaxOptions(recipientNumber);
-				flag = true;
+				completed = true;
 			}
 			finally
 			{
-				if (!flag)
+				if (!completed)
 				{
 					base.Dispose(true);
 				}
@@ -192,7 +192,7 @@ namespace ceTe.BelleTor.Printing
 		{
 			// Same rule as the other overloads: the base job is disposed unless the fax check and
 			// options setup both complete.
-			bool flag = false;
+			bool completed = false;
 			try
 			{
 				if (!this.Printer.Fax)//printer dosen't support fax
@@ -200,11 +200,11 @@ namespace ceTe.BelleTor.Printing
 					throw new PrintingException("This printer (" + this.Printer.Name + ") does not support faxing.");
 				}
 				this._faxOptions = new FaxOptions(recipientNumber);
-				flag = true;
+				completed = true;
 			}
 			finally
 			{
-				if (!flag)
+				if (!completed)
 				{
 					base.Dispose(true);
 				}
@@ -225,7 +225,7 @@ namespace ceTe.BelleTor.Printing
 		{
 			// Same rule as the other overloads: the base job is disposed unless the fax check and
 			// options setup both complete.
-			bool flag = false;
+			bool completed = false;
 			try
 			{
 				if (!this.Printer.Fax)//printer dosen't support fax
@@ -233,11 +233,11 @@ namespace ceTe.BelleTor.Printing
 					throw new PrintingException("This printer (" + this.Printer.Name + ") does not support faxing.");
 				}
 				this._faxOptions = new FaxOptions(recipientNumber);
-				flag = true;
+				completed = true;
 			}
 			finally
 			{
-				if (!flag)
+				if (!completed)
 				{
 					base.Dispose(true);
 				}
@@ -255,7 +255,7 @@ namespace ceTe.BelleTor.Printing
 		{
 			// Same rule as the other overloads: the base job is disposed unless the fax check and
 			// options setup both complete.
-			bool flag = false;
+			bool completed = false;
 			try
 			{
 				if (!this.Printer.Fax)//printer dosen't support fax
@@ -263,11 +263,11 @@ namespace ceTe.BelleTor.Printing
 					throw new PrintingException("This printer (" + this.Printer.Name + ") does not support faxing.");
 				}
 				this._faxOptions = new FaxOptions(recipientNumber);
-				flag = true;
+				completed = true;
 			}
 			finally
 			{
-				if (!flag)
+				if (!completed)
 				{
 					base.Dispose(true);
 				}
@@ -285,7 +285,7 @@ namespace ceTe.BelleTor.Printing
 		{
 			// Same rule as the other overloads: the base job is disposed unless the fax check and
 			// options setup both complete.
-			bool flag = false;
+			bool completed = false;
 			try
 			{
 				if (!this.Printer.Fax)//printer dosen't support fax
@@ -293,11 +293,11 @@ namespace ceTe.BelleTor.Printing
 					throw new PrintingException("This printer (" + this.Printer.Name + ") does not support faxing.");
 				}
 				this._faxOptions = new FaxOptions(recipientNumber);
-				flag = true;
+				completed = true;
 			}
 			finally
 			{
-				if (!flag)
+				if (!completed)
 				{
 					base.Dispose(true);
 				}
@@ -316,7 +316,7 @@ namespace ceTe.BelleTor.Printing
 		{
 			// Same rule as the other overloads: the base job is disposed unless the fax check and
 			// options setup both complete.
-			bool flag = false;
+			bool completed = false;
 			try
 			{
 				if (!this.Printer.Fax)//printer dosen't support fax
@@ -324,11 +324,11 @@ namespace ceTe.BelleTor.Printing
 					throw new PrintingException("This printer (" + this.Printer.Name + ") does not support faxing.");
 				}
 				this._faxOptions = new FaxOptions(recipientNumber);
-				flag = true;
+				completed = true;
 			}
 			finally
 			{
-				if (!flag)
+				if (!completed)
 				{
 					base.Dispose(true);
 				}

@@ -60,11 +60,11 @@ namespace ceTe.BelleTor.Printing
 		
 		private void ReleasePages()
 		{
-			int num;
+			int pageIndex;
 			InputPdfPage[] pages = this._pages;
 			if (pages != null)
 			{
-				num = 0;
+				pageIndex = 0;
 				if (0 < pages.Length)
 				{
 					do
@@ -72,18 +72,18 @@ namespace ceTe.BelleTor.Printing
 						// The field is read again on each pass because disposing a page may affect
 						// the list.
 						pages = this._pages;
-						if (pages[num] != null)
+						if (pages[pageIndex] != null)
 						{
-							IDisposable disposable = pages[num];
+							IDisposable disposable = pages[pageIndex];
 							if (disposable != null)
 							{
 								disposable.Dispose();
 							}
-							this._pages[num] = null;
+							this._pages[pageIndex] = null;
 						}
-						num = num + 1;
+						pageIndex = pageIndex + 1;
 					}
-					while (num < this._pages.Length);
+					while (pageIndex < this._pages.Length);
 				}
 			}
 			// After release, Count and the indexer throw because the array is gone.

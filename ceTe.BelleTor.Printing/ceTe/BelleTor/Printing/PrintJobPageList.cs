@@ -42,26 +42,25 @@ namespace ceTe.BelleTor.Printing
 		/// <param name="pageCount">The number of pages to print.</param>
 		public void Add(string pdfFilePath, int startPage, int pageCount)
 		{
-			// num is the zero-based page index and num1 counts pages added. Example: startPage 3,
-			// pageCount 2 on a 10-page file adds indexes 2 and 3.
-			int num,num1;
+			// Example: startPage 3, pageCount 2 on a 10-page file adds indexes 2 and 3.
+			int pageIndex,addedCount;
 			InputPdf inputPdf = new InputPdf(pdfFilePath);
 			// The opened file is registered with the job so it is disposed along with the job, not
 			// by this list.
 			this._printJob.InputputPdfToDispose.Add(inputPdf);
-			num = startPage - 1;
-			num1 = 0;
+			pageIndex = startPage - 1;
+			addedCount = 0;
 			// A pageCount of zero or less adds nothing. A range that runs past the end stops at
 			// the last page without error, so fewer than pageCount pages may be added.
 			if (0 < pageCount)
 			{
-				while (num < inputPdf.Pages.Count)
+				while (pageIndex < inputPdf.Pages.Count)
 				{
-					InputPdfPage inputPdfPage = inputPdf.Pages[num];
-					num = num + 1;
+					InputPdfPage inputPdfPage = inputPdf.Pages[pageIndex];
+					pageIndex = pageIndex + 1;
 					this._pages.Add(new PrintJobPage(this._printJob, inputPdfPage));
-					num1 = num1 + 1;
-					if (num1 >= pageCount)
+					addedCount = addedCount + 1;
+					if (addedCount >= pageCount)
 					{
 						break;
 					}
@@ -95,18 +94,18 @@ namespace ceTe.BelleTor.Printing
 		/// <param name="pdfFilePath">The path of the PDF file</param>
 		public void Add(string pdfFilePath)
 		{
-			int num;
+			int pageIndex;
 			InputPdf inputPdf = new InputPdf(pdfFilePath);
 			this._printJob.InputputPdfToDispose.Add(inputPdf);
-			num = 0;
+			pageIndex = 0;
 			if (0 < inputPdf.Pages.Count)
 			{
 				do
 				{
-					this._pages.Add(new PrintJobPage(this._printJob, inputPdf.Pages[num]));
-					num = num + 1;
+					this._pages.Add(new PrintJobPage(this._printJob, inputPdf.Pages[pageIndex]));
+					pageIndex = pageIndex + 1;
 				}
-				while (num < inputPdf.Pages.Count);
+				while (pageIndex < inputPdf.Pages.Count);
 			}
 		}
 		/// <summary>
@@ -134,17 +133,17 @@ namespace ceTe.BelleTor.Printing
 		public void Add(InputPdf pdf, int startPage, int pageCount)
 		{
 			// Same range rules as the file overload, but the caller keeps ownership of pdf.
-			int num = startPage - 1;
-			int num1 = 0;
+			int pageIndex = startPage - 1;
+			int addedCount = 0;
 			if (0 < pageCount)
 			{
-				while (num < pdf.Pages.Count)
+				while (pageIndex < pdf.Pages.Count)
 				{
-					InputPdfPage inputPdfPage = pdf.Pages[num];
-					num = num + 1;
+					InputPdfPage inputPdfPage = pdf.Pages[pageIndex];
+					pageIndex = pageIndex + 1;
 					this._pages.Add(new PrintJobPage(this._printJob, inputPdfPage));
-					num1 = num1 + 1;
-					if (num1 >= pageCount)
+					addedCount = addedCount + 1;
+					if (addedCount >= pageCount)
 					{
 						break;
 					}
@@ -159,15 +158,15 @@ namespace ceTe.BelleTor.Printing
 		/// input PDF document.</param>
 		public void Add(InputPdf pdf)
 		{
-			int num = 0;
+			int pageIndex = 0;
 			if (0 < pdf.Pages.Count)
 			{
 				do
 				{
-					this._pages.Add(new PrintJobPage(this._printJob, pdf.Pages[num]));
-					num = num + 1;
+					this._pages.Add(new PrintJobPage(this._printJob, pdf.Pages[pageIndex]));
+					pageIndex = pageIndex + 1;
 				}
-				while (num < pdf.Pages.Count);
+				while (pageIndex < pdf.Pages.Count);
 			}
 		}
 		internal PrintJobPageList(PrintJob parentPrintJob, int initialCount)
@@ -178,19 +177,19 @@ namespace ceTe.BelleTor.Printing
 		
 		internal void PrintAll()
 		{
-			int num = 0;
+			int pageIndex = 0;
 			if (0 < this._pages.Count)
 			{
 				// Abort is checked before each page, so pages already sent stay printed and the
 				// remaining pages are skipped.
 				while (!this._printJob.PrintJobAborted)
 				{
-					this._pages[num].PrintPage();
+					this._pages[pageIndex].PrintPage();
 					// Each page's native data is released right after it prints, so a long job
 					// does not hold every page at once.
-					this._pages[num].InputPdfPage.ReleasePage();
-					num = num + 1;
-					if (num >= this._pages.Count)
+					this._pages[pageIndex].InputPdfPage.ReleasePage();
+					pageIndex = pageIndex + 1;
+					if (pageIndex >= this._pages.Count)
 					{
 						break;
 					}
