@@ -58,6 +58,39 @@ namespace Cimiratkitolto.Tests.Logic
         }
 
         /// <summary>
+        /// A printed single (per-piece priced) item saved again with joint delivery on, as the list
+        /// import sets it when joint delivery is the default: nothing on the label changed, so the
+        /// label stays printed and the item keeps its tracking number.
+        /// </summary>
+        [Fact]
+        public void C3_NyomtatottDarabdijasKuldemenyEgyuttesKezbesitessel_NemKellUjCimirat()
+        {
+            var cimzett = BelfoldiJegyzekTests.PartnerMentes("Kiss Anna", "1011", "Budapest", "Fő", "utca", "2");
+            BelfoldiJegyzekTests.KuldemenyRogzites(BelfoldiJegyzekTests.JegyzekNyitas(false), cimzett, 800);
+            TesztCeg.Sql(_ceg.Lokalis, "UPDATE Kuldemenyek SET CimiratNyomtatasiStatusz = 1");
+            var jegyzek = NyitottLista();
+            var eredeti = jegyzek.Kuldemenyek.Single();
+            Assert.Equal(("DARAB", false), (eredeti.DijTipus, eredeti.IsSzallitmanyKezelet));
+
+            var kuldemeny = Kuldemeny.GetUjKuldemeny(jegyzek, eredeti.GetEntity().Clone() as Cimiratkitolto.Model.KuldemenyEntity);
+            kuldemeny.LoadDijszamitas(true, eredeti.GetEntity(), false, false);
+            var partner = kuldemeny.GetPartner();
+            bool isUj = false;
+            kuldemeny.SetPreCimadat(partner, ref isUj);
+            kuldemeny.SetCimadat(partner, isUj, partner.KivalasztottCim.KezbesitesiMod);
+            kuldemeny.IsSzallitmanyKezelet = true;
+            int import = 0;
+            Assert.Equal("", kuldemeny.Dijszamitas(ref import, false));
+            Assert.Equal("", kuldemeny.Mentes(true, kuldemeny.GetValasztahatoAlapszolgaltatasok().OrderBy(s => s.FizDij).First().SzolgValtozat, 0, false, false));
+            jegyzek.Save();
+
+            var mentett = NyitottLista().Kuldemenyek.Single();
+            Assert.Equal(Kuldemeny.CimiratNyomtatasiStatus.Nyomtatva, mentett.CimiratStatusz);
+            Assert.Equal(1000, mentett.Ragszam);
+            Assert.Equal(99, new UnitOfWorkLocalDb().Ragszamok.GetFelhasznalhatoRagszamok(1));
+        }
+
+        /// <summary>
         /// +inverse and +exchange package (PluszInverzCommand, PluszCsereCsomagCommand) on a recorded
         /// item, as the wizard runs them: InitWizard's return item, the address step's SetCimadat with
         /// its fee run, the data step's BeforeShow and KepernyoFrissit fee runs, then OnFinish.
