@@ -168,5 +168,18 @@ namespace Cimiratkitolto.Tests.Logic
             Assert.Null(FeladojegyzekManager.Instance.GetNyitottFeladojegyzek(false));
             Assert.Equal(0L, TesztCeg.Sql(_ceg.Lokalis, "SELECT COUNT(*) FROM Kuldemenyek"));
         }
+
+        /// <summary>MasolasExecute when the tracking-number range has run out: the copy reports it and stores nothing.</summary>
+        [Fact]
+        public void C5_MasolasElfogyottRagszamkeszlettel_HibatAdEsNemMent()
+        {
+            var cimzett = BelfoldiJegyzekTests.PartnerMentes("Kiss Anna", "1011", "Budapest", "Fő", "utca", "2");
+            BelfoldiJegyzekTests.KuldemenyRogzites(BelfoldiJegyzekTests.JegyzekNyitas(false), cimzett, 3000);
+            TesztCeg.Sql(_ceg.Lokalis, "UPDATE Ragszamok SET Utolso = Zaro WHERE Kategoria = 1");
+            var jegyzek = NyitottLista();
+
+            Assert.False(string.IsNullOrEmpty(KuldemenyMasolasManager.Masolas(jegyzek, jegyzek.Kuldemenyek.Single(), 2, new BeallitasokManager().GetAlapbeallitasok().SzallitmanyEgyuttesKezbesitese, true, msg => false)));
+            Assert.Equal(new[] { 1000 }, NyitottLista().Kuldemenyek.Select(k => k.Ragszam));
+        }
     }
 }
