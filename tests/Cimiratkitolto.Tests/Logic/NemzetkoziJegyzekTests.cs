@@ -224,5 +224,48 @@ namespace Cimiratkitolto.Tests.Logic
             Assert.Contains("John Smith", cimirat);
             Assert.Contains("RS", cimirat);
         }
+
+        /// <summary>
+        /// The list view's copy (NemzetkoziKuldemenyMasolasManager.Masolas) of a shipment whose country a later
+        /// master-data load dropped from the country list: the copy is refused with the wizard's message, nothing is added.
+        /// </summary>
+        [Fact]
+        public void C5_NemzetkoziKuldemenyMasolasa_AzOrszagListabolHianyzoOrszaggal()
+        {
+            KuldemenyVarazslo(JegyzekNyitas(), PartnerMentes("John Smith", "RS", "11000", "Beograd", "Knez Mihailova 1"), 800);
+            TesztCeg.Sql(_ceg.Global, "DELETE FROM Orszagok WHERE sOrszId = 'RS'");
+            var jegyzek = NyitottLista();
+
+            Assert.Equal("Ismeretlen ország", NemzetkoziKuldemenyMasolasManager.Masolas(jegyzek, jegyzek.Kuldemenyek.Single(), 1, true));
+            Assert.Single(NyitottLista().Kuldemenyek);
+        }
+
+        /// <summary>
+        /// The wizard's OnFinish (Mentes) when the tracking-number range of category 2 is used up: the save is refused
+        /// with a message and no shipment is stored.
+        /// </summary>
+        [Fact]
+        public void C4_NemzetkoziKuldemenyMentese_ElfogyottRagszamtartomannyal()
+        {
+            var jegyzek = JegyzekNyitas();
+            TesztCeg.Sql(_ceg.Lokalis, "UPDATE Ragszamok SET Utolso = Zaro WHERE Kategoria = 2");
+            var cimzett = PartnerMentes("John Smith", "RS", "11000", "Beograd", "Knez Mihailova 1");
+
+            Assert.False(BelfoldiJegyzekTests.RagszamEllenorzes(1, 2));
+            var kuldemeny = NemzetkoziKuldemeny.GetUjKuldemeny(jegyzek, null);
+            kuldemeny.LoadDijszamitas(false, null, false);
+            int import = 0;
+            kuldemeny.SetCimadat(cimzett, "HA");
+            kuldemeny.Tomeg = 1;
+            Assert.Equal("", kuldemeny.Dijszamitas(ref import, false));
+            var alapszolgaltatas = kuldemeny.GetValasztahatoAlapszolgaltatasok(cimzett.KivalasztottCim.OrszagKod).First(a => a.sSzolgId == "A_121_CSG");
+            kuldemeny.Tipus = alapszolgaltatas.sSzolgId;
+            kuldemeny.SetKuldemenyTipus(alapszolgaltatas.kuldTipus);
+            kuldemeny.Tomeg = 800;
+            kuldemeny.KuldemenyKategoria = 31;
+            Assert.Equal("", kuldemeny.Dijszamitas(ref import, false));
+            Assert.NotEqual("", kuldemeny.Mentes(kuldemeny.NemzetkoziKuldemenyVamadatok.ToList(), kuldemeny.NemzetkoziKuldemenyDokumentumok.ToList(), 0, false, false));
+            Assert.Empty(NyitottLista().Kuldemenyek);
+        }
     }
 }
