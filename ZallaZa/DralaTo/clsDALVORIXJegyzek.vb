@@ -234,13 +234,14 @@ Namespace DralaTo
                 sHibaUzenet = sNetto
                 Return IIf(String.IsNullOrEmpty(sHibaUzenet), 0, 1)
             ElseIf oVK.eState = clsDALVORIXVarazsoltKuldemeny.meDALVORIXVarazsoltKuldemenyStatusz.eHelyes Then
-                ' The parcel joins its shipment before saving. If Save fails, the parcel stays
-                ' there in memory and 1 is returned.
+                ' The parcel joins its shipment before saving. If Save fails, the parcel is taken
+                ' out again and 1 is returned.
                 xoSzall.AddKuldemeny(oVK.oKuldemeny, True)
                 'Sorszám lekérdezés
                 Dim oLock As New clsSorszamLockDummy
                 sNetto = Me.Save(oLock)
                 If sNetto <> "" Then
+                    xoSzall.RemoveKuldemeny(oVK.oKuldemeny)
                     sHibaUzenet = sNetto
                     Return 1L
                 Else
