@@ -720,7 +720,8 @@ Namespace DralaTo
                     End If
 
                     Dim xoKuld As New clsDALVORIXVarazsoltKuldemeny(xSourceEntity.SzolgValtozat, UVFizmod) : xoKuld.oKuldemeny.oSzallitmany = oApagySzallitmany : xoKuld.oKuldemeny.SetMegallapodasFuggoAdatok(moMegallapodas) : xoKuld.oKuldemeny.SetCimadat(oApagySzallitmany.oCimadat) : xoKuld.oKuldemeny.EmailStatus = xSourceEntity.CimiratEmailStatusz
-                    xoKuld.SetKuldemenyAdatok(xSourceEntity, moFeladoJegyzekEntity, Nothing, Nothing, True)
+                    sError = xoKuld.SetKuldemenyAdatok(xSourceEntity, moFeladoJegyzekEntity, Nothing, Nothing, True)
+                    If sError <> "" Then Return sError
 
                     xoKuld.oKuldemeny.Entity = Nothing ' mert az feltölt 
                     oApagySzallitmany.AddKuldemeny(xoKuld.oKuldemeny, False)
