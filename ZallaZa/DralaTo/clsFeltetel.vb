@@ -979,8 +979,7 @@ hiba:
   End Function
 
   Public Function MaxErtek(Optional sSzolgId As String = "") As Decimal
-    ' Same rule as MaxSuly, applied to value limits, with the sSzolgId filter of MinErtek. The
-    ' starting value is the first key's limit, rounded by Convert.ToInt32.
+    ' Same rule as MaxSuly, applied to value limits, with the sSzolgId filter of MinErtek.
     On Error GoTo hiba
     Dim oSzlaFelt As clsSzolgFeltetel
     Dim oMinsly As Object
@@ -1014,7 +1013,7 @@ hiba:
     If omaxsuly.Count = 0 Then
       MaxErtek = 0
     Else
-      MaxErtek = Convert.ToInt32(omaxsuly.Values(0))
+      MaxErtek = Convert.ToDecimal(omaxsuly.Values(0))
       For Each oMinsly In omaxsuly.Values
         If (MaxErtek = 0 Or MaxErtek > oMinsly) And oMinsly > 0 Then
           MaxErtek = oMinsly
