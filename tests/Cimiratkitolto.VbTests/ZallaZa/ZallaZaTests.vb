@@ -174,7 +174,7 @@ Public Class ZallaZaTests
     ''' The engine's tariff from the agreement and the reference data, as Feladojegyzek.LoadDalvorixJegyzek
     ''' hands it to clsPBFGlobal.Initialize.
     ''' </summary>
-    Private Shared Function Inicializal(ByVal oRepo As IFeladojegyzekRepository, Optional ByVal sMegall As String = "M1") As String
+    Private Shared Function Inicializal(ByVal oRepo As IFeladojegyzekRepository, Optional ByVal sMegall As String = "M1", Optional ByVal oModosit As Action(Of ClsStr1.POB.clsInitData) = Nothing) As String
         Dim oAlap As IAlapAdatRepository = New UnitOfWorkGlobalDb().Alapadatok
         Dim dMa As Date = Date.Now
         Dim oInitData As New ClsStr1.POB.clsInitData With {
@@ -192,6 +192,7 @@ Public Class ZallaZaTests
             .listIdoablak = oAlap.ListsclsIdoablakok(), .listHulladek = oAlap.ListsclsHulladekok(),
             .listOrszag = oAlap.ListsclsOrszagok(), .listValuta = oAlap.ListsclsValutak(), .listValasztas = oAlap.ListsclsValasztasok(),
             .sPHDijTipus = "PH", .listAFAKulcs = oRepo.GetErvenyesDijTorzs(Of ClsStr1.sclsAFAKulcs)(TorzsadatVerzioTipus.AfaKulcs, dMa)}
+        If oModosit IsNot Nothing Then oModosit(oInitData)
         Return clsPBFGlobal.Initialize(True, oInitData, New List(Of MeretBeallitas))
     End Function
 
@@ -227,6 +228,58 @@ Public Class ZallaZaTests
             Assert.Equal("", oVarazslo.SetKuldemenyAdatok(oMentett, iImport))
             Assert.Equal(1500D, oMentett.AlapDij)
             Assert.Equal(1500D + 750D, oMentett.FizDij)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' An extra whose id lacks the K_ prefix is reported, and the rest of the catalogue still loads.
+    ''' </summary>
+    <Fact>
+    Public Sub Inicializal_RosszKulonszolgAzonositoMellettIsBetolt()
+        Using oUow As New UnitOfWorkLocalDb()
+            Dim sHiba As String = Inicializal(oUow.JegyzekRepo, "M1", Sub(d) d.listKulonSzolg = d.listKulonSzolg.Concat(
+                {New ClsStr1.sclsKulonSzolg With {.sKSzolgId = "X_TER", .sSzolgCsopKod = "A_175", .sNev = "Rossz"}}).ToList())
+            Assert.Equal(vbCrLf & "A(z) Rossz különszolgáltatás azonosítója nem megfelelő!", sHiba)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A domestic parcel whose variant also offers an extra for abroad only (K_KUL) and one whose
+    ''' default is that extra (K_FUG): both are left out of the selectable list.
+    ''' </summary>
+    <Fact>
+    Public Sub BelfoldiValaszthato_KulfoldiAlapertelmezettuKulonszolgKimarad()
+        Using oUow As New UnitOfWorkLocalDb()
+            Dim oMegallapodas = oUow.JegyzekRepo.ListAktivMegallapodasok(Date.Now).First(Function(m) m.Azonosito = "M1")
+            Assert.Equal("", Inicializal(oUow.JegyzekRepo, "M1", Sub(d)
+                d.listKulonSzolg = d.listKulonSzolg.Concat({
+                    New ClsStr1.sclsKulonSzolg With {.sKSzolgId = "K_KUL", .sSzolgCsopKod = "A_175", .sNev = "K_KUL", .sAlapKSzolg = "", .sErtRelacio = "K"},
+                    New ClsStr1.sclsKulonSzolg With {.sKSzolgId = "K_FUG", .sSzolgCsopKod = "A_175", .sNev = "K_FUG", .sAlapKSzolg = "K_KUL", .sErtRelacio = "B"}}).ToList()
+                d.listKulonszolgDij = d.listKulonszolgDij.Concat({New ClsStr1.sclsKulonszolgDij With {.sSzolg = "K_KUL", .sDijak = "0"},
+                    New ClsStr1.sclsKulonszolgDij With {.sSzolg = "K_FUG", .sDijak = "0"}}).ToList()
+                d.listSzolgFelt = d.listSzolgFelt.Concat({New ClsStr1.sclsSzolgFelt With {.sSzolg = "K_FUG", .sSzolgCsopKod = "A_175", .sRelacio = "B", .sFKod1 = "def"}}).ToList()
+                d.listSzolgValtozat = d.listSzolgValtozat.Select(Function(v) New ClsStr1.sclsSzolgValtozat With {.sValtozatId = v.sValtozatId, .sNev = v.sNev,
+                    .sSzolg = v.sSzolg, .sAlapKSzolg = v.sAlapKSzolg, .sValKSzolgok = If(v.sSzolg = "A_175_UZL", v.sValKSzolgok & ",K_KUL,K_FUG", v.sValKSzolgok)}).ToList()
+            End Sub))
+            Dim oJegyzekE As New FeladojegyzekEntity With {.Nev = "Teszt", .Nyitas = Date.Now, .Feladas = Date.Now, .Allapot = FeladojegyzekAllapot.Nyitott,
+                .MegallapodasId = oMegallapodas.Id, .Megallapodas = oMegallapodas, .FeladoIranyitoszam = "1011"}
+            oUow.JegyzekRepo.AddJegyzek(oJegyzekE)
+            oUow.Commit()
+            Dim oVarazslo As clsDALVORIXVarazslo = New clsDALVORIXJegyzek(oJegyzekE, oUow.JegyzekRepo).UjKuldemeny(False)
+            oVarazslo.Reset(False)
+            Dim oCim As New clsSzallitmanyCimadat With {.sNev = "Kiss Anna", .sIrsz = "1011", .sTelepules = "Budapest", .sKozteruletNev = "Fő",
+                .sKozteruletJelleg = "utca", .sHazszam = "1", .sKezbesitesHelye = "HA"}
+            Dim bUj As Boolean = False
+            Assert.Equal("", oVarazslo.PreSetCimadat(oCim, bUj))
+            Assert.Equal("", oVarazslo.SetCimadat(oCim, bUj))
+            Dim oKuld As New KuldemenyEntity With {.CimzettNev = "Kiss Anna", .CimzettIrsz = "1011", .Suly = 3000, .KezbHely = "HA", .OrzIdo = "0"}
+            oKuld.Kulonszolgaltatasok.Add("K_TER")
+            Dim iImport As Integer = 0
+            Assert.Equal("", oVarazslo.SetKuldemenyAdatok(oKuld, iImport))
+            Dim listValaszthato As List(Of String) = oVarazslo.ValaszthatoKulonszolgok(iImport)
+            Assert.Contains("K_TER", listValaszthato)
+            Assert.DoesNotContain("K_KUL", listValaszthato)
+            Assert.DoesNotContain("K_FUG", listValaszthato)
         End Using
     End Sub
 
