@@ -35,8 +35,10 @@ Public Class ZallaZaAdatbazis
         Sql(Globalis, "INSERT INTO sclsSzolgaltatas (sSzolgId, sNev, sRovNev, iKezelesiMod, sErtRelacio) VALUES ('A_175_UZL', 'Üzleti csomag', 'UZL', 2, 'B')")
         Sql(Globalis, "INSERT INTO sclsKulonSzolg (sKSzolgId, sSzolgCsopKod, sNev, sKSzolgKod, sAlapKSzolg, sKizartKSzolgok, sErtRelacio, sCsereKSzolgok, sTartKSzolgok, sCimDijKisero) VALUES ('K_TER', 'A_175', 'Terjedelmes', 'TER', '', '', 'B', '', '', '1')")
         Sql(Globalis, "INSERT INTO sclsKulonSzolg (sKSzolgId, sSzolgCsopKod, sNev, sKSzolgKod, sAlapKSzolg, sKizartKSzolgok, sErtRelacio, sCsereKSzolgok, sTartKSzolgok, sCimDijKisero) VALUES ('K_ORZ', 'A_175', 'Őrzés', 'ORZ', '', '', 'B', '', '', '1')")
+        ' The parcel-group extra K_TEP is charged from the extras' tariff.
+        Sql(Globalis, "INSERT INTO sclsKulonSzolg (sKSzolgId, sSzolgCsopKod, sNev, sKSzolgKod, sAlapKSzolg, sKizartKSzolgok, sErtRelacio, sCsereKSzolgok, sTartKSzolgok, sCimDijKisero) VALUES ('K_TEP', 'A_175_UZL', 'TEP', 'TEP', '', '', 'B', '', '', '1')")
         For Each sValtozat As String In {"V_UZL_1", "V_UZL_2", "V_UZL_3"}
-            Sql(Globalis, "INSERT INTO sclsSzolgValtozat (sValtozatId, sNev, sSzolg, sAlapKSzolg, sValKSzolgok) VALUES (@p0, @p0, 'A_175_UZL', '', 'K_TER,K_ORZ')", sValtozat)
+            Sql(Globalis, "INSERT INTO sclsSzolgValtozat (sValtozatId, sNev, sSzolg, sAlapKSzolg, sValKSzolgok) VALUES (@p0, @p0, 'A_175_UZL', '', 'K_TER,K_ORZ,K_TEP')", sValtozat)
         Next
         Sql(Globalis, "INSERT INTO sclsTipusXSzolg (sKuldTipus, iHossz, sOrszKod, sSzolg, sEgysRakTip, sErtRelacio) VALUES ('PN', 13, '', 'A_175_UZL', 'CS', 'B')")
         ' The international services, one variant each, as clsNemzetkoziVarazslo builds them all; Austria, paid in euro.
@@ -58,6 +60,7 @@ Public Class ZallaZaAdatbazis
             Verzio(oAdat, TorzsadatVerzioTipus.AlapszolgDij, "M1").AlapszolgDijak.Add(New ClsStr1.sclsAlapszolgDij With {.sSzolg = "A_175_UZL", .sSulyhatarok = "1000,5000", .sDijak = "1500,2500"})
             With Verzio(oAdat, TorzsadatVerzioTipus.KulonszolgDij, "M1").KulonszolgDijak
                 .Add(New ClsStr1.sclsKulonszolgDij With {.sSzolg = "K_ORZ", .sDijak = "0"})
+                .Add(New ClsStr1.sclsKulonszolgDij With {.sSzolg = "K_TEP", .sDijak = "300"})
             End With
             ' Bulky handling costs half the base fee.
             Verzio(oAdat, TorzsadatVerzioTipus.SzorzosDij, "M1").SzorzosDijak.Add(New ClsStr1.sclsSzorzosDij With {.sSzolg = "K_TER", .sSzorzando = "ALAPDIJ", .dSzorzo = 0.5D})
@@ -72,6 +75,7 @@ Public Class ZallaZaAdatbazis
                 .Add(New ClsStr1.sclsSzolgFelt With {.sSzolg = "A_175_UZL", .sSzolgCsopKod = "", .sRelacio = "B", .sFKod1 = "def"})
                 .Add(New ClsStr1.sclsSzolgFelt With {.sSzolg = "K_TER", .sSzolgCsopKod = "A_175", .sRelacio = "B", .sFKod1 = "def"})
                 .Add(New ClsStr1.sclsSzolgFelt With {.sSzolg = "K_ORZ", .sSzolgCsopKod = "A_175", .sRelacio = "B", .sFKod1 = "def"})
+                .Add(New ClsStr1.sclsSzolgFelt With {.sSzolg = "K_TEP", .sSzolgCsopKod = "A_175_UZL", .sRelacio = "B", .sFKod1 = "def"})
                 .Add(New ClsStr1.sclsSzolgFelt With {.sSzolg = "A_121_CSG", .sSzolgCsopKod = "", .sRelacio = "K", .sOrszag = "", .sFKod1 = "def"})
             End With
             With Verzio(oAdat, TorzsadatVerzioTipus.SzolgParam, Nothing).SzolgParams
@@ -280,6 +284,28 @@ Public Class ZallaZaTests
             Assert.Contains("K_TER", listValaszthato)
             Assert.DoesNotContain("K_KUL", listValaszthato)
             Assert.DoesNotContain("K_FUG", listValaszthato)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub BelfoldiDij_TEPKulonszolgDijFelszamitva()
+        Using oUow As New UnitOfWorkLocalDb()
+            Dim oMegallapodas = oUow.JegyzekRepo.ListAktivMegallapodasok(Date.Now).First(Function(m) m.Azonosito = "M1")
+            Assert.Equal("", Inicializal(oUow.JegyzekRepo))
+            Dim oJegyzekE As New FeladojegyzekEntity With {.Nev = "Teszt", .Nyitas = Date.Now, .Feladas = Date.Now, .Allapot = FeladojegyzekAllapot.Nyitott,
+                .MegallapodasId = oMegallapodas.Id, .Megallapodas = oMegallapodas, .FeladoIranyitoszam = "1011"}
+            Dim oVarazslo As clsDALVORIXVarazslo = New clsDALVORIXJegyzek(oJegyzekE, oUow.JegyzekRepo).UjKuldemeny(False)
+            oVarazslo.Reset(False)
+            Dim oCim As New clsSzallitmanyCimadat With {.sNev = "Kiss Anna", .sIrsz = "1011", .sTelepules = "Budapest", .sKozteruletNev = "Fő",
+                .sKozteruletJelleg = "utca", .sHazszam = "1", .sKezbesitesHelye = "HA"}
+            Dim bUj As Boolean = False
+            Assert.Equal("", oVarazslo.PreSetCimadat(oCim, bUj))
+            Assert.Equal("", oVarazslo.SetCimadat(oCim, bUj))
+            Dim oKuld As New KuldemenyEntity With {.CimzettNev = "Kiss Anna", .CimzettIrsz = "1011", .Suly = 3000, .KezbHely = "HA", .OrzIdo = "0"}
+            oKuld.Kulonszolgaltatasok.Add("K_TEP")
+            Dim iImport As Integer = 0
+            Assert.Equal("", oVarazslo.SetKuldemenyAdatok(oKuld, iImport))
+            Assert.Equal(2500D + 300D, oKuld.FizDij)
         End Using
     End Sub
 
