@@ -44,8 +44,10 @@ Public Class ZallaZaAdatbazis
         ' The international services, one variant each, as clsNemzetkoziVarazslo builds them all; Austria, paid in euro.
         For Each sSzolg As String In {"A_121_CSG V_CSG_1", "A_122_ECS V_CSE_1", "A_13_EMS V_EMS_1", "A_123_EUP V_EUP_2", "A_125_HAR V_HAR_1", "A_125_HAI V_HAI_1"}
             Sql(Globalis, "INSERT INTO sclsSzolgaltatas (sSzolgId, sNev, sRovNev, iKezelesiMod, sErtRelacio) VALUES (@p0, @p0, @p0, 2, 'N')", sSzolg.Split(" "c)(0))
-            Sql(Globalis, "INSERT INTO sclsSzolgValtozat (sValtozatId, sNev, sSzolg, sAlapKSzolg, sValKSzolgok) VALUES (@p1, @p1, @p0, '', '')", sSzolg.Split(" "c)(0), sSzolg.Split(" "c)(1))
+            Sql(Globalis, "INSERT INTO sclsSzolgValtozat (sValtozatId, sNev, sSzolg, sAlapKSzolg, sValKSzolgok) VALUES (@p1, @p1, @p0, '', @p2)", sSzolg.Split(" "c)(0), sSzolg.Split(" "c)(1), If(sSzolg.StartsWith("A_125_HAR"), "K_ENY", ""))
         Next
+        ' A_125_HAR may take value declaration (K_ENY), priced by amount bands.
+        Sql(Globalis, "INSERT INTO sclsKulonSzolg (sKSzolgId, sSzolgCsopKod, sNev, sKSzolgKod, sAlapKSzolg, sKizartKSzolgok, sErtRelacio, sCsereKSzolgok, sTartKSzolgok, sCimDijKisero) VALUES ('K_ENY', 'A_125', 'Értéknyilvánítás', 'ENY', '', '', 'K', '', '', '1')")
         Sql(Globalis, "INSERT INTO Orszagok (objectname, sOrszId, sNev, sCsomVszlt, bShengeni, sNevA) VALUES ('AT', 'AT', 'Ausztria', '1', 1, 'Austria')")
         Sql(Globalis, "INSERT INTO Valutak (objectname, sValutanemId, sNev, sTipus, sJel) VALUES ('EUR', 'EUR', 'Euró', 'V', '€')")
         ' The customer's agreement with its tariff and tracking-number range, loaded the way a
@@ -65,18 +67,25 @@ Public Class ZallaZaAdatbazis
             ' Bulky handling costs half the base fee.
             Verzio(oAdat, TorzsadatVerzioTipus.SzorzosDij, "M1").SzorzosDijak.Add(New ClsStr1.sclsSzorzosDij With {.sSzolg = "K_TER", .sSzorzando = "ALAPDIJ", .dSzorzo = 0.5D})
             Verzio(oAdat, TorzsadatVerzioTipus.LepcsosDij, "M1")
-            ' International agreement N1: the parcel A_121_CSG costs 9000 up to 1000 g, 12000 up to 5000 g.
-            Verzio(oAdat, TorzsadatVerzioTipus.AlapszolgDij, "N1").AlapszolgDijak.Add(New ClsStr1.sclsAlapszolgDij With {.sSzolg = "A_121_CSG", .sSulyhatarok = "1000,5000", .sDijak = "9000,12000"})
-            For Each eTipus In {TorzsadatVerzioTipus.KulonszolgDij, TorzsadatVerzioTipus.SzorzosDij, TorzsadatVerzioTipus.LepcsosDij}
+            ' International agreement N1: the parcel A_121_CSG costs 9000 up to 1000 g, 12000 up to 5000 g; A_125_HAR 3000 and 4000 up to 2000 g.
+            With Verzio(oAdat, TorzsadatVerzioTipus.AlapszolgDij, "N1").AlapszolgDijak
+                .Add(New ClsStr1.sclsAlapszolgDij With {.sSzolg = "A_121_CSG", .sSulyhatarok = "1000,5000", .sDijak = "9000,12000"})
+                .Add(New ClsStr1.sclsAlapszolgDij With {.sSzolg = "A_125_HAR", .sSulyhatarok = "1000,2000", .sDijak = "3000,4000"})
+            End With
+            ' K_ENY costs 700 for an amount up to 50000 and 900 up to 100000.
+            Verzio(oAdat, TorzsadatVerzioTipus.KulonszolgDij, "N1").KulonszolgDijak.Add(New ClsStr1.sclsKulonszolgDij With {.sSzolg = "K_ENY", .sOsszeghatarok = "50000,100000", .sDijak = "700,900"})
+            For Each eTipus In {TorzsadatVerzioTipus.SzorzosDij, TorzsadatVerzioTipus.LepcsosDij}
                 Verzio(oAdat, eTipus, "N1")
             Next
-            ' Conditions: the parcel and its bulky handling (K_TER) may be taken domestically ("B"), A_121_CSG abroad ("K").
+            ' Conditions: the parcel and its bulky handling (K_TER) may be taken domestically ("B"), A_121_CSG and A_125_HAR with K_ENY abroad ("K").
             With Verzio(oAdat, TorzsadatVerzioTipus.SzolgFelt, Nothing).SzolgFelt
                 .Add(New ClsStr1.sclsSzolgFelt With {.sSzolg = "A_175_UZL", .sSzolgCsopKod = "", .sRelacio = "B", .sFKod1 = "def"})
                 .Add(New ClsStr1.sclsSzolgFelt With {.sSzolg = "K_TER", .sSzolgCsopKod = "A_175", .sRelacio = "B", .sFKod1 = "def"})
                 .Add(New ClsStr1.sclsSzolgFelt With {.sSzolg = "K_ORZ", .sSzolgCsopKod = "A_175", .sRelacio = "B", .sFKod1 = "def"})
                 .Add(New ClsStr1.sclsSzolgFelt With {.sSzolg = "K_TEP", .sSzolgCsopKod = "A_175_UZL", .sRelacio = "B", .sFKod1 = "def"})
                 .Add(New ClsStr1.sclsSzolgFelt With {.sSzolg = "A_121_CSG", .sSzolgCsopKod = "", .sRelacio = "K", .sOrszag = "", .sFKod1 = "def"})
+                .Add(New ClsStr1.sclsSzolgFelt With {.sSzolg = "A_125_HAR", .sSzolgCsopKod = "", .sRelacio = "K", .sOrszag = "", .sFKod1 = "def"})
+                .Add(New ClsStr1.sclsSzolgFelt With {.sSzolg = "K_ENY", .sSzolgCsopKod = "A_125", .sRelacio = "K", .sOrszag = "", .sFKod1 = "def"})
             End With
             With Verzio(oAdat, TorzsadatVerzioTipus.SzolgParam, Nothing).SzolgParams
                 .Add(New ClsStr1.sclsSzolgParam With {.sSzolgId = "A_175_UZL", .sSzolgCsopKod = "", .sParNev = "orz_ido_HA", .sParErtek = "0,5"})
@@ -324,6 +333,25 @@ Public Class ZallaZaTests
             Assert.Equal("", oVarazslo.SetKuldemenyAdatok(oKuld, iImport))
             Assert.Equal(12000D, oKuld.AlapDij)
             Assert.Equal(12000D, oKuld.FizDij)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub NemzetkoziDij_ErteknyilvanitasDijSavSzerint()
+        Using oUow As New UnitOfWorkLocalDb()
+            Assert.Equal("", Inicializal(oUow.JegyzekRepo, "N1"))
+            Dim oMegallapodas = oUow.NemzetkoziJegyzekRepo.ListAktivMegallapodasok(Date.Now).First(Function(m) m.Azonosito = "N1")
+            Dim oJegyzekE As New NemzetkoziFeladojegyzekEntity With {.Nev = "Teszt", .Nyitas = Date.Now, .Feladas = Date.Now,
+                .MegallapodasId = oMegallapodas.Id, .Megallapodas = oMegallapodas, .FeladoIranyitoszam = "1011"}
+            Dim oVarazslo As clsNemzetkoziVarazslo = New clsNemzetkoziJegyzek(oJegyzekE, oUow.NemzetkoziJegyzekRepo).UjKuldemeny()
+            oVarazslo.SetKuldemenyTipus(clsNemzetkoziJegyzek.NemzetkoziKuldemenyTipus.Talvotor)
+            Dim oKuld As New NemzetkoziKuldemenyEntity With {.CimzettNev = "Anna Huber", .CimzettOrszag = "AT", .CimzettIrsz = "1010",
+                .CimzettTelepules = "Wien", .CimzettCim = "Ring 1", .Suly = 500, .EnyOsszeg = 20000}
+            oKuld.Kulonszolgaltatasok.Add("K_ENY")
+            Dim iImport As Integer = 0
+            Assert.Equal("", oVarazslo.SetKuldemenyAdatok(oKuld, iImport))
+            Assert.Equal(3000D, oKuld.AlapDij)
+            Assert.Equal(3000D + 700D, oKuld.FizDij)
         End Using
     End Sub
 
