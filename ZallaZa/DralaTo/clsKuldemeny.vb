@@ -55,12 +55,13 @@ Public Class clsKuldemeny
                 vdPorto = IgenybevettSzolg.FizDij
                 ' Recalculates without the porto flag so that the stored fees return to their
                 ' normal state. The porto has already been read above. Porto is 0 if the first
-                ' calculation reports an error or anything throws.
+                ' calculation reports an error; an exception is passed on to the caller.
                 sError = FizdijSzamitas() 'rendbetesszuk - 43410 2005.03.09.
             End If
             Porto = vdPorto
         Catch ex As Exception
-
+            FizdijSzamitas()
+            Throw New Exception(Me.GetType.ToString & "." & Reflection.MethodBase.GetCurrentMethod.Name & "} " & ex.Message, ex)
         End Try
     End Function
 
