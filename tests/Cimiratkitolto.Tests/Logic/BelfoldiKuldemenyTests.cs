@@ -29,6 +29,18 @@ namespace Cimiratkitolto.Tests.Logic
             return jegyzek;
         }
 
+        /// <summary>InitWizard(Modositas, entity): a clone of the item, loaded for modification, its address step done.</summary>
+        private static Kuldemeny Modositasra(Feladojegyzek jegyzek, Kuldemeny eredeti)
+        {
+            var kuldemeny = Kuldemeny.GetUjKuldemeny(jegyzek, eredeti.GetEntity().Clone() as Cimiratkitolto.Model.KuldemenyEntity);
+            kuldemeny.LoadDijszamitas(true, eredeti.GetEntity(), false, false);
+            var partner = kuldemeny.GetPartner();
+            bool isUj = false;
+            kuldemeny.SetPreCimadat(partner, ref isUj);
+            kuldemeny.SetCimadat(partner, isUj, partner.KivalasztottCim.KezbesitesiMod);
+            return kuldemeny;
+        }
+
         [Fact]
         public void C3_BelfoldiKuldemenyModositasa_UjTomegUjDij()
         {
@@ -39,12 +51,7 @@ namespace Cimiratkitolto.Tests.Logic
             Assert.Equal(1500m, eredeti.FizDij);
 
             // ModositasExecute → InitWizard(Modositas, entity): a clone, loaded for modification.
-            var kuldemeny = Kuldemeny.GetUjKuldemeny(jegyzek, eredeti.GetEntity().Clone() as Cimiratkitolto.Model.KuldemenyEntity);
-            kuldemeny.LoadDijszamitas(true, eredeti.GetEntity(), false, false);
-            var partner = kuldemeny.GetPartner();
-            bool isUj = false;
-            kuldemeny.SetPreCimadat(partner, ref isUj);
-            kuldemeny.SetCimadat(partner, isUj, partner.KivalasztottCim.KezbesitesiMod);
+            var kuldemeny = Modositasra(jegyzek, eredeti);
             kuldemeny.Tomeg = 4200;
             int import = 0;
             Assert.Equal("", kuldemeny.Dijszamitas(ref import, false));
@@ -72,12 +79,7 @@ namespace Cimiratkitolto.Tests.Logic
             var eredeti = jegyzek.Kuldemenyek.Single();
             Assert.Equal(("DARAB", false), (eredeti.DijTipus, eredeti.IsSzallitmanyKezelet));
 
-            var kuldemeny = Kuldemeny.GetUjKuldemeny(jegyzek, eredeti.GetEntity().Clone() as Cimiratkitolto.Model.KuldemenyEntity);
-            kuldemeny.LoadDijszamitas(true, eredeti.GetEntity(), false, false);
-            var partner = kuldemeny.GetPartner();
-            bool isUj = false;
-            kuldemeny.SetPreCimadat(partner, ref isUj);
-            kuldemeny.SetCimadat(partner, isUj, partner.KivalasztottCim.KezbesitesiMod);
+            var kuldemeny = Modositasra(jegyzek, eredeti);
             kuldemeny.IsSzallitmanyKezelet = true;
             int import = 0;
             Assert.Equal("", kuldemeny.Dijszamitas(ref import, false));

@@ -209,23 +209,33 @@ Public Class ZallaZaTests
         Return clsPBFGlobal.Initialize(True, oInitData, New List(Of MeretBeallitas))
     End Function
 
+    ''' <summary>
+    ''' A new list of agreement M1, stored, and its wizard for a new parcel to Kiss Anna, as
+    ''' clsDALVORIXJegyzek.UjKuldemeny hands it out, with the address step done.
+    ''' </summary>
+    Private Shared Function BelfoldiVarazslo(ByVal oUow As UnitOfWorkLocalDb, Optional ByRef oJegyzek As clsDALVORIXJegyzek = Nothing) As clsDALVORIXVarazslo
+        Dim oMegallapodas = oUow.JegyzekRepo.ListAktivMegallapodasok(Date.Now).First(Function(m) m.Azonosito = "M1")
+        Dim oJegyzekE As New FeladojegyzekEntity With {.Nev = "Teszt", .Nyitas = Date.Now, .Feladas = Date.Now, .Allapot = FeladojegyzekAllapot.Nyitott,
+            .MegallapodasId = oMegallapodas.Id, .Megallapodas = oMegallapodas, .FeladoIranyitoszam = "1011"}
+        oUow.JegyzekRepo.AddJegyzek(oJegyzekE)
+        oUow.Commit()
+        oJegyzek = New clsDALVORIXJegyzek(oJegyzekE, oUow.JegyzekRepo)
+        Dim oVarazslo As clsDALVORIXVarazslo = oJegyzek.UjKuldemeny(False)
+        oVarazslo.Reset(False)
+        Dim oCim As New clsSzallitmanyCimadat With {.sNev = "Kiss Anna", .sIrsz = "1011", .sTelepules = "Budapest", .sKozteruletNev = "Fő",
+            .sKozteruletJelleg = "utca", .sHazszam = "1", .sKezbesitesHelye = "HA"}
+        Dim bUj As Boolean = False
+        Assert.Equal("", oVarazslo.PreSetCimadat(oCim, bUj))
+        Assert.Equal("", oVarazslo.SetCimadat(oCim, bUj))
+        Return oVarazslo
+    End Function
+
     <Fact>
     Public Sub BelfoldiDij_SulyhatarSzerintiAlapdijEsKulonszolgDij_ModositasUtanIs()
         Using oUow As New UnitOfWorkLocalDb()
-            Dim oMegallapodas = oUow.JegyzekRepo.ListAktivMegallapodasok(Date.Now).First(Function(m) m.Azonosito = "M1")
             Assert.Equal("", Inicializal(oUow.JegyzekRepo))
-            Dim oJegyzekE As New FeladojegyzekEntity With {.Nev = "Teszt", .Nyitas = Date.Now, .Feladas = Date.Now, .Allapot = FeladojegyzekAllapot.Nyitott,
-                .MegallapodasId = oMegallapodas.Id, .Megallapodas = oMegallapodas, .FeladoIranyitoszam = "1011"}
-            oUow.JegyzekRepo.AddJegyzek(oJegyzekE)
-            oUow.Commit()
-            Dim oJegyzek As New clsDALVORIXJegyzek(oJegyzekE, oUow.JegyzekRepo)
-            Dim oVarazslo As clsDALVORIXVarazslo = oJegyzek.UjKuldemeny(False)
-            oVarazslo.Reset(False)
-            Dim oCim As New clsSzallitmanyCimadat With {.sNev = "Kiss Anna", .sIrsz = "1011", .sTelepules = "Budapest", .sKozteruletNev = "Fő",
-                .sKozteruletJelleg = "utca", .sHazszam = "1", .sKezbesitesHelye = "HA"}
-            Dim bUj As Boolean = False
-            Assert.Equal("", oVarazslo.PreSetCimadat(oCim, bUj))
-            Assert.Equal("", oVarazslo.SetCimadat(oCim, bUj))
+            Dim oJegyzek As clsDALVORIXJegyzek = Nothing
+            Dim oVarazslo As clsDALVORIXVarazslo = BelfoldiVarazslo(oUow, oJegyzek)
             Dim oKuld As New KuldemenyEntity With {.CimzettNev = "Kiss Anna", .CimzettIrsz = "1011", .Suly = 3000, .KezbHely = "HA", .OrzIdo = "0"}
             oKuld.Kulonszolgaltatasok.Add("K_TER")
             Dim iImport As Integer = 0
@@ -263,7 +273,6 @@ Public Class ZallaZaTests
     <Fact>
     Public Sub BelfoldiValaszthato_KulfoldiAlapertelmezettuKulonszolgKimarad()
         Using oUow As New UnitOfWorkLocalDb()
-            Dim oMegallapodas = oUow.JegyzekRepo.ListAktivMegallapodasok(Date.Now).First(Function(m) m.Azonosito = "M1")
             Assert.Equal("", Inicializal(oUow.JegyzekRepo, "M1", Sub(d)
                 d.listKulonSzolg = d.listKulonSzolg.Concat({
                     New ClsStr1.sclsKulonSzolg With {.sKSzolgId = "K_KUL", .sSzolgCsopKod = "A_175", .sNev = "K_KUL", .sAlapKSzolg = "", .sErtRelacio = "K"},
@@ -274,17 +283,7 @@ Public Class ZallaZaTests
                 d.listSzolgValtozat = d.listSzolgValtozat.Select(Function(v) New ClsStr1.sclsSzolgValtozat With {.sValtozatId = v.sValtozatId, .sNev = v.sNev,
                     .sSzolg = v.sSzolg, .sAlapKSzolg = v.sAlapKSzolg, .sValKSzolgok = If(v.sSzolg = "A_175_UZL", v.sValKSzolgok & ",K_KUL,K_FUG", v.sValKSzolgok)}).ToList()
             End Sub))
-            Dim oJegyzekE As New FeladojegyzekEntity With {.Nev = "Teszt", .Nyitas = Date.Now, .Feladas = Date.Now, .Allapot = FeladojegyzekAllapot.Nyitott,
-                .MegallapodasId = oMegallapodas.Id, .Megallapodas = oMegallapodas, .FeladoIranyitoszam = "1011"}
-            oUow.JegyzekRepo.AddJegyzek(oJegyzekE)
-            oUow.Commit()
-            Dim oVarazslo As clsDALVORIXVarazslo = New clsDALVORIXJegyzek(oJegyzekE, oUow.JegyzekRepo).UjKuldemeny(False)
-            oVarazslo.Reset(False)
-            Dim oCim As New clsSzallitmanyCimadat With {.sNev = "Kiss Anna", .sIrsz = "1011", .sTelepules = "Budapest", .sKozteruletNev = "Fő",
-                .sKozteruletJelleg = "utca", .sHazszam = "1", .sKezbesitesHelye = "HA"}
-            Dim bUj As Boolean = False
-            Assert.Equal("", oVarazslo.PreSetCimadat(oCim, bUj))
-            Assert.Equal("", oVarazslo.SetCimadat(oCim, bUj))
+            Dim oVarazslo As clsDALVORIXVarazslo = BelfoldiVarazslo(oUow)
             Dim oKuld As New KuldemenyEntity With {.CimzettNev = "Kiss Anna", .CimzettIrsz = "1011", .Suly = 3000, .KezbHely = "HA", .OrzIdo = "0"}
             oKuld.Kulonszolgaltatasok.Add("K_TER")
             Dim iImport As Integer = 0
@@ -299,17 +298,8 @@ Public Class ZallaZaTests
     <Fact>
     Public Sub BelfoldiDij_TEPKulonszolgDijFelszamitva()
         Using oUow As New UnitOfWorkLocalDb()
-            Dim oMegallapodas = oUow.JegyzekRepo.ListAktivMegallapodasok(Date.Now).First(Function(m) m.Azonosito = "M1")
             Assert.Equal("", Inicializal(oUow.JegyzekRepo))
-            Dim oJegyzekE As New FeladojegyzekEntity With {.Nev = "Teszt", .Nyitas = Date.Now, .Feladas = Date.Now, .Allapot = FeladojegyzekAllapot.Nyitott,
-                .MegallapodasId = oMegallapodas.Id, .Megallapodas = oMegallapodas, .FeladoIranyitoszam = "1011"}
-            Dim oVarazslo As clsDALVORIXVarazslo = New clsDALVORIXJegyzek(oJegyzekE, oUow.JegyzekRepo).UjKuldemeny(False)
-            oVarazslo.Reset(False)
-            Dim oCim As New clsSzallitmanyCimadat With {.sNev = "Kiss Anna", .sIrsz = "1011", .sTelepules = "Budapest", .sKozteruletNev = "Fő",
-                .sKozteruletJelleg = "utca", .sHazszam = "1", .sKezbesitesHelye = "HA"}
-            Dim bUj As Boolean = False
-            Assert.Equal("", oVarazslo.PreSetCimadat(oCim, bUj))
-            Assert.Equal("", oVarazslo.SetCimadat(oCim, bUj))
+            Dim oVarazslo As clsDALVORIXVarazslo = BelfoldiVarazslo(oUow)
             Dim oKuld As New KuldemenyEntity With {.CimzettNev = "Kiss Anna", .CimzettIrsz = "1011", .Suly = 3000, .KezbHely = "HA", .OrzIdo = "0"}
             oKuld.Kulonszolgaltatasok.Add("K_TEP")
             Dim iImport As Integer = 0
@@ -318,15 +308,21 @@ Public Class ZallaZaTests
         End Using
     End Sub
 
+    ''' <summary>A new international list of agreement N1 and its wizard for a new item of the given type.</summary>
+    Private Shared Function NemzetkoziVarazslo(ByVal oUow As UnitOfWorkLocalDb, ByVal eTipus As clsNemzetkoziJegyzek.NemzetkoziKuldemenyTipus) As clsNemzetkoziVarazslo
+        Dim oMegallapodas = oUow.NemzetkoziJegyzekRepo.ListAktivMegallapodasok(Date.Now).First(Function(m) m.Azonosito = "N1")
+        Dim oJegyzekE As New NemzetkoziFeladojegyzekEntity With {.Nev = "Teszt", .Nyitas = Date.Now, .Feladas = Date.Now,
+            .MegallapodasId = oMegallapodas.Id, .Megallapodas = oMegallapodas, .FeladoIranyitoszam = "1011"}
+        Dim oVarazslo As clsNemzetkoziVarazslo = New clsNemzetkoziJegyzek(oJegyzekE, oUow.NemzetkoziJegyzekRepo).UjKuldemeny()
+        oVarazslo.SetKuldemenyTipus(eTipus)
+        Return oVarazslo
+    End Function
+
     <Fact>
     Public Sub NemzetkoziDij_SulyhatarSzerintiAlapdij()
         Using oUow As New UnitOfWorkLocalDb()
             Assert.Equal("", Inicializal(oUow.JegyzekRepo, "N1"))
-            Dim oMegallapodas = oUow.NemzetkoziJegyzekRepo.ListAktivMegallapodasok(Date.Now).First(Function(m) m.Azonosito = "N1")
-            Dim oJegyzekE As New NemzetkoziFeladojegyzekEntity With {.Nev = "Teszt", .Nyitas = Date.Now, .Feladas = Date.Now,
-                .MegallapodasId = oMegallapodas.Id, .Megallapodas = oMegallapodas, .FeladoIranyitoszam = "1011"}
-            Dim oVarazslo As clsNemzetkoziVarazslo = New clsNemzetkoziJegyzek(oJegyzekE, oUow.NemzetkoziJegyzekRepo).UjKuldemeny()
-            oVarazslo.SetKuldemenyTipus(clsNemzetkoziJegyzek.NemzetkoziKuldemenyTipus.PostaCsomag)
+            Dim oVarazslo As clsNemzetkoziVarazslo = NemzetkoziVarazslo(oUow, clsNemzetkoziJegyzek.NemzetkoziKuldemenyTipus.PostaCsomag)
             Dim oKuld As New NemzetkoziKuldemenyEntity With {.CimzettNev = "Anna Huber", .CimzettOrszag = "AT", .CimzettIrsz = "1010",
                 .CimzettTelepules = "Wien", .CimzettCim = "Ring 1", .Suly = 3000}
             Dim iImport As Integer = 0
@@ -340,11 +336,7 @@ Public Class ZallaZaTests
     Public Sub NemzetkoziDij_ErteknyilvanitasDijSavSzerint()
         Using oUow As New UnitOfWorkLocalDb()
             Assert.Equal("", Inicializal(oUow.JegyzekRepo, "N1"))
-            Dim oMegallapodas = oUow.NemzetkoziJegyzekRepo.ListAktivMegallapodasok(Date.Now).First(Function(m) m.Azonosito = "N1")
-            Dim oJegyzekE As New NemzetkoziFeladojegyzekEntity With {.Nev = "Teszt", .Nyitas = Date.Now, .Feladas = Date.Now,
-                .MegallapodasId = oMegallapodas.Id, .Megallapodas = oMegallapodas, .FeladoIranyitoszam = "1011"}
-            Dim oVarazslo As clsNemzetkoziVarazslo = New clsNemzetkoziJegyzek(oJegyzekE, oUow.NemzetkoziJegyzekRepo).UjKuldemeny()
-            oVarazslo.SetKuldemenyTipus(clsNemzetkoziJegyzek.NemzetkoziKuldemenyTipus.Talvotor)
+            Dim oVarazslo As clsNemzetkoziVarazslo = NemzetkoziVarazslo(oUow, clsNemzetkoziJegyzek.NemzetkoziKuldemenyTipus.Talvotor)
             Dim oKuld As New NemzetkoziKuldemenyEntity With {.CimzettNev = "Anna Huber", .CimzettOrszag = "AT", .CimzettIrsz = "1010",
                 .CimzettTelepules = "Wien", .CimzettCim = "Ring 1", .Suly = 500, .EnyOsszeg = 20000}
             oKuld.Kulonszolgaltatasok.Add("K_ENY")
