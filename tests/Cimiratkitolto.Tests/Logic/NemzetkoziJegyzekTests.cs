@@ -99,6 +99,17 @@ namespace Cimiratkitolto.Tests.Logic
         /// </summary>
         internal static NemzetkoziKuldemeny KuldemenyVarazslo(NemzetkoziFeladojegyzek jegyzek, NemzetkoziPartner cimzett, decimal tomeg, NemzetkoziKuldemenyEntity modositando = null)
         {
+            var kuldemeny = KuldemenyAdatokkal(jegyzek, cimzett, tomeg, modositando);
+            Assert.True(BelfoldiJegyzekTests.RagszamEllenorzes(1, 2));
+            Assert.Equal("", kuldemeny.Mentes(kuldemeny.NemzetkoziKuldemenyVamadatok.ToList(), kuldemeny.NemzetkoziKuldemenyDokumentumok.ToList(), 0, false, false));
+            jegyzek.Save();
+            jegyzek.NemzetkoziJegyzek.ReloadKuldemenyek();
+            return kuldemeny;
+        }
+
+        /// <summary>The wizard's steps up to OnFinish's fee, without Mentes.</summary>
+        private static NemzetkoziKuldemeny KuldemenyAdatokkal(NemzetkoziFeladojegyzek jegyzek, NemzetkoziPartner cimzett, decimal tomeg, NemzetkoziKuldemenyEntity modositando = null)
+        {
             var kuldemeny = NemzetkoziKuldemeny.GetUjKuldemeny(jegyzek, (NemzetkoziKuldemenyEntity)modositando?.Clone());
             kuldemeny.LoadDijszamitas(modositando != null, modositando, false);
             int import = 0;
@@ -123,10 +134,6 @@ namespace Cimiratkitolto.Tests.Logic
                 kuldemeny.Vamertek = 40;
             }
             Assert.Equal("", kuldemeny.Dijszamitas(ref import, false));
-            Assert.True(BelfoldiJegyzekTests.RagszamEllenorzes(1, 2));
-            Assert.Equal("", kuldemeny.Mentes(kuldemeny.NemzetkoziKuldemenyVamadatok.ToList(), kuldemeny.NemzetkoziKuldemenyDokumentumok.ToList(), 0, false, false));
-            jegyzek.Save();
-            jegyzek.NemzetkoziJegyzek.ReloadKuldemenyek();
             return kuldemeny;
         }
 
@@ -252,18 +259,7 @@ namespace Cimiratkitolto.Tests.Logic
             var cimzett = PartnerMentes("John Smith", "RS", "11000", "Beograd", "Knez Mihailova 1");
 
             Assert.False(BelfoldiJegyzekTests.RagszamEllenorzes(1, 2));
-            var kuldemeny = NemzetkoziKuldemeny.GetUjKuldemeny(jegyzek, null);
-            kuldemeny.LoadDijszamitas(false, null, false);
-            int import = 0;
-            kuldemeny.SetCimadat(cimzett, "HA");
-            kuldemeny.Tomeg = 1;
-            Assert.Equal("", kuldemeny.Dijszamitas(ref import, false));
-            var alapszolgaltatas = kuldemeny.GetValasztahatoAlapszolgaltatasok(cimzett.KivalasztottCim.OrszagKod).First(a => a.sSzolgId == "A_121_CSG");
-            kuldemeny.Tipus = alapszolgaltatas.sSzolgId;
-            kuldemeny.SetKuldemenyTipus(alapszolgaltatas.kuldTipus);
-            kuldemeny.Tomeg = 800;
-            kuldemeny.KuldemenyKategoria = 31;
-            Assert.Equal("", kuldemeny.Dijszamitas(ref import, false));
+            var kuldemeny = KuldemenyAdatokkal(jegyzek, cimzett, 800);
             Assert.NotEqual("", kuldemeny.Mentes(kuldemeny.NemzetkoziKuldemenyVamadatok.ToList(), kuldemeny.NemzetkoziKuldemenyDokumentumok.ToList(), 0, false, false));
             Assert.Empty(NyitottLista().Kuldemenyek);
         }
