@@ -283,8 +283,8 @@ namespace Cimiratkitolto.Gui.ViewModel.JegyzekNyitas
 
         private bool RogzitesCanExecute()
         {
-            // Needs both valid fields and a chosen sender.
-            return this.Validator.ValidateAll().IsValid && _isValid;
+            // Needs valid fields, a chosen sender and a chosen agreement.
+            return this.Validator.ValidateAll().IsValid && _isValid && this.KivalasztottMegallapodas != null;
         }
 
         public RelayCommand ClearCommand
