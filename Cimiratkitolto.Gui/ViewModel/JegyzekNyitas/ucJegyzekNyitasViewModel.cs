@@ -258,7 +258,7 @@ namespace Cimiratkitolto.Gui.ViewModel.JegyzekNyitas
             get
             {
                 if (_rogzitCommand == null)
-                    _rogzitCommand = new RelayCommand(RogzitExecute, () => (Validator.ValidateAll().IsValid && _isValid));
+                    _rogzitCommand = new RelayCommand(RogzitExecute, () => (Validator.ValidateAll().IsValid && _isValid && KivalasztottMegallapodas != null));
                 return _rogzitCommand;
             }
         }
@@ -314,7 +314,7 @@ namespace Cimiratkitolto.Gui.ViewModel.JegyzekNyitas
         private void RogzitExecute()
         {
             // Nothing is saved unless the selected agreement has fee data. Otherwise only an alert
-            // with today's date is shown. This assumes an agreement is selected.
+            // with today's date is shown. The command runs only with an agreement selected.
             if (this.KivalasztottMegallapodas.Megallapodas.VanDijAdat)
             {
                 BeallitasokManager beauk = new BeallitasokManager();
