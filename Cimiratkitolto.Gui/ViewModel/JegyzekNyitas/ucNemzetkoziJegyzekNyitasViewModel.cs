@@ -257,8 +257,8 @@ namespace Cimiratkitolto.Gui.ViewModel.JegyzekNyitas
                 _kivalasztottSzamlaszam = value;
                 if (value != null)
                 {
-                    // Any account choice, cash included, sets the transfer mode to "UV_AT".
-                    _feladojegyzek.UvKezMod="UV_AT";
+                    // Cash sets the transfer mode to "UV_KP", any other account to "UV_AT".
+                    _feladojegyzek.UvKezMod = this._kivalasztottSzamlaszam.Szamlaszam == null ? "UV_KP" : "UV_AT";
                     // Cash stores an empty account number.
                     _feladojegyzek.Szamlaszam = this._kivalasztottSzamlaszam.Szamlaszam == null ? string.Empty : this._kivalasztottSzamlaszam.Szamlaszam.Szamlaszam;
                 }
@@ -374,7 +374,7 @@ namespace Cimiratkitolto.Gui.ViewModel.JegyzekNyitas
                     Akcio = (int)this.KivalasztottAkcio.Akcio,
                     MegallapodasAzonosito = this.KivalasztottMegallapodas.Megallapodas.Azonosito,
                     Felvevohely = this.KivalasztottMegallapodas.Felvevohely != null ? this.KivalasztottMegallapodas.Felvevohely.Nev : "",
-                    Szamlaszam = this._kivalasztottSzamlaszam.Szamlaszam != null ? this._kivalasztottSzamlaszam.Szamlaszam.Szamlaszam : string.Empty,
+                    Szamlaszam = this._kivalasztottSzamlaszam != null && this._kivalasztottSzamlaszam.Szamlaszam != null ? this._kivalasztottSzamlaszam.Szamlaszam.Szamlaszam : string.Empty,
                     PartnerId = _partner.Id,
                     CimId = _partner.KivalasztottCim.Id
                 };
@@ -484,9 +484,6 @@ namespace Cimiratkitolto.Gui.ViewModel.JegyzekNyitas
                 if (_valszthatoSzamlaszamok == null || (_valszthatoSzamlaszamok != null && _valszthatoSzamlaszamok.Count <= 0))
                 {
                     _valszthatoSzamlaszamok = new List<SzamlaszamokComboItem>();
-                    // The first entry holds an empty account object, which shows as blank text,
-                    // not as cash.
-                    _valszthatoSzamlaszamok.Add(new SzamlaszamokComboItem() { Szamlaszam = new SzamlaszamEntity() });
                     if (this.KivalasztottMegallapodas != null)
                     {
                         if (this.KivalasztottMegallapodas.Megallapodas.Szamlaszamok != null)
@@ -495,6 +492,12 @@ namespace Cimiratkitolto.Gui.ViewModel.JegyzekNyitas
                             {
                                 _valszthatoSzamlaszamok.Add(new SzamlaszamokComboItem() { Szamlaszam = szlsz });
                             }
+                        }
+                        // The entry with no account stands for cash; it comes last, and only when
+                        // the agreement allows cash.
+                        if (this.KivalasztottMegallapodas.Megallapodas.IsKezpenzesUtanvetelEngedelyzve)
+                        {
+                            _valszthatoSzamlaszamok.Add(new SzamlaszamokComboItem());
                         }
 
                         // The first entry is selected and the combo enabled only when nothing was
