@@ -163,12 +163,14 @@ namespace Cimiratkitolto.Gui.ViewModel.Beallitasok
                 UnitOfWorkGlobalDb globalunitOfWork = new UnitOfWorkGlobalDb();
                 FelhasznaloEntity felhasznaloEntity = globalunitOfWork.Felhasznalok.GetFelhasznalo(App.Current.AktualisFelhasznalo.Id);
                 globalunitOfWork.Felhasznalok.DeleteFelhasznalo(felhasznaloEntity);
-                globalunitOfWork.Commit();
 
+                // The helper waits for this program to exit before it deletes the files, so the
+                // user is removed only once the helper has started.
                 Process process = App.Current.StartHelper((int)ActionCode.AdabazisTorlesAkcio, mydbfile, globdbfile, Path.GetTempPath());
 
                 if (process != null)
                 {
+                    globalunitOfWork.Commit();
                     Environment.Exit(0);
                 }
                 else
