@@ -351,10 +351,8 @@ namespace Cimiratkitolto.Gui.Wizard.Alapbeallitasok.Model
                 {
                     if (UpdateManager.IsUserAdministrator())
                     {
-                        // The in-memory setting is updated so this process sees the change at
-                        // once. The exe config file is then saved so it persists.
-                        ConfigurationManager.AppSettings["OnLineMode"] = value.ToString();
-
+                        // The running settings are read-only, so the exe config file is saved and
+                        // the section reloaded below, which lets this process see the change at once.
                         Configuration configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None);
                         // Throws if the OnLineMode key is missing from the exe config.
                         configuration.AppSettings.Settings["OnLineMode"].Value = value.ToString();
