@@ -2015,13 +2015,13 @@ namespace Cimiratkitolto.Gui.ViewModel
         public bool LoadKuldemenyek(bool pRagszamCheckIsSilent = true)
         {
             Logolas.Instance.Debug("Küldeménylista - A küldemények betöltése elkezdődött");
-            // FeladoJegyzek is dereferenced here before the null check below, so this method needs
-            // a non-null list on entry.
-            if (FeladoJegyzek.IsLezart)
+            // With no list the header falls back to international recording, and the null check
+            // below returns false.
+            if (FeladoJegyzek != null && FeladoJegyzek.IsLezart)
             {
                 App.Current.ActiveTileHeader = Lokalizacio.Instance.GetUIString("KERESES");
             }
-            else if (FeladoJegyzek.IsLehivasos)
+            else if (FeladoJegyzek != null && FeladoJegyzek.IsLehivasos)
             {
                 App.Current.ActiveTileHeader = Lokalizacio.Instance.GetUIString("LEHIVAS");
             }
