@@ -119,7 +119,6 @@ namespace Cimiratkitolto.Logic
                 repo.InsertOrUpdate("ALAPBEALL_AUTOIMPORTKIMMAPPA", alapbeallitasok.AutoImportKimMappa);
                 repo.InsertOrUpdate("ALAPBEALL_AUTOIMPORTHIBAMAPPA", alapbeallitasok.AutoImportHibaMappa);
 
-                repo.InsertOrUpdate("ALAPBEALL_HOST_MACHINE_NAME", alapbeallitasok.HostMachineName);
                 repo.InsertOrUpdate("ALAPBEALL_NETCSOMAG_DIJAZAS_BEALL", alapbeallitasok.NetCsomagDijazas);
                 repo.InsertOrUpdate("ALAPBEALL_AUTO_JEGYZEK_EXPORT_MAPPA", alapbeallitasok.AutoJegyzekExportMappa);
                 repo.InsertOrUpdate("ALAPBEALL_AUTO_JEGYZEK_EXPORT", alapbeallitasok.AutoJegyzekExport.ToString());
@@ -150,6 +149,7 @@ namespace Cimiratkitolto.Logic
                     repo.InsertOrUpdate("ALAPBEALL_AUTOMATIKUSBIZTONSAGIMENTESUTOLSOIDOPONTJA", alapbeallitasok.UtolsoAutomatikusBiztonsagimentesIdopontja.ToString());
                 }
                 repo.InsertOrUpdate("IS_MULTI_USER", alapbeallitasok.TobbFelhasznalosUzemmod.ToString());
+                repo.InsertOrUpdate("ALAPBEALL_HOST_MACHINE_NAME", alapbeallitasok.HostMachineName);
                 IsMultiUser = alapbeallitasok.TobbFelhasznalosUzemmod;
 
                 ctx.Commit();

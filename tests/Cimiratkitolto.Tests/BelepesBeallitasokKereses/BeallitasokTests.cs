@@ -37,6 +37,7 @@ namespace Cimiratkitolto.Tests.BelepesBeallitasokKereses
             alap.ArchivalasXNapnalRegebbiekre = 45;
             alap.AutoJegyzekExport = true;
             alap.AutoJegyzekExportMappa = @"C:\Export";
+            alap.HostMachineName = "GAZDAGEP";
             alap.Kulonszolgaltatasok = alap.Kulonszolgaltatasok.Select(k => k == "K_TER;0" ? "K_TER;1" : k).ToList();
             using (var manager = new BeallitasokManager())
                 manager.SavAlapbeallitasok(alap);
@@ -48,6 +49,7 @@ namespace Cimiratkitolto.Tests.BelepesBeallitasokKereses
             Assert.Contains("K_TER;1", beolvasott.Kulonszolgaltatasok);
             Assert.Equal(alap.Kulonszolgaltatasok.Count, beolvasott.Kulonszolgaltatasok.Count);
             Assert.False(beolvasott.TobbFelhasznalosUzemmod);
+            Assert.Equal("GAZDAGEP", beolvasott.HostMachineName);
         }
 
         [Fact]
