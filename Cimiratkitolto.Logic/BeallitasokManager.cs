@@ -1849,7 +1849,7 @@ namespace Cimiratkitolto.Logic
                 var repo = ctx.Beallitasok;
                 return new KuldemenyVarazsloBeallitasok()
                 {
-                    AutomatikusKuldemenyTipusValsztas = repo.GetErtek("SMTP_IS_SSL_ENABLED", false),
+                    AutomatikusKuldemenyTipusValsztas = repo.GetErtek("KULDVARAZSLO_AUTOMATIKUS_TIPUSVALASZTAS", false),
                 };
             }
         }

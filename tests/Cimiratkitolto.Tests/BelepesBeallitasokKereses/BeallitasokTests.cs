@@ -83,6 +83,7 @@ namespace Cimiratkitolto.Tests.BelepesBeallitasokKereses
             Assert.NotEqual("smtp-jelszo", TesztCeg.Sql(_ceg.Global, "SELECT Ertek FROM Beallitasok WHERE Kulcs = 'SMTP_PASSWORD'"));
             Assert.Equal("smtp-jelszo", smtp.smtpPassword);
             Assert.Equal(("efj@ceg.test", "info@ceg.test", "masolat@ceg.test", true, ""), (cimek.feladoEFJ, cimek.feladoTajekoztato, cimek.cimzettEFJCc, cimek.cimzettTajekoztatoMasolatFeladonak, cimek.feladoHibajelzes));
+            Assert.False(new BeallitasokManager().GetKuldemenyVarazsloBeallitasok().AutomatikusKuldemenyTipusValsztas);
         }
 
         [Fact]
