@@ -768,6 +768,7 @@ namespace Cimiratkitolto.Logic
                 repo.InsertOrUpdate("KULDIMP_MASOLATOK_SZAMA", kuldImpSzerkezet.MasolatokSzama);
                 repo.InsertOrUpdate("KULDIMP_INVERZEK_SZAMA", kuldImpSzerkezet.InverzMasolatokSzama);
                 repo.InsertOrUpdate("KULDIMP_FIXNAP", kuldImpSzerkezet.Fixnap);
+                repo.InsertOrUpdate("KULDIMP_HULLADEK", kuldImpSzerkezet.Hulladek);
                 ctx.Commit();
                 _kuldemenyImportSzerkezet = kuldImpSzerkezet;
             }

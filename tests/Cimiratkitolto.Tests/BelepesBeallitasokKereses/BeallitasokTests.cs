@@ -22,9 +22,12 @@ namespace Cimiratkitolto.Tests.BelepesBeallitasokKereses
 
         public void Dispose() => _ceg.Dispose();
 
-        /// <summary>The manager keeps the basic settings for the process; a new start reads them from the database.</summary>
-        private static void UjIndulas() =>
-            typeof(BeallitasokManager).GetField("_alapbeallitasok", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, null);
+        /// <summary>The manager keeps the basic settings and the import layout for the process; a new start reads them from the database.</summary>
+        private static void UjIndulas()
+        {
+            foreach (string mezo in new[] { "_alapbeallitasok", "_kuldemenyImportSzerkezet" })
+                typeof(BeallitasokManager).GetField(mezo, BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, null);
+        }
 
         [Fact]
         public void G1_Alapbeallitasok_MentveEsUjraBeolvasva()
@@ -84,6 +87,17 @@ namespace Cimiratkitolto.Tests.BelepesBeallitasokKereses
             Assert.Equal("smtp-jelszo", smtp.smtpPassword);
             Assert.Equal(("efj@ceg.test", "info@ceg.test", "masolat@ceg.test", true, ""), (cimek.feladoEFJ, cimek.feladoTajekoztato, cimek.cimzettEFJCc, cimek.cimzettTajekoztatoMasolatFeladonak, cimek.feladoHibajelzes));
             Assert.False(new BeallitasokManager().GetKuldemenyVarazsloBeallitasok().AutomatikusKuldemenyTipusValsztas);
+        }
+
+        [Fact]
+        public void C13_ImportSzerkezet_HulladekOszlopMentveEsUjraBeolvasva()
+        {
+            using (var mgr = new BeallitasokManager())
+                mgr.SaveKuldemenyImportSzerkezet(new KuldemenyImportSzerkezet { Nev = "1", Irszam = "2", Hulladek = "3" });
+
+            UjIndulas();
+            var szerkezet = new BeallitasokManager().GetKuldemenyImportSzerkezet();
+            Assert.Equal(("1", "2", "3"), (szerkezet.Nev, szerkezet.Irszam, szerkezet.Hulladek));
         }
 
         [Fact]
