@@ -87,10 +87,10 @@ namespace Cimiratkitolto.DataRepository
                     //Más a cím vagy a megjegyzés
                     //Ha a módosított adatokkal létezik másik cím a partnerhez, akkor ezt a címet update-(.. nem kell mást csinálni) 
                     //különben hozzáadjuk a módosított adatokkal a partnerhez (CimekEntityModositva mindkét eseteben true)
-                    ca = this._cimekRepo.FirstOrDefault(c => c.Hazszam == CimekEntity.Hazszam && c.Irsz == CimekEntity.Irsz && c.Jelleg == CimekEntity.Jelleg && c.KezbesitesiMod == CimekEntity.KezbesitesiMod && c.KozteruletNev == CimekEntity.KozteruletNev && c.Megnevezes == CimekEntity.Megnevezes && c.Telepules == CimekEntity.Telepules);
-                    // The lookup above is not limited to this partner and ignores Megjegyzes. An
-                    // identical address under any partner therefore leaves CimekEntityModositva
-                    // false.
+                    ca = this._cimekRepo.FirstOrDefault(c => c.PartnerId == CimekEntity.PartnerId && c.Id != CimekEntity.Id && c.Hazszam == CimekEntity.Hazszam && c.Irsz == CimekEntity.Irsz && c.Jelleg == CimekEntity.Jelleg && c.KezbesitesiMod == CimekEntity.KezbesitesiMod && c.KozteruletNev == CimekEntity.KozteruletNev && c.Megnevezes == CimekEntity.Megnevezes && c.Telepules == CimekEntity.Telepules);
+                    // The lookup above searches only the partner's other addresses and ignores
+                    // Megjegyzes. An identical other address of this partner therefore leaves
+                    // CimekEntityModositva false.
                     if (ca == null) //nincs ilyen cím 
                     {
                         CimekEntityModositva = true;

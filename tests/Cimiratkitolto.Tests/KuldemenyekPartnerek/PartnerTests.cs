@@ -56,6 +56,25 @@ namespace Cimiratkitolto.Tests.KuldemenyekPartnerek
         }
 
         [Fact]
+        public void D1_CsakMegjegyzesVagyMasPartnerCimereModositvaJelezve()
+        {
+            var manager = new PartnerAdatokManager(true);
+            manager.SavePartnerEsCimadat(Partner("Nagy Péter"), Cim("1011", "Budapest", "7"), false, true, true, true);
+            var partner = Partner("Kovács Éva");
+            var cim = Cim("1011", "Budapest", "2");
+            manager.SavePartnerEsCimadat(partner, cim, false, true, true, true);
+
+            // ucPartnerAdatokViewModel.SavePartnerEsCimadat: the stored address edited on the page.
+            var megjegyzes = Cim("1011", "Budapest", "2");
+            (megjegyzes.Id, megjegyzes.PartnerId, megjegyzes.Megjegyzes) = (cim.Id, partner.Id, "Kapucsengő");
+            new PartnerAdatokManager(false).ModositottPartnerVagyCimadat(partner, megjegyzes, out _, out bool megjegyzesModositva, true, true, true, out _);
+            var masCim = Cim("1011", "Budapest", "7");
+            (masCim.Id, masCim.PartnerId) = (cim.Id, partner.Id);
+            new PartnerAdatokManager(false).ModositottPartnerVagyCimadat(partner, masCim, out _, out bool cimModositva, true, true, false, out _);
+            Assert.Equal((true, true), (megjegyzesModositva, cimModositva));
+        }
+
+        [Fact]
         public void D1_Ellenorzes_RovidNevEsIsmeretlenIranyitoszamElutasitva()
         {
             Assert.False(Ervenyes(Partner("Ab"), Cim("1011", "Budapest", "2")));
