@@ -117,10 +117,11 @@ namespace Cimiratkitolto.DataRepository.Nemzetkozi
                     cim.Cim != nemzetkoziCimekEntity.Cim ||
                     (CimadatMegjegyzesUpdate && cim.Megjegyzes != nemzetkoziCimekEntity.Megjegyzes))
                 {
-                    // A changed address is reported only when no stored address, of any partner,
+                    // A changed address is reported only when no other address of this partner
                     // already has the new values; Megjegyzes is left out of this match. Changing
-                    // to an address that exists elsewhere leaves CimekEntityModositva false.
-                    cim = _nemzetkoziCimekRepo.FirstOrDefault(c => c.Irsz == nemzetkoziCimekEntity.Irsz &&
+                    // to another address of the same partner leaves CimekEntityModositva false.
+                    cim = _nemzetkoziCimekRepo.FirstOrDefault(c => c.PartnerId == nemzetkoziCimekEntity.PartnerId && c.Id != nemzetkoziCimekEntity.Id &&
+                                                                           c.Irsz == nemzetkoziCimekEntity.Irsz &&
                                                                            c.OrszagKod == nemzetkoziCimekEntity.OrszagKod &&
                                                                            c.KezbesitesiMod == nemzetkoziCimekEntity.KezbesitesiMod &&
                                                                            c.Megnevezes == nemzetkoziCimekEntity.Megnevezes &&

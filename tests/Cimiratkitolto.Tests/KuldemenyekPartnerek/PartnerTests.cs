@@ -123,6 +123,24 @@ namespace Cimiratkitolto.Tests.KuldemenyekPartnerek
         }
 
         [Fact]
+        public void D2_CsakMegjegyzesVagyMasPartnerCimereModositvaJelezve()
+        {
+            var manager = new NemzetkoziPartnerAdatokManager(true);
+            manager.SavePartnerEsCimadat(NemzetkoziPartner("Franz Huber"), NemzetkoziCim("AT", "1020"), false, true, true, true);
+            var partner = NemzetkoziPartner("Anna Huber");
+            var cim = NemzetkoziCim("AT", "1010");
+            manager.SavePartnerEsCimadat(partner, cim, false, true, true, true);
+
+            var megjegyzes = NemzetkoziCim("AT", "1010");
+            (megjegyzes.Id, megjegyzes.PartnerId, megjegyzes.Megjegyzes) = (cim.Id, partner.Id, "Hoftür");
+            new NemzetkoziPartnerAdatokManager(false).ModositottPartnerVagyCimadat(partner, megjegyzes, out _, out bool megjegyzesModositva, true, true, true, out _);
+            var masCim = NemzetkoziCim("AT", "1020");
+            (masCim.Id, masCim.PartnerId) = (cim.Id, partner.Id);
+            new NemzetkoziPartnerAdatokManager(false).ModositottPartnerVagyCimadat(partner, masCim, out _, out bool cimModositva, true, true, false, out _);
+            Assert.Equal((true, true), (megjegyzesModositva, cimModositva));
+        }
+
+        [Fact]
         public void D2_Ellenorzes_IsmeretlenOrszagEsHianyzoNevElutasitva()
         {
             Assert.False(NemzetkoziErvenyes(NemzetkoziPartner("Anna Huber"), NemzetkoziCim("XX", "1010")));
