@@ -1589,9 +1589,9 @@ Err_Handler:
                 For Each oKSDij In ghashKulonszolgDij.Item(vsoKSzDijBe.sSzolg).Values
                     With oKSDij
                         ' Empty criteria on either side act as wildcards. Rows are taken in stored
-                        ' order and the first match ends the search. For quantity rows, that is
-                        ' the first row whose sMenny does not exceed the requested quantity, not
-                        ' the largest such row.
+                        ' order and a row without a quantity ends the search; after a matching
+                        ' quantity row it makes the choice ambiguous and raises. Among quantity
+                        ' rows, the largest sMenny not above the requested quantity wins.
                         If ((vsoKSzDijBe.sSzolg = .sSzolg) AndAlso ((vsoKSzDijBe.sVszlt = "") Or (.sVszlt = "") Or (vsoKSzDijBe.sVszlt = .sVszlt))) And _
                             (((vsoKSzDijBe.sRelacio = "")) Or (.sRelacio = "") Or (vsoKSzDijBe.sRelacio = .sRelacio)) And _
                             (((vsoKSzDijBe.sBizTipus = "")) Or (.sBizTipus = "") Or (vsoKSzDijBe.sBizTipus = .sBizTipus)) And _
@@ -1609,7 +1609,6 @@ Err_Handler:
                                     lUtolso = CLng(.sMenny)
                                     oRetVal = oKSDij.GetCopy
                                     bTalalt = True
-                                    Exit For
                                 End If
                             Else
                                 oRetVal = oKSDij.GetCopy

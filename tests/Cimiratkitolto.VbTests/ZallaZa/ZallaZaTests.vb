@@ -308,6 +308,20 @@ Public Class ZallaZaTests
         End Using
     End Sub
 
+    ''' <summary>Extra fee rows for 1, 10 and 100 pieces: a request for 50 pieces takes the row for 10.</summary>
+    <Fact>
+    Public Sub KulonszolgDij_ALegnagyobbBeleferoMennyisegSora()
+        Using oUow As New UnitOfWorkLocalDb()
+            Assert.Equal("", Inicializal(oUow.JegyzekRepo, "M1", Sub(d) d.listKulonszolgDij = d.listKulonszolgDij.Concat({
+                New ClsStr1.sclsKulonszolgDij With {.sSzolg = "K_MNY", .sMenny = "1", .sDijak = "300"},
+                New ClsStr1.sclsKulonszolgDij With {.sSzolg = "K_MNY", .sMenny = "10", .sDijak = "200"},
+                New ClsStr1.sclsKulonszolgDij With {.sSzolg = "K_MNY", .sMenny = "100", .sDijak = "100"}}).ToList()))
+            Dim dDij As Decimal
+            Assert.True(clsPBFGlobal.KulonszolgDij(Nothing, New ClsStr1.sclsKulonszolgDij With {.sSzolg = "K_MNY", .sMenny = "50"}, dDij))
+            Assert.Equal(200D, dDij)
+        End Using
+    End Sub
+
     ''' <summary>A new international list of agreement N1 and its wizard for a new item of the given type.</summary>
     Private Shared Function NemzetkoziVarazslo(ByVal oUow As UnitOfWorkLocalDb, ByVal eTipus As clsNemzetkoziJegyzek.NemzetkoziKuldemenyTipus) As clsNemzetkoziVarazslo
         Dim oMegallapodas = oUow.NemzetkoziJegyzekRepo.ListAktivMegallapodasok(Date.Now).First(Function(m) m.Azonosito = "N1")
