@@ -63,10 +63,10 @@ internal struct PrintJobInfoBuffer
 }
 
 /// <summary>
-/// The document block InputPdf fills in (20 bytes): size, file name pointer at offset 4, then
-/// zeroed words at 8, 12 and 16.
+/// The document block InputPdf fills in, five pointer-sized slots (20 bytes in a 32-bit process,
+/// 40 in a 64-bit one): size, file name pointer, then three zeroed slots.
 /// </summary>
-[StructLayout(LayoutKind.Sequential, Size = 20)]
+[StructLayout(LayoutKind.Sequential)]
 internal struct DocumentInfo
 {
 	public int cbSize;

@@ -1,6 +1,8 @@
 using System;
 using System.IO;
 using System.Linq;
+using System.Reflection;
+using System.Runtime.InteropServices;
 using System.Threading;
 using System.Xml.Linq;
 using ceTe.BelleTor;
@@ -72,6 +74,32 @@ namespace Cimiratkitolto.Tests.Pdf
                 Assert.Equal(2, spooled.NumberOfPages);
                 Assert.Contains("Tértivevény 2", spooled.GetPage(2).Text);
             }
+        }
+
+        [Fact]
+        public void OpenedFileKeepsItsNameInTheDocumentBlock()
+        {
+            string path = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".pdf");
+            var document = new Document();
+            document.Pages.Add(new Page());
+            File.WriteAllBytes(path, document.Draw());
+            // Mono's reflection can't read a pointer field, so a small method reads the block's address.
+            var read = new System.Reflection.Emit.DynamicMethod("docInfo", typeof(IntPtr), new[] { typeof(InputPdf) }, typeof(InputPdf), true);
+            var il = read.GetILGenerator();
+            il.Emit(System.Reflection.Emit.OpCodes.Ldarg_0);
+            il.Emit(System.Reflection.Emit.OpCodes.Ldfld, typeof(InputPdf).GetField("docInfo", BindingFlags.NonPublic | BindingFlags.Instance));
+            il.Emit(System.Reflection.Emit.OpCodes.Ret);
+            var docInfo = (Func<InputPdf, IntPtr>)read.CreateDelegate(typeof(Func<InputPdf, IntPtr>));
+            using (var withPassword = new InputPdf(path, ""))
+            using (var withoutPassword = new InputPdf(path))
+            {
+                // The file name pointer follows the size, in the block's second pointer-sized slot.
+                foreach (InputPdf input in new[] { withPassword, withoutPassword })
+                {
+                    Assert.Equal(Path.GetFileName(path), Marshal.PtrToStringUni(Marshal.ReadIntPtr(docInfo(input), IntPtr.Size)));
+                }
+            }
+            File.Delete(path);
         }
     }
 }

@@ -68,10 +68,10 @@ namespace ceTe.BelleTor.Printing
 				NativeMethods.CloseDocument(this.document);
 				this.document = null;
 			}
-			// The file name the block points to is left alone: the constructors write the block at
-			// 32-bit offsets, so on a 64-bit process its pointer is cut short.
+			// The file name the block points to, in its second pointer-sized slot, is freed with it.
 			if (this.docInfo != null)
 			{
+				Marshal.FreeHGlobal(*(IntPtr*)((void*)((long)this.docInfo + (long)IntPtr.Size)));
 				Marshal.FreeHGlobal((IntPtr)this.docInfo);
 				this.docInfo = null;
 			}

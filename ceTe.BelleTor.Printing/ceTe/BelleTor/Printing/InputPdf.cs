@@ -8,8 +8,8 @@ namespace ceTe.BelleTor.Printing
 	public partial class InputPdf : IDisposable
 	{
 		/// <summary>
-		/// Holds a block of 20 bytes allocated natively, filled in by the constructors with raw
-		/// offsets.
+		/// Holds a block of five pointer-sized slots allocated natively, filled in by the
+		/// constructors with raw offsets.
 		/// </summary>
 		private unsafe DocumentInfo* docInfo;
 
@@ -87,14 +87,16 @@ namespace ceTe.BelleTor.Printing
 			// written into the block, so that memory must outlive docInfo.
 			IntPtr fileNameUni = Marshal.StringToHGlobalUni(Path.GetFileName(filePath));
 			char* fileName = (char*)((void*)fileNameUni);
-			DocumentInfo* info = (DocumentInfo*)Module1.AllocNative((uint)20);
+			// The block has five pointer-sized slots (20 bytes in a 32-bit process, 40 in a 64-bit
+			// one), so the zeroed slots after the file name pointer leave all of its bytes intact.
+			DocumentInfo* info = (DocumentInfo*)Module1.AllocNative((uint)(5 * IntPtr.Size));
 			this.docInfo = info;
-			*(int*)info = 20;
-			IntPtr* fileNameSlot = (IntPtr*)((void*)((long)this.docInfo + (long)4));
+			*(int*)info = 5 * IntPtr.Size;
+			IntPtr* fileNameSlot = (IntPtr*)((void*)((long)this.docInfo + (long)IntPtr.Size));
 			*fileNameSlot = (IntPtr)fileName;
-			*(int*)((void*)((long)this.docInfo + (long)16)) = 0;
-			*(int*)((void*)((long)this.docInfo + (long)12)) = 0;
-			*(int*)((void*)((long)this.docInfo + (long)8)) = 0;
+			*(IntPtr*)((void*)((long)this.docInfo + (long)(4 * IntPtr.Size))) = IntPtr.Zero;
+			*(IntPtr*)((void*)((long)this.docInfo + (long)(3 * IntPtr.Size))) = IntPtr.Zero;
+			*(IntPtr*)((void*)((long)this.docInfo + (long)(2 * IntPtr.Size))) = IntPtr.Zero;
 			// The native loader receives ANSI strings. Characters that have no equivalent in the
 			// current code page are replaced during conversion.
 			filePathAnsi = Marshal.StringToHGlobalAnsi(filePath);
@@ -131,14 +133,16 @@ namespace ceTe.BelleTor.Printing
 			InputPdf.InitLibrary();
 			IntPtr fileNameUni = Marshal.StringToHGlobalUni(Path.GetFileName(filePath));
 			char* fileName = (char*)((void*)fileNameUni);
-			DocumentInfo* info = (DocumentInfo*)Module1.AllocNative((uint)20);
+			// The block has five pointer-sized slots (20 bytes in a 32-bit process, 40 in a 64-bit
+			// one), so the zeroed slots after the file name pointer leave all of its bytes intact.
+			DocumentInfo* info = (DocumentInfo*)Module1.AllocNative((uint)(5 * IntPtr.Size));
 			this.docInfo = info;
-			*(int*)info = 20;
-			IntPtr* fileNameSlot = (IntPtr*)((void*)((long)this.docInfo + (long)4));
+			*(int*)info = 5 * IntPtr.Size;
+			IntPtr* fileNameSlot = (IntPtr*)((void*)((long)this.docInfo + (long)IntPtr.Size));
 			*fileNameSlot = (IntPtr)fileName;
-			*(int*)((void*)((long)this.docInfo + (long)16)) = 0;
-			*(int*)((void*)((long)this.docInfo + (long)12)) = 0;
-			*(int*)((void*)((long)this.docInfo + (long)8)) = 0;
+			*(IntPtr*)((void*)((long)this.docInfo + (long)(4 * IntPtr.Size))) = IntPtr.Zero;
+			*(IntPtr*)((void*)((long)this.docInfo + (long)(3 * IntPtr.Size))) = IntPtr.Zero;
+			*(IntPtr*)((void*)((long)this.docInfo + (long)(2 * IntPtr.Size))) = IntPtr.Zero;
 			filePathAnsi = Marshal.StringToHGlobalAnsi(filePath);
 			// This overload passes a null password pointer, unlike an empty string.
 			void* loadedDocument = Module1.LoadDocument((sbyte*)((void*)filePathAnsi), (sbyte*)0);
