@@ -921,7 +921,7 @@ namespace SetupHelper
                         // SetFelhasznalok during a local migration. Run the local migrations on
                         // this same instance first, or the foreign-taxpayer flag and client code
                         // are not set here.
-                        if (_felhasznalok.ContainsKey(row.Field<String>("azonosito")))
+                        if (_felhasznalok != null && _felhasznalok.ContainsKey(row.Field<String>("azonosito")))
                         {
                             command.Parameters["@KulfoldiAdoAlany"].Value = _felhasznalok[row.Field<String>("azonosito")].Value;
                             command.Parameters["@UgyfelKod"].Value = _felhasznalok[row.Field<String>("azonosito")].Key;
