@@ -110,7 +110,7 @@ namespace Cimiratkitolto.Logic.PdfTools
             byte[] document = this._generator.GenerateDocument();
 
             this._printer = new PdfPrinter();
-            // Returns once the print task is queued, not when printing finishes.
+            // Returns once the job is spooled, not when printing finishes; a failure is thrown.
             this._printer.Print(document, ps);
             this._printer = null;
         }

@@ -23,8 +23,8 @@ namespace Cimiratkitolto.Logic.PdfTools
 
 
         /// <summary>
-        /// The job runs on a background task; exceptions raised there never reach this caller; they
-        /// are logged and surface through the task.
+        /// The job runs on a background task and the call returns once it has spooled; a failure
+        /// there is logged and thrown to this caller.
         /// </summary>
         public void Print(byte[] pPdf, S.PrinterSettings ps)
         {
@@ -102,9 +102,9 @@ namespace Cimiratkitolto.Logic.PdfTools
                             }
                             catch(Exception ex)
                             {
-                                // Print failures are only logged, so the outer catch sees only
-                                // errors from opening the PDF or the printer.
+                                // Print failures are logged and passed on to the outer catch.
                                 Logolas.Instance.Info("Nyomtatás sikertelen.",ex);
+                                throw;
                             }
                         }
                     }
@@ -114,7 +114,7 @@ namespace Cimiratkitolto.Logic.PdfTools
                     Logolas.Instance.Error("A nyomtatás sikertelen.", ex);
                     throw new ApplicationException("A nyomtatás sikertelen.", ex);
                 }
-            });
+            }).GetAwaiter().GetResult();
         }
 
         /// <summary>

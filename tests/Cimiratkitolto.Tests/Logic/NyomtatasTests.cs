@@ -139,6 +139,27 @@ namespace Cimiratkitolto.Tests.Logic
             Assert.Equal(Kuldemeny.CimiratNyomtatasiStatus.Nyomtatva, BelfoldiKuldemenyTests.NyitottLista().Kuldemenyek.Single(k => k.Id == kuldemeny.Id).CimiratStatusz);
         }
 
+        /// <summary>PrintWorker when the spooler can't take the job (its folder is a file here): Nyomtatas throws, so the labels aren't marked printed.</summary>
+        [Fact]
+        public void C6_CimiratNyomtatas_SpoolerHibaAHivohozJut()
+        {
+            BelfoldiJegyzekTests.KuldemenyRogzites(BelfoldiJegyzekTests.JegyzekNyitas(false), BelfoldiJegyzekTests.PartnerMentes("Kiss Anna", "1011", "Budapest", "Fő", "utca", "2"), 3000);
+            var manager = new CimiratManager(new QrKodManager(null)) { Kuldemenyek = BelfoldiKuldemenyTests.NyitottLista().Kuldemenyek.ToList() };
+            string spool = Path.Combine(Path.GetTempPath(), "BelleTorSpool");
+            Directory.CreateDirectory(spool);
+            Directory.Move(spool, spool + ".teszt");
+            try
+            {
+                File.WriteAllText(spool, "");
+                Assert.Throws<ApplicationException>(() => manager.Nyomtatas(Nyomtato(1), CimiratManager.NyomtatandoCimiratTipus.Normal));
+            }
+            finally
+            {
+                File.Delete(spool);
+                Directory.Move(spool + ".teszt", spool);
+            }
+        }
+
         [Fact]
         public void C7_TertivevenyPdfEsNyomtato()
         {
