@@ -57,12 +57,8 @@ namespace Cimiratkitolto.Logic.Cimirat
             string folderPath = string.Format("{0}\\{1}", _cimiratBeallitasok.sCimiratMentesiUtvonal, DateTime.Now.ToString("yyyyMMdd_HHmmss"));
             document1.FileName = string.Format("{0}\\lehivasos_csomag_cimaratok.pdf", folderPath);
 
-            // The online-parcel file only gets a name when PDF file creation is enabled. Otherwise
-            // that document is still filled but has no file name.
-            if (this._cimiratBeallitasok.bPDFFajlKeszitese)
-            {
-                document2.FileName = string.Format("{0}\\net_csomag_cimairatok.pdf", folderPath);
-            }
+            // The online-parcel file is named like the others, so it is saved and can be attached.
+            document2.FileName = string.Format("{0}\\net_csomag_cimairatok.pdf", folderPath);
 
             // Every item must be an UzletiCsomagInverzCimiratItem. Any other PdfItemBase in _items
             // would throw an InvalidCastException here.

@@ -160,6 +160,28 @@ namespace Cimiratkitolto.Tests.Logic
             }
         }
 
+        /// <summary>CimiratManager.EmailKuldes' labels with PDF creation off (the default): an online parcel's label is saved in a named file to attach.</summary>
+        [Fact]
+        public void C11_NetCsomagCimirataFajlbaKerulAzEmailhez()
+        {
+            var bm = new BeallitasokManager();
+            var beallitas = bm.GetCimiratNyomtatasBeallitas();
+            Assert.False(beallitas.bPDFFajlKeszitese);
+            beallitas.sCimiratMentesiUtvonal = Path.Combine(_ceg.Mappa, "kepek");
+            bm.SaveCimiratNyomtatasBeallitas(beallitas);
+            BelfoldiJegyzekTests.KuldemenyRogzites(BelfoldiJegyzekTests.JegyzekNyitas(true), BelfoldiJegyzekTests.PartnerMentes("Kiss Anna", "1011", "Budapest", "Fő", "utca", "2"), 3000);
+            var kuldemeny = BelfoldiKuldemenyTests.NyitottLista(true).Kuldemenyek.Single();
+            kuldemeny.Tipus = "A_176_NET";
+
+            var manager = new UzletiCsomagInverzCimiratManager(0, 0, 0, 0, null) { QrKodGenerator = new QrKodManager(null) };
+            manager.AddKuldemeny(kuldemeny);
+            manager.Mentes();
+
+            string fajl = manager.GetPdfDokumentumByKuldemeny(kuldemeny).FileName;
+            Assert.EndsWith("net_csomag_cimairatok.pdf", fajl);
+            Assert.Contains("Kiss Anna", PdfSzoveg(fajl.Replace('\\', Path.DirectorySeparatorChar)));
+        }
+
         [Fact]
         public void C7_TertivevenyPdfEsNyomtato()
         {
