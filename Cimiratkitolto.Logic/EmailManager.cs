@@ -373,10 +373,7 @@ namespace Cimiratkitolto.Logic
                             NaploBejegyzes(Lokalizacio.Instance.GetUIString("EF_FELADAT"), EventLogEntryType.Information);
                             try
                             {
-                                this.Dispatcher.Invoke(new Action(() =>
-                                {
-                                    BulkSend();
-                                }));
+                                BulkSend();
                             }
                             finally
                             {
@@ -413,18 +410,22 @@ namespace Cimiratkitolto.Logic
 
         private void BulkSend()
         {
-            // The lock is held on the UI thread for the whole batch, because BulkSend runs inside
-            // Dispatcher.Invoke. AddEmail also locks and is marshalled to the UI thread, so new
-            // e-mails queue behind the running batch and are picked up by the next wake-up.
-            lock (this)
+            // Runs on the worker thread, so the UI stays free while mail is sent. The lock is held
+            // only while the next e-mail is read: Send marshals its list changes to the UI thread,
+            // where AddEmail takes the same lock, so holding it across a send would deadlock.
+            while (true)
             {
-                while (feldolgozandoLista.Count > 0)
+                Email level;
+                lock (this)
                 {
-                    // Send always removes the item it was given from the pending list, on success
-                    // and on both failure paths, so this loop always ends; passing anything but
-                    // index 0 could leave items behind and loop forever.
-                    Send(feldolgozandoLista[0]);
+                    if (feldolgozandoLista.Count == 0)
+                        break;
+                    level = feldolgozandoLista[0];
                 }
+                // Send always removes the item it was given from the pending list, on success
+                // and on both failure paths, so this loop always ends; passing anything but
+                // index 0 could leave items behind and loop forever.
+                Send(level);
             }
         }
 
@@ -484,19 +485,23 @@ namespace Cimiratkitolto.Logic
                     this.Dispatcher.Invoke(new Func<Email, bool>(feldolgozandoLista.Remove), level);
 
                     //Ha nincs több EFJ email ugyanehhez a feladó jegyzékhez, akkor a szerepük lesz a feltöltési folyamatban, ValamintEFJ allapota EmailSikeres
-                    if (level.Feladojegyzek != null && !feldolgozandoLista.Any<Email>(e => e.Tipus == EmailTipus.EFJ && e.Feladojegyzek != null && e.Feladojegyzek.Id == level.Feladojegyzek.Id)
-                        && !hibaLista.Any<Email>(e => e.Tipus == EmailTipus.EFJ && e.Feladojegyzek != null && e.Feladojegyzek.Id == level.Feladojegyzek.Id))
+                    // Checked and saved on the UI thread, where the lists change and the list is in use.
+                    this.Dispatcher.Invoke(new Action(() =>
                     {
-                        level.Feladojegyzek.EfjStatus = EfjAllapot.EmailSikeres;
-                        level.Feladojegyzek.Save();
-                        // Entries still in the KozvetlenSikertelen state are kept. ToList takes a copy
-                        // first, because removing items from efjUploadList while enumerating it
-                        // would throw.
-                        foreach (IFeladojegyzek f in efjUploadList.Where(e => e.Id == level.Feladojegyzek.Id && e.EfjStatus != EfjAllapot.KozvetlenSikertelen).ToList())
+                        if (level.Feladojegyzek != null && !feldolgozandoLista.Any<Email>(e => e.Tipus == EmailTipus.EFJ && e.Feladojegyzek != null && e.Feladojegyzek.Id == level.Feladojegyzek.Id)
+                            && !hibaLista.Any<Email>(e => e.Tipus == EmailTipus.EFJ && e.Feladojegyzek != null && e.Feladojegyzek.Id == level.Feladojegyzek.Id))
                         {
-                            this.Dispatcher.Invoke(new Func<IFeladojegyzek, bool>(efjUploadList.Remove), f);
+                            level.Feladojegyzek.EfjStatus = EfjAllapot.EmailSikeres;
+                            level.Feladojegyzek.Save();
+                            // Entries still in the KozvetlenSikertelen state are kept. ToList takes a copy
+                            // first, because removing items from efjUploadList while enumerating it
+                            // would throw.
+                            foreach (IFeladojegyzek f in efjUploadList.Where(e => e.Id == level.Feladojegyzek.Id && e.EfjStatus != EfjAllapot.KozvetlenSikertelen).ToList())
+                            {
+                                this.Dispatcher.Invoke(new Func<IFeladojegyzek, bool>(efjUploadList.Remove), f);
+                            }
                         }
-                    }
+                    }));
 
                     NaploBejegyzes(string.Format(Lokalizacio.Instance.GetUIString("EF_SIKERESENA"),
                         level.Tipus,
