@@ -56,5 +56,19 @@ namespace Cimiratkitolto.Tests.KulsoSzolgaltatasok
             Assert.Equal(emailMessage.Subject, level.Subject);
             Assert.Equal(emailMessage.Body, level.TextBody.Trim());
         }
+
+        /// <summary>
+        /// The test mail with the screen's values as entered (CreateEmailSenderService): SSL ticked, no authentication. The
+        /// receiver offers no STARTTLS, so the mail is refused instead of going unencrypted.
+        /// </summary>
+        [Fact]
+        public void G2_teszt_level_ssl_azonositas_nelkul_sem_megy_titkositatlanul()
+        {
+            var service = EmailSenderServiceFactory.Create(new SmtpSettings { ServerName = "127.0.0.1", SmtpPort = Kornyezet.Smtp.Port, SslEnabled = true });
+            var emailMessage = new EmailMessage { Sender = new EmailAddress("efj@ceg.test"), Subject = "Teszt", Body = "Teszt" };
+            emailMessage.To.Add(EmailCimManager.EMAIL_CIMZETT_TESZTEMAIL);
+
+            Assert.Throws<System.Net.Mail.SmtpException>(() => service.SendMail(emailMessage));
+        }
     }
 }

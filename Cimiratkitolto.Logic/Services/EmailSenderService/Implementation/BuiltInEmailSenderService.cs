@@ -83,12 +83,11 @@ namespace Cimiratkitolto.Logic.Services.EmailSenderService.Implementation
                 ? new SmtpClient(_smtpSettings.ServerName)
                 : new SmtpClient(_smtpSettings.ServerName, _smtpSettings.SmtpPort);
 
-            // SSL is only turned on together with credentials; without authentication EnableSsl
-            // stays false.
+            // SSL follows its setting, with or without credentials.
+            smtpClient.EnableSsl = _smtpSettings.SslEnabled;
             if (_smtpSettings.AuthenticationNeeded)
             {
                 smtpClient.Credentials = new System.Net.NetworkCredential(_smtpSettings.UserName, _smtpSettings.Password);
-                smtpClient.EnableSsl = _smtpSettings.SslEnabled;
             }
 
             return smtpClient;
