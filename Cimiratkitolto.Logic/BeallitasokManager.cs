@@ -402,6 +402,36 @@ namespace Cimiratkitolto.Logic
                 return false;
             }
 
+            if (a.bAutomatikusNyomtatasOsszesito != b.bAutomatikusNyomtatasOsszesito)
+            {
+                return false;
+            }
+
+            if (a.bAutomatikusNyomtatasFeladojegyzek != b.bAutomatikusNyomtatasFeladojegyzek)
+            {
+                return false;
+            }
+
+            if (a.bAutomatikusNyomtatasRaklapos != b.bAutomatikusNyomtatasRaklapos)
+            {
+                return false;
+            }
+
+            if (a.iFeladasOsszesitoPeldany != b.iFeladasOsszesitoPeldany)
+            {
+                return false;
+            }
+
+            if (a.iFeladojegyzekPeldany != b.iFeladojegyzekPeldany)
+            {
+                return false;
+            }
+
+            if (a.iRaklaposPeldany != b.iRaklaposPeldany)
+            {
+                return false;
+            }
+
             return true;
         }
 

@@ -153,6 +153,10 @@ namespace Cimiratkitolto.Tests.BelepesBeallitasokKereses
             var cim = new BeallitasokManager().GetCimiratNyomtatasBeallitas();
             Assert.Equal((nyomtato, nyomtato, ""), (cim.sAlapertelmezettNyomtatoCimiratA4, cim.sAlapertelmezettNyomtatoFeladojegyzek, cim.sAlapertelmezettNyomtatoTertiveveny));
             Assert.Equal((true, true, 3), (cim.bAlapertelmezettNyomtatoEngedelyezveCimiratA4, cim.bAlapertelmezettNyomtatoEngedelyezveFeladojegyzek, cim.iFeladojegyzekPeldany));
+            // BackExecute: the page's values against the stored ones; a changed copy count alone needs the confirmation.
+            Assert.True(m.CimiratNyomtatasBeallitasEgyezik(oCim, cim));
+            oCim.iFeladojegyzekPeldany = 4;
+            Assert.False(m.CimiratNyomtatasBeallitasEgyezik(oCim, cim));
             var qrVissza = new BeallitasokManager().GetQrKodBeallitasok();
             Assert.True(qrVissza.IsAktiv);
             Assert.Equal(new[] { QrKodTartalomTipus.Csomagazonosito, QrKodTartalomTipus.Ugyfeladat2, QrKodTartalomTipus.Ugyfeladat1, QrKodTartalomTipus.SzabadSzoveg }.ToArray(),
